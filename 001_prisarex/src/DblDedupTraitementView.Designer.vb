@@ -1,0 +1,144 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class DblDedupTraitementView
+    Inherits prisarex.ui.DblView
+
+    'UserControl remplace la méthode Dispose pour nettoyer la liste des composants.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Requise par le Concepteur Windows Form
+    Private components As System.ComponentModel.IContainer
+
+    'REMARQUE : la procédure suivante est requise par le Concepteur Windows Form
+    'Elle peut être modifiée à l'aide du Concepteur Windows Form.  
+    'Ne la modifiez pas à l'aide de l'éditeur de code.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.cbDdpFile = New System.Windows.Forms.ComboBox()
+        Me.pcnt = New System.Windows.Forms.Panel()
+        Me.cmd = New prisarex.ui.DblCommandsCtl()
+        Me.fsel = New prisarex.ui.DblFieldsSelectorCtl()
+        Me.fsel_prompt = New System.Windows.Forms.Label()
+        Me.scc = New prisarex.ui.DblScoreConfigCtl()
+        Me.pref = New System.Windows.Forms.Panel()
+        Me.lbrefprompt = New System.Windows.Forms.Label()
+        Me.pcnt.SuspendLayout()
+        Me.pref.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'cbDdpFile
+        '
+        Me.cbDdpFile.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cbDdpFile.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cbDdpFile.FormattingEnabled = True
+        Me.cbDdpFile.Location = New System.Drawing.Point(16, 32)
+        Me.cbDdpFile.Name = "cbDdpFile"
+        Me.cbDdpFile.Size = New System.Drawing.Size(499, 21)
+        Me.cbDdpFile.TabIndex = 2
+        '
+        'pcnt
+        '
+        Me.pcnt.AutoScroll = True
+        Me.pcnt.Controls.Add(Me.cmd)
+        Me.pcnt.Controls.Add(Me.fsel)
+        Me.pcnt.Controls.Add(Me.fsel_prompt)
+        Me.pcnt.Controls.Add(Me.scc)
+        Me.pcnt.Controls.Add(Me.pref)
+        Me.pcnt.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.pcnt.Location = New System.Drawing.Point(6, 6)
+        Me.pcnt.Name = "pcnt"
+        Me.pcnt.Size = New System.Drawing.Size(578, 411)
+        Me.pcnt.TabIndex = 0
+        '
+        'cmd
+        '
+        Me.cmd.DblAcceptButtonText = "&Rechercher les doublons"
+        Me.cmd.Dock = System.Windows.Forms.DockStyle.Top
+        Me.cmd.Location = New System.Drawing.Point(0, 261)
+        Me.cmd.Name = "cmd"
+        Me.cmd.Size = New System.Drawing.Size(578, 39)
+        Me.cmd.TabIndex = 3
+        '
+        'fsel
+        '
+        Me.fsel.AutoSize = True
+        Me.fsel.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink
+        Me.fsel.DblIndentWidth = 12
+        Me.fsel.Dock = System.Windows.Forms.DockStyle.Top
+        Me.fsel.Location = New System.Drawing.Point(0, 211)
+        Me.fsel.MinimumSize = New System.Drawing.Size(50, 50)
+        Me.fsel.Name = "fsel"
+        Me.fsel.Padding = New System.Windows.Forms.Padding(16, 6, 6, 12)
+        Me.fsel.Size = New System.Drawing.Size(578, 50)
+        Me.fsel.TabIndex = 5
+        '
+        'fsel_prompt
+        '
+        Me.fsel_prompt.AutoSize = True
+        Me.fsel_prompt.Dock = System.Windows.Forms.DockStyle.Top
+        Me.fsel_prompt.Location = New System.Drawing.Point(0, 192)
+        Me.fsel_prompt.Name = "fsel_prompt"
+        Me.fsel_prompt.Padding = New System.Windows.Forms.Padding(16, 3, 0, 3)
+        Me.fsel_prompt.Size = New System.Drawing.Size(214, 19)
+        Me.fsel_prompt.TabIndex = 6
+        Me.fsel_prompt.Text = "Prendre en compte les champs suivants:"
+        '
+        'scc
+        '
+        Me.scc.AutoSize = True
+        Me.scc.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink
+        Me.scc.DataBindings.Add(New System.Windows.Forms.Binding("DblValue1Visible", My.MySettings.Default, "ddblEnableScoreFilter", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
+        Me.scc.DblValue1Visible = My.MySettings.Default.ddblEnableScoreFilter
+        Me.scc.Dock = System.Windows.Forms.DockStyle.Top
+        Me.scc.Location = New System.Drawing.Point(0, 72)
+        Me.scc.Name = "scc"
+        Me.scc.Size = New System.Drawing.Size(578, 120)
+        Me.scc.TabIndex = 0
+        '
+        'pref
+        '
+        Me.pref.Controls.Add(Me.lbrefprompt)
+        Me.pref.Controls.Add(Me.cbDdpFile)
+        Me.pref.Dock = System.Windows.Forms.DockStyle.Top
+        Me.pref.Location = New System.Drawing.Point(0, 0)
+        Me.pref.Name = "pref"
+        Me.pref.Size = New System.Drawing.Size(578, 72)
+        Me.pref.TabIndex = 4
+        '
+        'lbrefprompt
+        '
+        Me.lbrefprompt.AutoSize = True
+        Me.lbrefprompt.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lbrefprompt.Location = New System.Drawing.Point(8, 8)
+        Me.lbrefprompt.Name = "lbrefprompt"
+        Me.lbrefprompt.Size = New System.Drawing.Size(121, 13)
+        Me.lbrefprompt.TabIndex = 3
+        Me.lbrefprompt.Text = "Fichier de référence"
+        '
+        'DblDedupTraitementView
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.Controls.Add(Me.pcnt)
+        Me.Name = "DblDedupTraitementView"
+        Me.Size = New System.Drawing.Size(590, 423)
+        Me.pcnt.ResumeLayout(False)
+        Me.pcnt.PerformLayout()
+        Me.pref.ResumeLayout(False)
+        Me.pref.PerformLayout()
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents cbDdpFile As System.Windows.Forms.ComboBox
+    Friend WithEvents pcnt As System.Windows.Forms.Panel
+    Friend WithEvents cmd As prisarex.ui.DblCommandsCtl
+    Friend WithEvents scc As prisarex.ui.DblScoreConfigCtl
+    Friend WithEvents pref As System.Windows.Forms.Panel
+    Friend WithEvents lbrefprompt As System.Windows.Forms.Label
+    Friend WithEvents fsel As prisarex.ui.DblFieldsSelectorCtl
+    Friend WithEvents fsel_prompt As System.Windows.Forms.Label
+End Class

@@ -1,0 +1,38 @@
+Imports System.Data
+Imports System.Data.Common
+
+''' <summary>
+''' Adds name-based getters on top of IDataRecord's ordinal getters. The names follow VB types:
+''' Short, Integer, Long.
+''' </summary>
+Public Interface ITDataRecord
+  Inherits IDataRecord
+
+  Function GetBoolean(ByVal name As String) As Boolean
+  Function GetDateTime(ByVal name As String) As DateTime
+  Function GetDecimal(ByVal name As String) As Decimal
+  Function GetDouble(ByVal name As String) As Double
+  Function GetShort(ByVal name As String) As Short
+  Function GetInteger(ByVal name As String) As Integer
+  Function GetLong(ByVal name As String) As Long
+  Function GetString(ByVal name As String) As String
+  Function GetValue(ByVal name As String) As Object
+
+  Function IsDBNull(ByVal name As String) As Boolean
+
+  ' these versions don't throw an error when fetching fields. More
+  ' suited for file (importing) stuff
+  Function GetInteger(ByVal index As Integer) As Integer
+
+  ' not entirely safe because it works with the raw type from the db
+  Function GetValues() As Object()
+
+  ' this imports only specified fields and not all
+  Sub GetValues(ByVal fields() As String, ByVal values() As Object)
+  ''' <summary>
+  ''' values is passed ByVal as an array and cannot be replaced, so the caller allocates it before
+  ''' the call.
+  ''' </summary>
+  Sub GetValues(ByVal fields() As Integer, ByVal values() As Object)
+
+End Interface

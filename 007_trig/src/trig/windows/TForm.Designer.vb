@@ -1,0 +1,30 @@
+Namespace trig.windows
+Partial Class TForm
+    Inherits System.Windows.Forms.Form
+
+#Region " Vom Windows Form-Designer generierter Code "
+
+    Private components As System.ComponentModel.IContainer
+
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then
+            If Not (components Is Nothing) Then
+                components.Dispose()
+            End If
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Hinweis: Die folgende Prozedur ist für den Windows Form-Designer erforderlich.
+    'Das Bearbeiten ist mit dem Windows Form-Designer möglich.  
+    'Das Bearbeiten mit dem Code-Editor ist nicht möglich.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        components = New System.ComponentModel.Container
+        Me.Text = "TForm"
+    End Sub
+
+#End Region
+
+End Class
+End Namespace
