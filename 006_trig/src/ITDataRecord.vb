@@ -25,14 +25,14 @@ Public Interface ITDataRecord
   Function GetInteger(ByVal index As Integer) As Integer
 
   ' not entirely safe because it works with the raw type from the db
-  Function GetValues() As Object()
+  Overloads Function GetValues() As Object()
 
   ' this imports only specified fields and not all
-  Sub GetValues(ByVal fields() As String, ByVal values() As Object)
+  Overloads Sub GetValues(ByVal fields() As String, ByVal values() As Object)
   ''' <summary>
   ''' values is passed ByVal as an array and cannot be replaced, so the caller allocates it before
   ''' the call.
   ''' </summary>
-  Sub GetValues(ByVal fields() As Integer, ByVal values() As Object)
+  Overloads Sub GetValues(ByVal fields() As Integer, ByVal values() As Object)
 
 End Interface

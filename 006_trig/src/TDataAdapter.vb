@@ -5,6 +5,8 @@ Partial Public Class TDataAdapter
   Inherits DbDataAdapter
   Implements IDbDataAdapter
 
+  Private m_selectCommand, m_updateCommand, m_insertCommand, m_deleteCommand As TDbCommand
+
   ''' <summary>
   ''' These typed properties hide the base DbCommand ones. They share the fields with the
   ''' IDbDataAdapter implementations below.

@@ -207,6 +207,11 @@ End Function
 	
 Protected m_ReadCount As Integer = 0
 Protected m_FilteredCount As Integer = 0
+Protected m_RecordCount As Integer
+Protected m_Fields As TDataRecordFields
+Protected m_Cn As TDbConnection
+Protected m_SourceCommandType As CommandType
+Protected m_SourceCommandText As String
 
 	
 End Class

@@ -598,6 +598,23 @@ Partial Public Class TDataRecord
         UpdateFromRecord(src, False)
     End Sub
 
+    ''' <summary>
+    ''' Copies the fields of src found by name. Fields absent from src are cleared to DBNull when
+    ''' clearMissingFields is set. trackChanges writes through SetValue, so the originals are kept.
+    ''' </summary>
+    Public Sub UpdateFromRecord(ByVal src As IDataRecord, ByVal clearMissingFields As Boolean, ByVal trackChanges As Boolean)
+        For i As Integer = 0 To m_Values.Length - 1
+            Dim j As Integer = -1
+            Dim name As String = Fields(i).Name
+            For k As Integer = 0 To src.FieldCount - 1
+                If String.Compare(src.GetName(k), name, True) = 0 Then j = k : Exit For
+            Next
+            If j < 0 AndAlso Not clearMissingFields Then Continue For
+            Dim v As Object = If(j < 0, DBNull.Value, src.GetValue(j))
+            If trackChanges Then SetValue(i, v) Else m_Values(i) = v
+        Next
+    End Sub
+
 #End Region
 
 

@@ -700,6 +700,10 @@ Partial Public Class TDataRecordCollection
         RemoveRecord(CType(value, TDataRecord))
     End Sub
 
+    Private Sub IList_RemoveAt(ByVal index As Integer) Implements IList.RemoveAt
+        RemoveRecord(Me(index))
+    End Sub
+
 #End Region
 
 End Class

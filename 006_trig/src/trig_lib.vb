@@ -265,7 +265,7 @@ L0:
    '
    Public Function xmlMakeTag(ByRef sTag As String, _
                       ByRef sInnerText As String, _
-                      ByVal ParamArray avAttr()) As String
+                      ByVal ParamArray avAttr() As Object) As String
       Dim		sXml As String
       Dim		i As Integer, im As Integer
 
@@ -298,7 +298,7 @@ L0:
    ' make an open directive like: <doc name="mydoc">
    '
    Public Function xmlMakeOpenTag(ByRef sTag As String, _
-                          ByVal ParamArray avAttr()) As String
+                          ByVal ParamArray avAttr() As Object) As String
       Dim				sXml As String
       Dim				i As Integer, im As Integer
 
@@ -1922,7 +1922,7 @@ L0:
    '
    Public Function strReplace(ByRef sSrc As String, ByRef sToken As String, ByRef sRepl As String) As String
       Dim idx As Integer
-      Dim iBeg As String
+      Dim iBeg As Integer
       Dim l As Integer
       Dim sDest As String
 
@@ -1932,7 +1932,7 @@ L0:
          Exit Function
       End If
 
-      iBeg = "1"
+      iBeg = 1
       l = Len(sToken)
       sDest = ""
       Do

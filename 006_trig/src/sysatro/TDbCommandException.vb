@@ -1,8 +1,8 @@
 Imports trig
-Imports sysatro.sql
-Imports sysatro_lib
+Imports trig.sql
+Imports trig.trig_lib
 
-Namespace Global.sysatro
+Namespace Global.trig
 ''' <summary>
 ''' Raised by ThrowException, never constructed directly, so every instance carries the failing
 ''' command's type and text.
@@ -27,7 +27,7 @@ Public Class TDbCommandException
             msg += "undefined command"
         Else
             msg += "Type = " & CType(cmd.CommandType, [Enum]).ToString()
-            msg += ControlChars.CrLf & PrefixLines(cmd.CommandText, vbTab)
+            msg += ControlChars.CrLf & TString.PrefixLines(cmd.CommandText, vbTab)
         End If
         Throw New TDbCommandException(cmd, msg, ex)
     End Sub

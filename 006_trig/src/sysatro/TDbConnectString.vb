@@ -1,8 +1,8 @@
 Imports trig
 Imports System.Collections.Specialized
-Imports sysatro_lib
+Imports trig.trig_lib
 
-Namespace Global.sysatro
+Namespace Global.trig
 Public Class TDbConnectString
     Implements ICloneable
 

@@ -4,10 +4,10 @@ Imports System.Data.Common
 Imports System.Data.SqlClient
 Imports System.Data.SqlTypes
 Imports System.Threading
-Imports sysatro_lib
-Imports sysatro.sql
+Imports trig.trig_lib
+Imports trig.sql
 
-Namespace Global.sysatro
+Namespace Global.trig
 Partial Public MustInherit Class TDbConnection
     Inherits DbConnection
 
@@ -601,6 +601,8 @@ Partial Public MustInherit Class TDbConnection
     ''' <summary>
     ''' Called by the reader so the connection knows which reader is active.
     ''' </summary>
+    Private m_CurrentReader As TDataReader
+
     Friend Sub SetCurrentReader(ByVal reader As TDataReader)
         m_CurrentReader = reader
     End Sub

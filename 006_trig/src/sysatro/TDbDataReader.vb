@@ -2,9 +2,9 @@ Imports trig
 Imports System.Data.Common
 Imports System.Data.OleDb
 Imports System.Data.SqlClient
-Imports sysatro_lib
+Imports trig.trig_lib
 
-Namespace Global.sysatro
+Namespace Global.trig
 ''' <summary>
 ''' Forwards to the wrapped reader. Its typed getters return a default for DBNull instead of
 ''' throwing.
