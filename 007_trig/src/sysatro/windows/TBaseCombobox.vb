@@ -5,7 +5,7 @@ Imports System.Drawing
 Imports System.Drawing.Design
 Imports System.Text
 
-Namespace sysatro.windows
+Namespace trig.windows
 ''' <summary>
 ''' ComboBox with optional columns, type-ahead over its columns, forced casing in free-text mode,
 ''' and a read-only mode. LimitToList chooses between the fixed-list style and free text.

@@ -1,6 +1,6 @@
 Imports System.Windows.Forms
 
-Namespace sysatro.windows
+Namespace trig.windows
 ''' <summary>
 ''' TextBox whose KeyDown and KeyUp handlers see Enter and Tab first.
 ''' </summary>

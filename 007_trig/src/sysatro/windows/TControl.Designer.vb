@@ -1,4 +1,4 @@
-Namespace sysatro.windows
+Namespace trig.windows
 Partial Class TControl
     Inherits System.Windows.Forms.UserControl
 

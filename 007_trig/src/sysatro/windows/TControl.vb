@@ -5,7 +5,7 @@ Imports System.ComponentModel
 Imports System.Diagnostics
 Imports System.Drawing
 
-Namespace sysatro.windows
+Namespace trig.windows
 ''' <summary>
 ''' Base for data-entry fields: an inner control set through SetInnerControl, an optional label, an
 ''' optional action button, and a value held apart from the inner control.

@@ -5,7 +5,7 @@ Imports System.ComponentModel
 
 Imports System.Windows.Forms
 
-Namespace sysatro.windows
+Namespace trig.windows
 
 ''' <summary>
 ''' Property set for container controls, with its own label suffix and margin in the value cascade.

@@ -1,4 +1,4 @@
-Namespace sysatro.windows
+Namespace trig.windows
 Public Class TCurrentCursor
 
 	Shared m_WaitCount As Integer = 0

@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Imports System.Globalization
 Imports System.Text
 
-Namespace sysatro.windows
+Namespace trig.windows
 #Region "TDrawing"
 Public Class TDrawing
 

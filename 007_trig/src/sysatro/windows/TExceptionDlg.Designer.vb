@@ -1,4 +1,4 @@
-Namespace sysatro.windows
+Namespace trig.windows
 Partial Class TExceptionDlg
     Inherits System.Windows.Forms.Form
 

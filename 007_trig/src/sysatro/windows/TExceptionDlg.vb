@@ -2,7 +2,7 @@ Imports System.Collections.Generic
 Imports System.Reflection
 Imports System.Net
 
-Namespace sysatro.windows
+Namespace trig.windows
 Public Class TExceptionDlg
 
 #Region "Statics"

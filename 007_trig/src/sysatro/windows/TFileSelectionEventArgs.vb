@@ -1,6 +1,6 @@
 Imports System.ComponentModel
 
-Namespace sysatro.windows
+Namespace trig.windows
 ''' <summary>
 ''' Event data naming a file, with Cancel from CancelEventArgs so a handler can ask to drop it.
 ''' </summary>

@@ -4,7 +4,7 @@ Imports System.Xml
 Imports System.Xml.Xsl
 
 
-Namespace sysatro.windows
+Namespace trig.windows
 
 ''' <summary>
 ''' Writes grid rows to CSV, XML, XHTML, or to Excel through a temporary CSV or HTML file.
@@ -533,7 +533,7 @@ End Enum
             If (tmpl Is Nothing) Then
                 ' The default template is loaded on first use and kept for all later exports.
                 If m_DefaultXHtmlTransform Is Nothing Then
-                    m_DefaultXHtmlTransform = TResourceReader.ReadResourceXslTransform("sysatro.windows.TGridExportTmpl.xslt")
+                    m_DefaultXHtmlTransform = TResourceReader.ReadResourceXslTransform("trig.windows.TGridExportTmpl.xslt")
                 End If
                 tmpl = m_DefaultXHtmlTransform
             End If

@@ -1,7 +1,7 @@
 Imports System.ComponentModel
 Imports System.Windows.Forms
 
-Namespace sysatro.windows
+Namespace trig.windows
 
 Public Class TGridEventArgs
     Inherits EventArgs

@@ -1,7 +1,7 @@
 Imports System.Collections
 Imports System.ComponentModel
 
-Namespace sysatro.windows
+Namespace trig.windows
 
 ''' <summary>
 ''' A header label spanning Colspan columns above a column. Changes notify the owning list so the

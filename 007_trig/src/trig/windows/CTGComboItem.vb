@@ -1,4 +1,3 @@
-Imports trig.lib
 Namespace trig.windows
 Public Class CTGComboItem
     Public m_text As String

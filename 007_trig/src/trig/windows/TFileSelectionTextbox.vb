@@ -211,7 +211,7 @@ Public Class TFileSelectionTextbox
         If m_savesAs = False AndAlso Not String.IsNullOrEmpty(f) AndAlso Not File.Exists(f) Then
             ' The existence check applies only in open mode and only to a non-empty path. An empty
             ' path still reaches the host event and clears the file if accepted.
-            TMsgbox.Warn(My.Resources.fileNotFound, f)
+            TMsgbox.Warn(Global.My.Resources.fileNotFound, f)
             Return False
         End If
 

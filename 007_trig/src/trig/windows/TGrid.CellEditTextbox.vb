@@ -4,7 +4,7 @@ Imports System.Drawing
 Imports System.Drawing.Printing
 Imports System.Windows.Forms
 Imports trig
-Imports trig_lib
+Imports trig.trig_lib
 
 Namespace trig.windows
 

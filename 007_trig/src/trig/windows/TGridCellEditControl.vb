@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.ComponentModel
 Imports trig.windows.TDrawing
-Imports trig_lib
+Imports trig.trig_lib
 
 Namespace trig.windows
 

@@ -790,7 +790,7 @@ Namespace trig.windows
         End Sub
 
 
-        Public Function AddNewColumn(ByVal headerText As String, ByVal mappingIndex As Integer, ByVal mappingName As String, ByVal type As TGridColumn.ColumnType, ByVal width As Integer) As TGridColumn
+        Public Function AddNewColumn(ByVal headerText As String, Optional ByVal mappingIndex As Integer = 0, Optional ByVal mappingName As String = Nothing, Optional ByVal type As TGridColumn.ColumnType = TGridColumn.ColumnType.Text, Optional ByVal width As Integer = 100) As TGridColumn
             Dim col As New TGridColumn(headerText, mappingIndex, mappingName, type, width)
             Add(col)
             AddNewColumn = col

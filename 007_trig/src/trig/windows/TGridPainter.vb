@@ -46,6 +46,42 @@ Namespace trig.windows
         End Sub
 
         ''' <summary>
+        ''' Entry point, called by the Contents region on each paint: sets the common fields for the
+        ''' clip rectangle (in grid coordinates, limited to the grid size), then paints the rows and
+        ''' horizontal lines, the vertical lines and the cells.
+        ''' </summary>
+        Friend Sub PaintGridContents(ByVal e As PaintEventArgs)
+            m_pea = e
+            If m_grid.Rows Is Nothing Then Return
+
+            m_gridLeft = m_grid.ScrollHorizontalPosition
+            m_gridTop = m_grid.ScrollVerticalPosition
+            m_gridWidth = m_grid.ComputeGridWidth()
+            m_gridHeight = m_grid.ComputeGridHeight()
+
+            m_drawRect = e.ClipRectangle
+            m_drawRect.Offset(m_gridLeft, m_gridTop)
+            m_drawRect.Intersect(New Rectangle(0, 0, m_gridWidth + 1, m_gridHeight + 1))
+            If m_drawRect.IsEmpty Then Return
+
+            m_rowCount = m_grid.Rows.RowCount
+            If m_grid.Rows.AllowCreations And Not m_grid.ReadOnly Then m_rowCount += 1
+            If Not m_grid.Rows.GetRowIndexAtPosition(m_drawRect.Top, m_firstRowIndex, m_firstRowTop) Then
+                m_firstRowIndex = m_rowCount
+            End If
+
+            m_LinePen = New Pen(m_grid.GridLinesColor)
+            Try
+                PaintHorizontalLines()
+                PaintVerticalLines()
+                PaintAllCells()
+            Finally
+                m_LinePen.Dispose()
+                m_LinePen = Nothing
+            End Try
+        End Sub
+
+        ''' <summary>
         ''' Fills highlighted and coloured rows and draws the line above each row, stopping below
         ''' the clip rectangle. Rows with zero height are skipped but still flip the alternate flag,
         ''' so row parity follows the row index.
@@ -99,7 +135,7 @@ Namespace trig.windows
                     End If
 
                     'horizontal line
-                    If cellTop > 0 AndAlso (m_grid.GridLinesDisplayMode And TGridLinesDisplayMode.HorizontalLines) Then
+                    If cellTop > 0 AndAlso (m_grid.GridLinesDisplayMode And TGrid.GridLinesDisplayModes.Horizontal) Then
                         m_pea.Graphics.DrawLine(m_LinePen, m_drawRect.Left - m_gridLeft, cellTop - m_gridTop, m_drawRect.Right - m_gridLeft, cellTop - m_gridTop)
                     End If
 
@@ -121,7 +157,7 @@ Namespace trig.windows
                     If x > 0 AndAlso x >= m_drawRect.Left Then
                         ' A column's Show setting forces its left border on, and Hide suppresses
                         ' it even when the grid shows vertical lines.
-                        If ((m_grid.GridLinesDisplayMode And TGridLinesDisplayMode.VerticalLines) AndAlso m_col.ShowLeftBorder <> TGridColumn.ColumnBorderVisibility.Hide) _
+                        If ((m_grid.GridLinesDisplayMode And TGrid.GridLinesDisplayModes.Vertical) AndAlso m_col.ShowLeftBorder <> TGridColumn.ColumnBorderVisibility.Hide) _
                            OrElse (m_col.ShowLeftBorder = TGridColumn.ColumnBorderVisibility.Show) Then
                             m_pea.Graphics.DrawLine(m_LinePen, x - m_gridLeft, m_drawRect.Top - m_gridTop, x - m_gridLeft, m_drawRect.Bottom - m_gridTop)
                         End If

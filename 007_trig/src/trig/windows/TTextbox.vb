@@ -1,5 +1,5 @@
 Imports System.ComponentModel
-Imports trig.lib
+Imports [lib] = trig.trig_lib
 Namespace trig.windows
 Partial Public Class TTextbox
     Inherits TControl

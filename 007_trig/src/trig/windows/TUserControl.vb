@@ -27,7 +27,7 @@ Partial Public Class TUserControl
     ''' <summary>
     ''' Empty hook. Subclasses override it to react when a hosted field's value changes.
     ''' </summary>
-    Protected Overridable Sub OnTControlValueChanged(ByVal sender As Object, ByVal e As TValueChangedEventArgs) Implements ITControlContainer.OnTControlValueChanged
+    Protected Overridable Sub OnTControlValueChanged(ByVal sender As Object, ByVal e As TValueChangedEventArgs)
 
     End Sub
 

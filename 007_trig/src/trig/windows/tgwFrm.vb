@@ -507,7 +507,7 @@ DropDownTrapError:
 
 	Private Declare Function CoTaskMemFree Lib "ole32.dll" (ByVal hMem As IntPtr) As Integer
 	Private Declare Function SHBrowseForFolder Lib "shell32" (ByRef lpbi As BROWSEINFO) As IntPtr
-	Private Declare Function SHGetPathFromIDList Lib "shell32" (ByVal pidList As IntPtr, ByVal lpBuffer As Text.StringBuilder) As Integer
+	Private Declare Function SHGetPathFromIDList Lib "shell32" (ByVal pidList As IntPtr, ByVal lpBuffer As System.Text.StringBuilder) As Integer
 
 	'http://www.codeproject.com/cpp/xbrowseforfolder.asp
 	Public Function shlShowBrowseForFolder(ByVal sTitle As String) As String
@@ -516,7 +516,7 @@ DropDownTrapError:
 		Dim bi As BROWSEINFO = Nothing
 
 		'entire line is 1line
-		Dim sBuf As Text.StringBuilder
+		Dim sBuf As System.Text.StringBuilder
 		' The title string is pinned only for the length of the SHBrowseForFolder call.
 		Dim hTitle As System.Runtime.InteropServices.GCHandle = _
 		System.Runtime.InteropServices.GCHandle.Alloc(sTitle, _
@@ -534,7 +534,7 @@ DropDownTrapError:
 
 		'pathids = item id list returned by the shell
 
-		sBuf = New Text.StringBuilder(260)
+		sBuf = New System.Text.StringBuilder(260)
 		SHGetPathFromIDList(pathids, sBuf)
 		shlShowBrowseForFolder = sBuf.ToString
 
