@@ -16,9 +16,9 @@ Public Class DblAboutDlg
         ls = DblLicense.Current.Status
         Dim Name As String
         Select Case ls
-            Case TLicenseStatus.evalexp
+            Case TLicenseStatus.EvaluationExpipred
                 Name = "evalexp"
-            Case TLicenseStatus.evalmode
+            Case TLicenseStatus.EvaluationMode
                 Name = "evalmode"
             Case TLicenseStatus.licensed
                 Name = "l"

@@ -77,7 +77,7 @@ Public Class DblActivationDlg
             Me.uid.Focus()
         Else
             Me.cmdb.DblAcceptButtonText = My.Resources.cmdContinue
-            shwa = (m_ls = TLicense.TLicenseStatus.Full)
+            shwa = (m_ls = TLicense.TLicenseStatus.Licensed)
             Me.cmdb.DblCancelButtonText = My.Resources.cmdClose
             Me.cmdb.DblCancelButtonVisible = True
         End If
@@ -156,7 +156,7 @@ Public Class DblActivationDlg
                 DblSetView(False)
                 ' A Trial status after activation closes with success. Any other status stays on
                 ' the status view for the user to continue.
-                If m_ls = TLicense.TLicenseStatus.Trial Then
+                If m_ls = TLicense.TLicenseStatus.EvaluationMode Then
                     m_ok = True
                     Me.Close()
                 End If
@@ -183,11 +183,11 @@ Public Class DblActivationDlg
         ' license. Other statuses leave the result empty, so the caller gets False.
         If e.CloseReason = System.Windows.Forms.CloseReason.UserClosing AndAlso Not m_ok.HasValue Then
             Select Case m_ls
-                Case TLicense.TLicenseStatus.Full
+                Case TLicense.TLicenseStatus.Licensed
                     m_ok = True
-                Case TLicense.TLicenseStatus.Trial
+                Case TLicense.TLicenseStatus.EvaluationMode
                     m_ok = True
-                Case TLicense.TLicenseStatus.Expired
+                Case TLicense.TLicenseStatus.EvaluationExpipred
                 Case Else
             End Select
         End If

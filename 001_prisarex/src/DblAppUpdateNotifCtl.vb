@@ -12,7 +12,7 @@ Partial Public Class DblAppUpdateNotifCtl
     Public Sub New()
         InitializeComponent()
         InitializeControls()
-        Me.DblStyle = prisarex.ui.DblTheme.Current.GetStyle("/AppUpdateNotification")
+        Me.Style = prisarex.ui.DblTheme.Current.GetStyle("/AppUpdateNotification")
     End Sub
 
     Private Sub InitializeControls()

@@ -30,7 +30,7 @@ Public Class DblCorrectionReportsWorker
     ''' <summary>
     ''' The helper is not used, so the export reports no progress and cannot be cancelled.
     ''' </summary>
-    Public Overrides Sub Execute(ByVal wh As ui.DblWorkerHelper)
+    Public Overrides Sub Execute(ByVal wh As DblWorkerHelper)
         GénérerReportCorrections()
     End Sub
 

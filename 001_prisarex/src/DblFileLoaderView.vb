@@ -13,7 +13,7 @@ Public Class DblFileLoaderView
     Private m_loadwrk As DblFileLoaderWorker
 
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
-        Me.pbfilewarn.Image = trig.windows.TSystemIconList.Default_16x16_8.GetSystemIconImage(trig.windows.TSystemIcon.DialogWarning)
+        Me.pbfilewarn.Image = trig.windows.TSystemIconList.Default_16x16_8.GetSystemIconImage(trig.windows.TSystemIcon.Warning)
         MyBase.OnLoad(e)
     End Sub
 

@@ -27,11 +27,11 @@ Partial Public Class DblNormePostaleWorker
         m_optPrenom = csPrenom
         m_optAdresse = csAdresse
         m_cn = dfile.Cn
-        m_fields = m_file.ChampsIdentifiés(DblFieldId.Prenom, DblFieldId.Résidence, DblFieldId.Adresse1, DblFieldId.Adresse2, DblFieldId.Adresse3, DblFieldId.CodePostal, DblFieldId.Ville)
-        m_lfields = m_file.ChampsIdentifiés(DblFieldId.Adresse1, DblFieldId.Adresse2, DblFieldId.Adresse3)
+        m_fields = m_file.ChampsIdentifiés(New DblFieldId() {DblFieldId.Prenom, DblFieldId.Résidence, DblFieldId.Adresse1, DblFieldId.Adresse2, DblFieldId.Adresse3, DblFieldId.CodePostal, DblFieldId.Ville})
+        m_lfields = m_file.ChampsIdentifiés(New DblFieldId() {DblFieldId.Adresse1, DblFieldId.Adresse2, DblFieldId.Adresse3})
         m_fcp = m_file.ChampId(DblFieldId.CodePostal)
         m_fcedex = dfile.ChampId(DblFieldId.Cedex)
-        m_cedexSourceFileds = m_file.ChampsIdentifiés(DblFieldId.Ville, DblFieldId.Adresse3, DblFieldId.Adresse2, DblFieldId.Adresse1)
+        m_cedexSourceFileds = m_file.ChampsIdentifiés(New DblFieldId() {DblFieldId.Ville, DblFieldId.Adresse3, DblFieldId.Adresse2, DblFieldId.Adresse1})
         m_np = New DblNormePostale(dfile)
     End Sub
 
@@ -49,7 +49,7 @@ Partial Public Class DblNormePostaleWorker
     '' METHODES
     ''
 
-    Public Overrides Sub Execute(ByVal wh As ui.DblWorkerHelper)
+    Public Overrides Sub Execute(ByVal wh As DblWorkerHelper)
         TLog.LogWrite("Début normalisation adresses")
 
         ' Stats are reset on each run, so Stats only holds the last execution.

@@ -20,7 +20,7 @@ Module Main
 
             '' activation
             If Not DblEulaDlg.DblAfficherEula() Then Return 'popup end-user license agreement
-            If DblLicense.Current.Status <> TLicense.TLicenseStatus.LicenseOK Then
+            If DblLicense.Current.Status <> TLicense.TLicenseStatus.Licensed Then
                 Dim dlg As New DblActivationDlg
                 If Not dlg.DblShowActivationDlg(Nothing) Then Return
                 dlg.Dispose()

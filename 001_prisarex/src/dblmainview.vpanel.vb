@@ -54,7 +54,7 @@ Public Class DblMainViewVPanel
 
 			Me.Controls.Add(cmd)
 			Me.AutoSize = True
-			Me.AutoSizeMode = Windows.Forms.AutoSizeMode.GrowAndShrink
+			Me.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink
 			Me.Dock = DockStyle.Top
 
 		End Sub
@@ -443,7 +443,7 @@ Public Class DblMainViewVPanel
 
 		pcnt = New DblPanel()
 		pcnt.Name = "pcnt"
-		pcnt.DblStyle = wstl
+		pcnt.Style = wstl
 		pcnt.Dock = DockStyle.Fill
 
 		pcntTitle = New PanelItem(Me)
@@ -484,7 +484,7 @@ Public Class DblMainViewVPanel
 
 		pmenu = New DblPanel()
 		pmenu.Name = "pmenu"
-		pmenu.DblStyle = DblTheme.Current.GetStyle("/Menu")
+		pmenu.Style = DblTheme.Current.GetStyle("/Menu")
 		pmenu.Dock = DockStyle.Left
 		pmenu.AutoScroll = True
 
@@ -492,7 +492,7 @@ Public Class DblMainViewVPanel
 		psplit.Name = "psplit"
 		psplit.Dock = DockStyle.Left
 		psplit.Width = 6
-		psplit.DblStyle = DblTheme.Current.GetStyle("/ViewHost/Splitter")
+		psplit.Style = DblTheme.Current.GetStyle("/ViewHost/Splitter")
 		psplit.DblResizedControl = pmenu
 
 		' Docking works from the last control added. pmenu is docked left first, psplit is
@@ -617,7 +617,7 @@ Public Class DblMainViewVPanel
 			dd.Text = My.Resources.menu_Dedou
 			' The pointage and report views for duplicate checking appear only once the file
 			' has a DdblDate set.
-			If d.DdblDate <> NullDate Then
+			If d.DdblDate <> trig.TDateTime.NullDate Then
 				If d.RecordCount <= 50000 Then
 					DblAddMenuItem(New DblDedouPointageViewDescr(d), dd)
 				End If

@@ -134,6 +134,20 @@ Partial Public Class DblController
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Puts the project's path first in the history (once, compared ignoring case), keeps at
+    ''' most HistoryMaxItems entries, saves the file and raises ProjectsHistoryChanged.
+    ''' </summary>
+    Private Sub SetLruProject(ByVal prj As DblProjet)
+        m_projectsHist.RemoveAll(Function(s) String.Compare(s, prj.Path, True) = 0)
+        m_projectsHist.Insert(0, prj.Path)
+        If m_projectsHist.Count > HistoryMaxItems Then
+            m_projectsHist.RemoveRange(HistoryMaxItems, m_projectsHist.Count - HistoryMaxItems)
+        End If
+        WriteProjectsHistory()
+        OnProjectsHistoryChanged(EventArgs.Empty)
+    End Sub
+
     Public Event ProjectsHistoryChanged(ByVal sender As Object, ByVal e As System.EventArgs)
     Protected Overridable Sub OnProjectsHistoryChanged(ByVal e As System.EventArgs)
         RaiseEvent ProjectsHistoryChanged(Me, e)
@@ -263,6 +277,14 @@ Partial Public Class DblController
         System.IO.File.Copy(templatedb, ci.File, True)
 
         Return OpenProject(ci, True)
+    End Function
+
+    ''' <summary>
+    ''' The matcher used by the duplicate searches; the application overrides it to fill in its
+    ''' settings.
+    ''' </summary>
+    Public Overridable Function CreateMatcher(ByVal p As DblMatcherParameters) As DblMatcherBase
+        Return New DblMatcher(p)
     End Function
 
     ''' <summary>

@@ -296,7 +296,7 @@ Public Class DblDatafileLoader
       fi.FieldId = DblFieldId.Cedex
       fi.Type = DblFieldDatatype.Text
       fi.Length = 30
-      fi.Text = DblFieldId.Cedex.ToString()
+      fi.Text = NameOf(DblFieldId.Cedex)
       fi.Name = String.Empty
       fi.Ordinal = -1
       struct.Insert(idxv + 1, fi)

@@ -68,8 +68,9 @@ Public Class DblFieldMapper
         Dim xd As New Xml.XmlDocument
         ' No external entities or DTDs are resolved while loading.
         xd.XmlResolver = Nothing
-        For Each id As DblFieldId In [Enum].GetValues(GetType(DblFieldId))
-            m.Add([Enum].GetName(GetType(DblFieldId), id), id)
+        ' Every name of the enum is taken, the other names of a field included (values repeat).
+        For Each name As String In [Enum].GetNames(GetType(DblFieldId))
+            m.Add(name, CType([Enum].Parse(GetType(DblFieldId), name), DblFieldId))
         Next
         xd.Load(file)
 

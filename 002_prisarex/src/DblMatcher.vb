@@ -241,7 +241,7 @@ Public Class DblMatcher
     End Sub
 #End Region
 
-    Private Sub CompareRecords(rd As trig.TDataReader)
+    Private Overloads Sub CompareRecords(rd As trig.TDataReader)
         Dim cnt As Int32
         Dim offset As Int32
         Dim max As Int32 = m_workers.Count
@@ -278,7 +278,7 @@ Public Class DblMatcher
         Loop
     End Sub
 
-    Private Sub CompareRecords(rlst As List(Of DblMatcherRecord), offset As Int32)
+    Private Overloads Sub CompareRecords(rlst As List(Of DblMatcherRecord), offset As Int32)
         Dim runAsync As Boolean = (m_workers.Count > 1)
         ' Every worker receives the whole batch. Start values step by tc; for example, 10 records
         ' over 3 workers gives 0, 3 and 6.

@@ -16,6 +16,13 @@ Partial Public Class UnitComparerCity
         Return New UnitComparer(New DblField() {f1_cp, f1_v}, New DblField() {f2_cp, f2_v}, True)
     End Function
 
+    ''' <summary>
+    ''' The town is position 0 and the postcode position 1 on both sides.
+    ''' </summary>
+    Public Sub New(f1_cp As DblField, f1_v As DblField, f2_cp As DblField, f2_v As DblField)
+        MyBase.New(New DblField() {f1_v, f1_cp}, New DblField() {f2_v, f2_cp}, True)
+    End Sub
+
     Public Overrides Function Compare(cmp As DblComparer, i1 As DblMatcherRecord, i2 As DblMatcherRecord) As DblComparerResults()
         Dim rv As DblComparerResults = Compare1(cmp, i1, i2, 0)
         Dim rc As DblComparerResults = Compare1(cmp, i1, i2, 1)

@@ -10,6 +10,13 @@ Partial Public Class UnitComparerEmail
     Private m_refld As DblField
     Private m_uf1, m_uf2 As Field
 
+    Public Sub New(f1 As DblField, f2 As DblField)
+        MyBase.New(New DblField() {f1}, New DblField() {f2}, False)
+        m_refld = f1
+        m_uf1 = m_f1(0)
+        m_uf2 = m_f2(0)
+    End Sub
+
     Public Overrides Function Compare(cmp As DblComparer, i1 As DblMatcherRecord, i2 As DblMatcherRecord) As DblComparerResults()
         Dim em1 As DblEmailAddr = TokenizeAddr(i1, True)
         Dim em2 As DblEmailAddr = TokenizeAddr(i2, False)

@@ -200,9 +200,10 @@ Public MustInherit Class DblDb
 	End Sub
 
     ''' <summary>
-    ''' With pfx set, every table whose name starts with nm, ignoring case, is dropped, so "dbl_f1"
-    ''' also drops "dbl_f10" and "dbl_f1_dbl". Without pfx only the first exact match, ignoring
-    ''' case, is dropped. A name that matches nothing is not an error.
+    ''' With pfx set, the table nm and every table whose name starts with nm followed by "_" are
+    ''' dropped, ignoring case, so "dbl_f1" drops "dbl_f1" and "dbl_f1_dbl" but not "dbl_f10".
+    ''' Without pfx only the first exact match, ignoring case, is dropped. A name that matches
+    ''' nothing is not an error.
     ''' </summary>
     Friend Sub DropTables(nm As String, pfx As Boolean)
         Dim bpfx As Boolean = pfx
@@ -214,7 +215,7 @@ Public MustInherit Class DblDb
         For Each dr As DataRow In dt.Rows
             ' Column index 2 of the GetSchema("Tables") rows is taken as the table name.
             tbnm = NStr(dr(2))
-            If bpfx AndAlso tbnm.StartsWith(nm, StringComparison.InvariantCultureIgnoreCase) Then
+            If bpfx AndAlso ((0 = String.Compare(tbnm, nm, True)) OrElse tbnm.StartsWith(nm & "_", StringComparison.InvariantCultureIgnoreCase)) Then
                 doit = True
             ElseIf (Not bpfx) AndAlso (0 = String.Compare(tbnm, nm, True)) Then
                 doit = True

@@ -79,7 +79,7 @@ Partial Public Class DblButton
 
         Dim fgColor As Color
         ' The style's colour wins; with no style or an empty colour, ForeColor is used.
-        If Not Me.DblStyle Is Nothing Then fgColor = Me.DblStyle.ForeColor.a
+        If Not Me.DblStyle Is Nothing Then fgColor = Me.DblStyle.ForeColor.Color
         If fgColor.IsEmpty Then fgColor = Me.ForeColor
         Dim brush As System.Drawing.SolidBrush
         If Me.Enabled Then
@@ -110,6 +110,37 @@ Partial Public Class DblButton
         Finally
             brush.Dispose()
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Découpe la zone client moins le Padding : l'image à gauche, centrée en hauteur, la zone de
+    ''' bascule à droite, large comme la plus large des deux images de bascule (vide sans elles),
+    ''' et le texte entre les deux.
+    ''' </summary>
+    Private Sub DblGetLayoutRects(ByRef btRect As Rectangle, ByRef textRect As Rectangle, ByRef ddRect As Rectangle)
+        Const Spacing As Integer = 4
+        Dim r As Rectangle = Me.ClientRectangle
+        r = New Rectangle(r.X + Me.Padding.Left, r.Y + Me.Padding.Top, _
+                          Math.Max(0, r.Width - Me.Padding.Horizontal), Math.Max(0, r.Height - Me.Padding.Vertical))
+        Dim x1 As Integer = r.Left
+        Dim x2 As Integer = r.Right
+
+        btRect = Rectangle.Empty
+        If Not Me.DblImage Is Nothing Then
+            btRect = New Rectangle(x1, r.Y + (r.Height - Me.DblImage.Height) \ 2, Me.DblImage.Width, Me.DblImage.Height)
+            x1 = btRect.Right + Spacing
+        End If
+
+        Dim ddw As Integer = 0
+        If Not Me.DblToggleOnImage Is Nothing Then ddw = Me.DblToggleOnImage.Width
+        If Not Me.DblToggleOffImage Is Nothing Then ddw = Math.Max(ddw, Me.DblToggleOffImage.Width)
+        ddRect = Rectangle.Empty
+        If ddw > 0 Then
+            ddRect = New Rectangle(x2 - ddw, r.Y, ddw, r.Height)
+            x2 = ddRect.Left - Spacing
+        End If
+
+        textRect = New Rectangle(x1, r.Y, Math.Max(0, x2 - x1), r.Height)
     End Sub
 
     ''' <summary>

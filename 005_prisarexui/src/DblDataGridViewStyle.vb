@@ -19,15 +19,15 @@ Public Class DblDataGridViewStyle
     ''' </summary>
     Public Shared Sub SetCellStyle(ByVal cs As DataGridViewCellStyle, ByVal s As DblTheme.Style)
         If s Is Nothing Then Exit Sub
-        If Not s.BackColor.IsEmpty Then cs.BackColor = s.BackColor.ToColor
-        If Not s.ForeColor.IsEmpty Then cs.ForeColor = s.ForeColor.ToColor
+        If Not s.BackColor.IsEmpty Then cs.BackColor = s.BackColor.Color
+        If Not s.ForeColor.IsEmpty Then cs.ForeColor = s.ForeColor.Color
         If s.Font IsNot Nothing Then cs.Font = s.Font
         ' A lookup that returns the theme's Default object counts as having no selection style, so
         ' the grid keeps its own selection colours.
         s = s.GetStyle(":Selected")
         If s IsNot s.Theme.Default Then
-            If Not s.BackColor.IsEmpty Then cs.SelectionBackColor = s.BackColor.ToColor
-            If Not s.ForeColor.IsEmpty Then cs.SelectionForeColor = s.ForeColor.ToColor
+            If Not s.BackColor.IsEmpty Then cs.SelectionBackColor = s.BackColor.Color
+            If Not s.ForeColor.IsEmpty Then cs.SelectionForeColor = s.ForeColor.Color
         End If
     End Sub
 
@@ -58,7 +58,7 @@ Public Class DblDataGridViewStyle
         SetCellStyle(dgv.AlternatingRowsDefaultCellStyle, m_rowAlt)
         SetCellStyle(dgv.DefaultCellStyle, m_gs)
 
-        If Not m_gs.BackColor.IsEmpty Then dgv.BackgroundColor = m_gs.BackColor.ToColor
+        If Not m_gs.BackColor.IsEmpty Then dgv.BackgroundColor = m_gs.BackColor.Color
 
         ' Any left or right border gives vertical lines, any top or bottom border gives horizontal
         ' lines, and both give Single. The grid has one GridColor, so the first colour found in

@@ -1,6 +1,18 @@
 Public Class DblFieldsSelectorCtl
 
     Private Const DefaultIndentWidth As Integer = 20
+
+    ' Champs des trois groupes : nom (avec la civilité, le prénom et l'e-mail), adresse, commune
+    Private Const FF_Num As DblFieldId = DblFieldId.Nom
+    Private Const FF_Code1 As DblFieldId = DblFieldId.Prénom
+    Private Const FF_Code2 As DblFieldId = DblFieldId.Civilité
+    Private Const FF_Row As DblFieldId = DblFieldId.Email
+    Private Const FF_F1 As DblFieldId = DblFieldId.Adr1
+    Private Const FF_F2 As DblFieldId = DblFieldId.Adr2
+    Private Const FF_F3 As DblFieldId = DblFieldId.Adr3
+    Private Const FF_Ville As DblFieldId = DblFieldId.Ville
+    Private Const FF_Postal As DblFieldId = DblFieldId.CodePostal
+    Private Const FF_Pays As DblFieldId = DblFieldId.Pays
     Private m_file As DblDatafile
     Private m_indentWidth As Integer = DefaultIndentWidth
     Private m_fchk As New List(Of CheckBox)

@@ -37,15 +37,15 @@ Public Class DblForm
     'sub
 
 #Region "IDblSupportsStyle"
-    Private m_stl As prisarex.DblTheme.Style
+    Private m_stl As DblTheme.Style
 
     <ComponentModel.DesignerSerializationVisibility(ComponentModel.DesignerSerializationVisibility.Hidden)> _
     <ComponentModel.Browsable(False)> _
-    Public Property Style() As prisarex.DblTheme.Style Implements prisarex.IDblSupportsStyle.Style
+    Public Property Style() As DblTheme.Style Implements IDblSupportsStyle.Style
         Get
             Return m_stl
         End Get
-        Set(ByVal Value As prisarex.DblTheme.Style)
+        Set(ByVal Value As DblTheme.Style)
             m_stl = Value
             ' Value must not be Nothing, since the style is applied to the form right away.
             Style.SetControlStyleBase(Me)

@@ -104,9 +104,9 @@ Public Class DblInlineHelpCtl
 
             ' Font comes from this control's style, then the theme default, then the control's own
             ' Font.
-            Dim stl As prisarex.DblTheme.Style = m_stl
+            Dim stl As DblTheme.Style = m_stl
             If stl Is Nothing Then
-                stl = prisarex.DblTheme.Current.[Default]
+                stl = DblTheme.Current.[Default]
             End If
             Dim basefont As Font = stl.Font
             If basefont Is Nothing Then
@@ -137,7 +137,7 @@ Public Class DblInlineHelpCtl
     End Sub
     'sub
 
-    Private Function DblAddTextControl(ByVal text As String, ByVal stl As prisarex.DblTheme.Style, ByVal basefont As Font, ByVal style As FontStyle) As Control
+    Private Function DblAddTextControl(ByVal text As String, ByVal stl As DblTheme.Style, ByVal basefont As Font, ByVal style As FontStyle) As Control
         Dim fnt As Font = basefont
         ' Only bold or other non-regular runs get a font variant. Regular runs share basefont.
         If style <> FontStyle.Regular Then

@@ -151,14 +151,14 @@ Public Class DblPanel
     'end Property
 
 #Region " IDblSupportsStyle "
-    Protected m_stl As prisarex.DblTheme.Style
+    Protected m_stl As DblTheme.Style
     <ComponentModel.DesignerSerializationVisibility(ComponentModel.DesignerSerializationVisibility.Hidden)> _
     <ComponentModel.Browsable(False)> _
-    Public Property Style() As prisarex.DblTheme.Style Implements prisarex.IDblSupportsStyle.Style
+    Public Property Style() As DblTheme.Style Implements IDblSupportsStyle.Style
         Get
             Return m_stl
         End Get
-        Set(ByVal Value As prisarex.DblTheme.Style)
+        Set(ByVal Value As DblTheme.Style)
             m_stl = Value
             DblUpdateStyle()
             Invalidate()
@@ -168,7 +168,7 @@ Public Class DblPanel
 
     Private Sub DblUpdateStyle()
         If m_stl Is Nothing Then Return
-        Dim stl As prisarex.DblTheme.Style = m_stl
+        Dim stl As DblTheme.Style = m_stl
         SuspendLayout()
         ' Blocks the LayoutContainer calls raised while style, size and margin change.
         m_suspendLayout = True

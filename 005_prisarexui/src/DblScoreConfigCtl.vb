@@ -105,7 +105,7 @@ Partial Public Class DblScoreConfigCtl
         Dim cfg As DblComparerConfig.SecRecord
         ' With no bound list or no selection the code is empty and the lookup is skipped.
         If Not String.IsNullOrEmpty(code) Then
-            cfg = m_cfg.DblConfig(code)
+            cfg = m_cfg.Configuration(code)
         Else
             cfg = Nothing
         End If

@@ -16,8 +16,11 @@ Public Class DblTheme
 
     ' ***************************************************************************************** '
 
-    Public Shared ReadOnly DblIcon As Drawing.Icon
-    Public Shared ReadOnly CmdButtonMinButtonSize As Size
+    Public Shared ReadOnly DblIcon As Drawing.Icon = My.Resources.dbl
+    ''' <summary>
+    ''' Taille d'un bouton standard de Windows Forms
+    ''' </summary>
+    Public Shared ReadOnly CmdButtonMinButtonSize As Size = New Size(75, 23)
 
     Private Const PathSeparator As Char = "/"c
 
@@ -1157,7 +1160,7 @@ Public Class DblTheme
                 If Not String.IsNullOrEmpty(tmp) Then
                     m_rndCorners = DblTheme.ConvertFromInvariantString(Of TRoundedRectangle.RectangleCorners)(tmp)
                 Else
-                    m_rndCorners = TRoundedRectangle.RectangleCorners.AllCorners
+                    m_rndCorners = TRoundedRectangle.RectangleCorners.All
                 End If
 
                 tmp = te.GetAttribute("radius")

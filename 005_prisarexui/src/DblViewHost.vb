@@ -273,6 +273,23 @@ Partial Public Class DblViewHost
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Open a view from its identifier
+    ''' </summary>
+    ''' <param name="id">View identifier (<see cref="DblViewDescr.ID"/>)</param>
+    ''' <param name="mode">Open mode</param>
+    ''' <returns>True if the view was found; the base host knows no view by identifier</returns>
+    Public Overridable Function DblOpenView(ByVal id As String, ByVal mode As DblViewOpenMode) As Boolean
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Open the default view of the host; the base host has none
+    ''' </summary>
+    ''' <param name="mode">Open mode</param>
+    Public Overridable Sub DblOpenDefaultView(ByVal mode As DblViewOpenMode)
+    End Sub
+
     Private Sub DblDisposeHandler(ByVal sender As Object, ByVal e As System.EventArgs)
         ' The sender must be a DblView, or DirectCast throws.
         Dim v As DblView = DirectCast(sender, DblView)

@@ -10,4 +10,16 @@ Public Enum DblViewOpenMode
     ''' DblViewHost uses Application when it reopens a view by itself after a project change.
     ''' </summary>
     Application ' Application manager. For instance, back to search view at the end of a process
+    Replace ' Vue rouverte au démarrage à la place de la vue courante
+    Append ' Vue ouverte par une commande de la fenêtre principale
+    AddNew ' Vue ouverte à la fin d'un traitement, pour ses résultats
+    AfterSave ' Vue ouverte après l'enregistrement de données
+    ExclusiveSoleView ' Vue ouverte depuis la vue du projet
+    FermerVuesDuFichier ' Vue ouverte à la place des autres vues du fichier
+    FirstTimeOpen ' Première ouverture : la vue demande tout de suite ce qu'elle traite
+    Refresh ' Réouverture pour actualiser : la vue redemande ce qu'elle traite
+    NewPersit ' Contrôle initialisé hors d'un hôte de vues
+
+    VrcClicked = SingleClick
+    VrcDblClicked = DoubleClick
 End Enum

@@ -25,7 +25,7 @@ Partial Class DblDataGridView
         Me.components = New System.ComponentModel.Container
         Dim DataGridViewCellStyle1 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle
         Dim DataGridViewCellStyle2 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle
-        Me.dgv = New trig.windows.DblDataGridViewCtl
+        Me.dgv = New prisarex.ui.DblDataGridViewCtl
         Me.bindsrc = New System.Windows.Forms.BindingSource(Me.components)
         Me.tb = New prisarex.ui.DblDataGridViewToolbar
         CType(Me.dgv, System.ComponentModel.ISupportInitialize).BeginInit()

@@ -187,12 +187,12 @@ Public Class DblDataFileGridStruct
         ' Decimal fields are shown as Double. MaxInputLength is set only for text fields with a
         ' positive length.
         Select Case f.Type
-            Case prisarex.Dbl.DblFieldDatatype.Date
+            Case prisarex.DblFieldDatatype.Date
                 newitem.ValueType = GetType(Date)
-            Case prisarex.Dbl.DblFieldDatatype.Decimal
+            Case prisarex.DblFieldDatatype.Decimal
                 newitem.ValueType = GetType(Double)
                 newitem.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-            Case prisarex.Dbl.DblFieldDatatype.Integer
+            Case prisarex.DblFieldDatatype.Integer
                 newitem.ValueType = GetType(Integer)
                 newitem.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
             Case Else

@@ -10,7 +10,7 @@ Public Class TComInterop
     ' Appeler une propriété COM en garantissant l'internationalisation de la donnée
     Public Shared Function SetPropertyInternational(ByVal target As Object, ByVal name As String, ByVal ParamArray parameters() As Object) As Object
         Return target.GetType.InvokeMember(name, _
-                        BindingFlags.Instance Or _
+                        BindingFlags.Instance Or BindingFlags.Public Or _
                         BindingFlags.SetProperty, _
                         Nothing, _
                         target, _
@@ -21,7 +21,7 @@ Public Class TComInterop
     ' Appeler une propriété COM en garantissant l'internationalisation de la donnée
     Public Shared Function GetPropertyInternational(ByVal target As Object, ByVal name As String, ByVal ParamArray parameters() As Object) As Object
         Return target.GetType.InvokeMember(name, _
-                        BindingFlags.Instance Or _
+                        BindingFlags.Instance Or BindingFlags.Public Or _
                         BindingFlags.GetProperty, _
                         Nothing, _
                         target, _
@@ -32,7 +32,7 @@ Public Class TComInterop
     ' Appeler une méthode COM en garantissant l'internationalisation de la donnée
     Public Shared Function InvokeMethodInternational(ByVal target As Object, ByVal name As String, ByVal ParamArray parameters() As Object) As Object
         Return target.GetType.InvokeMember(name, _
-                        BindingFlags.Instance Or _
+                        BindingFlags.Instance Or BindingFlags.Public Or _
                         BindingFlags.InvokeMethod, _
                         Nothing, _
                         target, _

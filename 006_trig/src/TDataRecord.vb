@@ -116,6 +116,16 @@ Partial Public Class TDataRecord
     Public Sub SetSqlCommandField(ByVal ucmd As SqlUpdateCommand, ByVal field As String)
         ucmd.Item(field) = Me(field)
     End Sub
+
+    ''' <summary>
+    ''' The reverse of SetSqlCommandFields: the command's values are copied into the record, which
+    ''' then holds what the update wrote.
+    ''' </summary>
+    Public Sub UpdateFromCommand(ByVal ucmd As SqlUpdateCommand)
+        For Each field As String In ucmd.Fields
+            m_Values(GetOrdinal(field)) = ucmd.Item(field)
+        Next
+    End Sub
 #End Region
 
 #Region "field retrieval"

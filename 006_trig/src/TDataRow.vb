@@ -1,11 +1,11 @@
 Imports System.Reflection
 
 ''' <summary>
-''' The attribute names RecordItem as the class's default member for reflection-based callers.
-''' Me(i) in this class binds to the inherited DataRow.Item, because no Default property is
-''' declared here.
+''' The attribute names the inherited DataRow.Item as the class's default member, so row(i) and
+''' row(name) read and write the row's values from other assemblies and through late binding, as
+''' Me(i) does in this class.
 ''' </summary>
-<DefaultMember("RecordItem")> _
+<DefaultMember("Item")> _
 Public Class TDataRow
     Inherits DataRow
     Implements ITDataRecord

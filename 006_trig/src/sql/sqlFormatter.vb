@@ -25,6 +25,8 @@ Namespace sql
             sdbtOrcl8 = 3
             'Crystal Reports 8
             CrystalReports8 = 4
+            'VistaDB
+            VistaDb = 5
         End Enum 'DatabaseType
 
         'Date formats

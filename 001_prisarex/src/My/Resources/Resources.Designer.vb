@@ -791,9 +791,9 @@ Namespace My.Resources
             End Get
         End Property
         
-        Friend ReadOnly Property menu_projet() As String
+        Friend ReadOnly Property menu_Projet() As String
             Get
-                Return ResourceManager.GetString("menu_projet", resourceCulture)
+                Return ResourceManager.GetString("menu_Projet", resourceCulture)
             End Get
         End Property
         

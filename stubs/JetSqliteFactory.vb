@@ -1,0 +1,487 @@
+' Stand-in for the Jet/ACE OLE DB engine (Microsoft.Jet.OLEDB.4.0, Microsoft.ACE.OLEDB.12.0 and their
+' text and Excel drivers), part 1: the ADO.NET provider. Mono has no OLE DB, so trig's OLE DB
+' connections take their objects from the factory that the appSetting trig.OleDbProvider names;
+' the config files register this one (JetSqliteFactory.Instance) under the name stubs.JetSqlite.
+' Its connections run the program's Jet SQL on SQLite (Mono.Data.Sqlite):
+'   Data Source=<file>[;Mode=Share Exclusive|Read]       a project database: one SQLite file
+'   Data Source=<dir>;Extended Properties='text;...'     the text files of dir (schema.ini)
+'   Data Source=<file>;Extended Properties='Excel ...'   the worksheets of a workbook ([Sheet$])
+Imports System.Data.Common
+Imports System.IO
+Imports Mono.Data.Sqlite
+
+Public NotInheritable Class JetSqliteFactory
+    Inherits DbProviderFactory
+
+    Public Shared ReadOnly Instance As New JetSqliteFactory
+
+    Shared Sub New()
+        SqliteFunction.RegisterFunction(GetType(JetSqliteTextCollation))
+        SqliteFunction.RegisterFunction(GetType(JetSqliteUCase))
+    End Sub
+
+    Public Overrides Function CreateConnection() As DbConnection
+        Return New JetSqliteConnection()
+    End Function
+    Public Overrides Function CreateCommand() As DbCommand
+        Return New JetSqliteCommand()
+    End Function
+    Public Overrides Function CreateParameter() As DbParameter
+        Return New SqliteParameter()
+    End Function
+    Public Overrides Function CreateDataAdapter() As DbDataAdapter
+        Return New JetSqliteDataAdapter()
+    End Function
+    Public Overrides Function CreateCommandBuilder() As DbCommandBuilder
+        Return New JetSqliteCommandBuilder()
+    End Function
+    Public Overrides Function CreateConnectionStringBuilder() As DbConnectionStringBuilder
+        Return New DbConnectionStringBuilder()
+    End Function
+End Class
+
+''' <summary>
+''' An error as the OLE DB provider reports it: Errors(0).SQLState holds Jet's error number
+''' (3356: the database is opened exclusively by another user; 3024: file not found).
+''' </summary>
+Public Class JetSqliteException
+    Inherits DbException
+
+    Private m_errors As New List(Of JetSqliteError)
+
+    Public Sub New(ByVal sqlState As String, ByVal message As String, ByVal inner As Exception)
+        MyBase.New(message, inner)
+        m_errors.Add(New JetSqliteError(sqlState, message))
+    End Sub
+
+    Public ReadOnly Property Errors As List(Of JetSqliteError)
+        Get
+            Return m_errors
+        End Get
+    End Property
+End Class
+
+Public Class JetSqliteError
+    Public ReadOnly Property SQLState As String
+    Public ReadOnly Property Message As String
+    Public ReadOnly Property NativeError As Integer
+    Public ReadOnly Property Source As String = "Microsoft JET Database Engine"
+    Public Sub New(ByVal state As String, ByVal msg As String)
+        SQLState = state
+        Message = msg
+        NativeError = Integer.Parse(state)
+    End Sub
+End Class
+
+Public Class JetSqliteConnection
+    Inherits DbConnection
+
+    Private Enum SourceKind
+        Database
+        Text
+        Excel
+    End Enum
+
+    Private m_cs As String = String.Empty
+    Private m_source As String
+    Private m_kind As SourceKind
+    Private m_mode As String = String.Empty
+    Private m_hdr As Boolean = True
+    Private m_cn As New SqliteConnection()
+    Private m_ext As Integer
+    ' The SQLite commands of the open readers: SQLite keeps a file locked while a statement of a
+    ' closed connection is not finalized, Jet does not.
+    Private m_readers As New List(Of KeyValuePair(Of SqliteCommand, SqliteDataReader))
+
+    Public Sub New()
+    End Sub
+
+    Friend ReadOnly Property Inner As SqliteConnection
+        Get
+            Return m_cn
+        End Get
+    End Property
+
+    Public Overrides Property ConnectionString As String
+        Get
+            Return m_cs
+        End Get
+        Set(ByVal value As String)
+            m_cs = value
+            Dim b As New DbConnectionStringBuilder()
+            b.ConnectionString = value
+            m_source = LocalPath(If(b.ContainsKey("Data Source"), CStr(b("Data Source")), String.Empty))
+            m_mode = If(b.ContainsKey("Mode"), CStr(b("Mode")), String.Empty)
+            Dim xp As String = If(b.ContainsKey("Extended Properties"), CStr(b("Extended Properties")), String.Empty)
+            m_hdr = Not xp.ToUpperInvariant().Replace(" ", "").Contains("HDR=NO")
+            If xp.StartsWith("text", StringComparison.OrdinalIgnoreCase) Then
+                m_kind = SourceKind.Text
+            ElseIf xp.StartsWith("excel", StringComparison.OrdinalIgnoreCase) Then
+                m_kind = SourceKind.Excel
+            Else
+                m_kind = SourceKind.Database
+            End If
+        End Set
+    End Property
+
+    ''' <summary>A Windows path as this machine writes it (SQLite opens files by itself, without MONO_IOMAP).</summary>
+    Friend Shared Function LocalPath(ByVal p As String) As String
+        If Path.DirectorySeparatorChar = "/"c Then Return p.Replace("\"c, "/"c)
+        Return p
+    End Function
+
+    Public ReadOnly Property Exclusive As Boolean
+        Get
+            Return m_mode.IndexOf("Exclusive", StringComparison.OrdinalIgnoreCase) >= 0 OrElse m_mode.Trim() = "12"
+        End Get
+    End Property
+
+    Public Overrides Sub Open()
+        If m_cn.State = ConnectionState.Open Then Exit Sub
+        If m_kind <> SourceKind.Database Then
+            ' Text files and worksheets are read into a database in memory.
+            If Not (If(m_kind = SourceKind.Text, Directory.Exists(m_source), File.Exists(m_source))) Then
+                Throw New JetSqliteException("3044", String.Format("'{0}' n'est pas un chemin d'accès valide.", m_source), Nothing)
+            End If
+            m_cn.ConnectionString = "Data Source=:memory:"
+            m_cn.Open()
+            If m_kind = SourceKind.Text Then
+                JetSqliteSources.LoadTextDirectory(m_cn, m_source, m_hdr)
+            Else
+                JetSqliteSources.LoadWorkbook(m_cn, m_source, m_hdr, Nothing, Nothing)
+            End If
+            Exit Sub
+        End If
+
+        If Not File.Exists(m_source) Then
+            Throw New JetSqliteException("3024", String.Format("Fichier '{0}' introuvable.", m_source), Nothing)
+        End If
+        Dim cs As String = String.Format("Data Source={0};Default Timeout=1", m_source)
+        If m_mode.Trim().Equals("Read", StringComparison.OrdinalIgnoreCase) Then cs &= ";Read Only=True"
+        m_cn.ConnectionString = cs
+        Try
+            m_cn.Open()
+            If Me.Exclusive Then
+                ' The lock taken here is kept until the connection closes: every other
+                ' connection to the file fails.
+                Using cmd As New SqliteCommand("pragma locking_mode=EXCLUSIVE; begin exclusive; commit;", m_cn)
+                    cmd.CommandTimeout = 1
+                    cmd.ExecuteNonQuery()
+                End Using
+            Else
+                Using cmd As New SqliteCommand("select count(*) from sqlite_master", m_cn)
+                    cmd.CommandTimeout = 1
+                    cmd.ExecuteScalar()
+                End Using
+            End If
+        Catch x As SqliteException
+            ' The provider reports every failure to open as its own error, with Jet's number.
+            m_cn.Close()
+            If x.ErrorCode = SQLiteErrorCode.Busy OrElse x.ErrorCode = SQLiteErrorCode.Locked Then
+                Throw New JetSqliteException("3356", String.Format( _
+                    "Vous avez tenté d'ouvrir une base de données déjà ouverte en mode exclusif par un autre utilisateur : '{0}'.", m_source), x)
+            ElseIf x.ErrorCode = SQLiteErrorCode.NotADatabase Then
+                Throw New JetSqliteException("3343", String.Format("Format de base de données '{0}' non reconnu.", m_source), x)
+            Else
+                Throw New JetSqliteException("3051", String.Format("Le moteur de base de données ne peut pas ouvrir le fichier '{0}'.", m_source), x)
+            End If
+        End Try
+    End Sub
+
+    Friend Sub Track(ByVal cmd As SqliteCommand, ByVal rd As SqliteDataReader)
+        ReleaseReaders(False)
+        m_readers.Add(New KeyValuePair(Of SqliteCommand, SqliteDataReader)(cmd, rd))
+    End Sub
+
+    ''' <summary>Disposes the commands whose reader is closed; all of them with all.</summary>
+    Private Sub ReleaseReaders(ByVal all As Boolean)
+        For Each kv In m_readers.ToArray()
+            If all OrElse kv.Value.IsClosed Then
+                Try
+                    kv.Value.Dispose()
+                    kv.Key.Parameters.Clear()
+                    kv.Key.Dispose()
+                Catch
+                End Try
+                m_readers.Remove(kv)
+            End If
+        Next
+    End Sub
+
+    Public Overrides Sub Close()
+        ReleaseReaders(True)
+        m_cn.Close()
+    End Sub
+
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then
+            ReleaseReaders(True)
+            m_cn.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    Public Overrides ReadOnly Property State As ConnectionState
+        Get
+            Return m_cn.State
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property DataSource As String
+        Get
+            Return m_source
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Database As String
+        Get
+            Return m_source
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ServerVersion As String
+        Get
+            Return m_cn.ServerVersion
+        End Get
+    End Property
+
+    Public Overrides Sub ChangeDatabase(ByVal databaseName As String)
+        Throw New NotSupportedException()
+    End Sub
+
+    Protected Overrides Function BeginDbTransaction(ByVal isolationLevel As IsolationLevel) As DbTransaction
+        Return m_cn.BeginTransaction(isolationLevel)
+    End Function
+
+    Protected Overrides Function CreateDbCommand() As DbCommand
+        Dim c As New JetSqliteCommand()
+        c.Connection = Me
+        Return c
+    End Function
+
+    Public Overrides Function GetSchema() As DataTable
+        Return m_cn.GetSchema()
+    End Function
+    Public Overrides Function GetSchema(ByVal collectionName As String) As DataTable
+        Return m_cn.GetSchema(collectionName)
+    End Function
+    Public Overrides Function GetSchema(ByVal collectionName As String, ByVal restrictionValues() As String) As DataTable
+        Return m_cn.GetSchema(collectionName, restrictionValues)
+    End Function
+
+    ''' <summary>
+    ''' [source] in '&lt;dir or file&gt;' '&lt;connect&gt;': reads the text file or the worksheet into a
+    ''' temporary table and gives that table's name.
+    ''' </summary>
+    Friend Function LoadExternal(ByVal source As String, ByVal location As String, ByVal connect As String) As String
+        m_ext += 1
+        Dim tn As String = String.Format("jet_ext{0}", m_ext)
+        location = LocalPath(location)
+        Dim hdr As Boolean = Not connect.ToUpperInvariant().Replace(" ", "").Contains("HDR=NO")
+        If connect.StartsWith("text", StringComparison.OrdinalIgnoreCase) Then
+            JetSqliteSources.LoadTextFile(m_cn, "temp.[" & tn & "]", location, source, hdr)
+        Else
+            Dim sheet As String = source
+            If sheet.EndsWith("$") Then sheet = sheet.Substring(0, sheet.Length - 1)
+            JetSqliteSources.LoadWorkbook(m_cn, location, hdr, sheet, "temp.[" & tn & "]")
+        End If
+        Return "temp.[" & tn & "]"
+    End Function
+
+End Class
+
+Public Class JetSqliteCommand
+    Inherits DbCommand
+
+    Private m_conn As JetSqliteConnection
+    ' Holds the parameters only; each execution runs a SQLite command of its own.
+    Private m_params As New SqliteCommand()
+    Private m_text As String = String.Empty
+    Private m_timeout As Integer = 30
+    Private m_tx As SqliteTransaction
+    Private m_running As SqliteCommand
+
+    Public Overrides Property CommandText As String
+        Get
+            Return m_text
+        End Get
+        Set(ByVal value As String)
+            m_text = value
+        End Set
+    End Property
+
+    ''' <summary>0 waits without limit in Jet; here a locked file is waited for 30 seconds.</summary>
+    Public Overrides Property CommandTimeout As Integer
+        Get
+            Return m_timeout
+        End Get
+        Set(ByVal value As Integer)
+            m_timeout = value
+        End Set
+    End Property
+
+    Public Overrides Property CommandType As CommandType
+        Get
+            Return CommandType.Text
+        End Get
+        Set(ByVal value As CommandType)
+            If value <> CommandType.Text Then Throw New NotSupportedException()
+        End Set
+    End Property
+
+    Protected Overrides Property DbConnection As DbConnection
+        Get
+            Return m_conn
+        End Get
+        Set(ByVal value As DbConnection)
+            m_conn = CType(value, JetSqliteConnection)
+        End Set
+    End Property
+
+    Protected Overrides ReadOnly Property DbParameterCollection As DbParameterCollection
+        Get
+            Return m_params.Parameters
+        End Get
+    End Property
+
+    Protected Overrides Property DbTransaction As DbTransaction
+        Get
+            Return m_tx
+        End Get
+        Set(ByVal value As DbTransaction)
+            m_tx = CType(value, SqliteTransaction)
+        End Set
+    End Property
+
+    Public Overrides Property DesignTimeVisible As Boolean
+    Public Overrides Property UpdatedRowSource As UpdateRowSource
+
+    Public Overrides Sub Cancel()
+        If m_running IsNot Nothing Then m_running.Cancel()
+    End Sub
+
+    Public Overrides Sub Prepare()
+    End Sub
+
+    Protected Overrides Function CreateDbParameter() As DbParameter
+        Return New SqliteParameter()
+    End Function
+
+    ''' <summary>
+    ''' Rewrites the text for SQLite, runs what must come first and gives the SQLite command that
+    ''' runs the statement.
+    ''' </summary>
+    Private Function Prepared(ByRef st As JetSqlStatement) As SqliteCommand
+        Dim inner As SqliteConnection = m_conn.Inner
+        ' A transaction already ended (Connection Nothing) is no longer given to the command.
+        Dim tx As SqliteTransaction = If(m_tx IsNot Nothing AndAlso m_tx.Connection IsNot Nothing, m_tx, Nothing)
+        st = JetSql.Translate(m_conn, m_text)
+        For Each s As String In st.Before
+            Using c As New SqliteCommand(s, inner, tx)
+                c.ExecuteNonQuery()
+            End Using
+        Next
+        Dim cmd As New SqliteCommand(st.Sql, inner, tx)
+        cmd.CommandTimeout = If(m_timeout <= 0, 30, m_timeout)
+        For Each p As SqliteParameter In m_params.Parameters
+            cmd.Parameters.Add(p)
+        Next
+        m_running = cmd
+        Return cmd
+    End Function
+
+    Private Sub Done(ByVal cmd As SqliteCommand, ByVal st As JetSqlStatement)
+        m_running = Nothing
+        cmd.Parameters.Clear()
+        cmd.Dispose()
+        For Each t As String In st.TempTables
+            Using c As New SqliteCommand("drop table if exists " & t, m_conn.Inner)
+                c.ExecuteNonQuery()
+            End Using
+        Next
+    End Sub
+
+    Public Overrides Function ExecuteNonQuery() As Integer
+        Dim st As JetSqlStatement = Nothing
+        Dim cmd As SqliteCommand = Prepared(st)
+        Try
+            Return cmd.ExecuteNonQuery()
+        Finally
+            Done(cmd, st)
+        End Try
+    End Function
+
+    Public Overrides Function ExecuteScalar() As Object
+        Dim st As JetSqlStatement = Nothing
+        Dim cmd As SqliteCommand = Prepared(st)
+        Try
+            Return cmd.ExecuteScalar()
+        Finally
+            Done(cmd, st)
+        End Try
+    End Function
+
+    ''' <summary>The SQLite command lives as long as its reader; the connection ends both when it closes.</summary>
+    Protected Overrides Function ExecuteDbDataReader(ByVal behavior As CommandBehavior) As DbDataReader
+        Dim st As JetSqlStatement = Nothing
+        Dim cmd As SqliteCommand = Prepared(st)
+        Dim rd As SqliteDataReader = cmd.ExecuteReader(behavior)
+        m_running = Nothing
+        m_conn.Track(cmd, rd)
+        Return rd
+    End Function
+
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then m_params.Dispose()
+        MyBase.Dispose(disposing)
+    End Sub
+End Class
+
+Public Class JetSqliteDataAdapter
+    Inherits DbDataAdapter
+
+    Public Event RowUpdating As EventHandler(Of RowUpdatingEventArgs)
+
+    Protected Overrides Sub OnRowUpdating(ByVal value As RowUpdatingEventArgs)
+        RaiseEvent RowUpdating(Me, value)
+    End Sub
+End Class
+
+Public Class JetSqliteCommandBuilder
+    Inherits DbCommandBuilder
+
+    Public Sub New()
+        QuotePrefix = "["
+        QuoteSuffix = "]"
+    End Sub
+
+    ''' <summary>The parameters are reused from row to row: each keeps its column's type.</summary>
+    Protected Overrides Sub ApplyParameterInfo(ByVal parameter As DbParameter, ByVal row As DataRow, ByVal statementType As StatementType, ByVal whereClause As Boolean)
+        parameter.DbType = CType(row(SchemaTableColumn.ProviderType), DbType)
+    End Sub
+
+    Protected Overrides Function GetParameterName(ByVal parameterOrdinal As Integer) As String
+        Return "@param" & parameterOrdinal
+    End Function
+
+    Protected Overrides Function GetParameterName(ByVal parameterName As String) As String
+        Return "@" & parameterName
+    End Function
+
+    Protected Overrides Function GetParameterPlaceholder(ByVal parameterOrdinal As Integer) As String
+        Return "@param" & parameterOrdinal
+    End Function
+
+    Protected Overrides Sub SetRowUpdatingHandler(ByVal adapter As DbDataAdapter)
+        Dim a As JetSqliteDataAdapter = CType(adapter, JetSqliteDataAdapter)
+        If adapter Is MyBase.DataAdapter Then
+            RemoveHandler a.RowUpdating, AddressOf OnRowUpdating
+        Else
+            AddHandler a.RowUpdating, AddressOf OnRowUpdating
+        End If
+    End Sub
+
+    Private Sub OnRowUpdating(ByVal sender As Object, ByVal e As RowUpdatingEventArgs)
+        MyBase.RowUpdatingHandler(e)
+    End Sub
+End Class
