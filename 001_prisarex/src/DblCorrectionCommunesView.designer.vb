@@ -48,7 +48,7 @@ Partial Class DblCorrectionCommunesView
         Me.pfile = New System.Windows.Forms.Panel
         Me.chkFiltreInsee = New System.Windows.Forms.CheckBox
         Me.tb = New prisarex.ui.DblDataGridViewToolbar
-        Me.cmd = New prisarex.ui.DblCommandsCtl
+        Me.cmd = New prisarex.ui.DblApplyCancelCtl
         Me.bgw = New System.ComponentModel.BackgroundWorker
         Me.cxmRef = New System.Windows.Forms.ContextMenuStrip(Me.components)
         Me.mnuRefFix = New System.Windows.Forms.ToolStripMenuItem
@@ -395,7 +395,7 @@ Partial Class DblCorrectionCommunesView
     Friend WithEvents dgvFile As prisarex.ui.DblDataGridViewCtl
     Friend WithEvents bindsrcFile As System.Windows.Forms.BindingSource
     Friend WithEvents pcnt As System.Windows.Forms.Panel
-    Friend WithEvents cmd As prisarex.ui.DblCommandsCtl
+    Friend WithEvents cmd As prisarex.ui.DblApplyCancelCtl
     Friend WithEvents chkFiltreInsee As System.Windows.Forms.CheckBox
     Friend WithEvents tb As prisarex.ui.DblDataGridViewToolbar
     Friend WithEvents bgw As System.ComponentModel.BackgroundWorker

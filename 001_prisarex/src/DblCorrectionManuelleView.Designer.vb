@@ -28,7 +28,7 @@ Partial Class DblCorrectionManuelleView
         Me.mnuctxColler = New System.Windows.Forms.ToolStripMenuItem()
         Me.fgv = New prisarex.ui.DblDataGridView()
         Me.pcnt = New System.Windows.Forms.Panel()
-        Me.cmd = New prisarex.ui.DblCommandsCtl()
+        Me.cmd = New prisarex.ui.DblApplyCancelCtl()
         Me.mnuctx.SuspendLayout()
         Me.pcnt.SuspendLayout()
         Me.SuspendLayout()
@@ -94,5 +94,5 @@ Partial Class DblCorrectionManuelleView
     Friend WithEvents fgv As prisarex.ui.DblDataGridView
 
     Friend WithEvents pcnt As System.Windows.Forms.Panel
-    Friend WithEvents cmd As prisarex.ui.DblCommandsCtl
+    Friend WithEvents cmd As prisarex.ui.DblApplyCancelCtl
 End Class

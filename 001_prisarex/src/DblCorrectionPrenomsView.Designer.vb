@@ -25,7 +25,7 @@ Partial Class DblCorrectionPrenomsView
     Private Sub InitializeComponent()
         Me.pcnt = New System.Windows.Forms.Panel
         Me.dgv = New prisarex.ui.DblDataGridView
-        Me.cmd = New prisarex.ui.DblCommandsCtl
+        Me.cmd = New prisarex.ui.DblApplyCancelCtl
         Me.sidebar = New System.Windows.Forms.Panel
         Me.spacer = New System.Windows.Forms.Panel
         Me.pcnt.SuspendLayout()
@@ -92,7 +92,7 @@ Partial Class DblCorrectionPrenomsView
 
     End Sub
     Friend WithEvents pcnt As System.Windows.Forms.Panel
-    Friend WithEvents cmd As prisarex.ui.DblCommandsCtl
+    Friend WithEvents cmd As prisarex.ui.DblApplyCancelCtl
     Friend WithEvents dgv As prisarex.ui.DblDataGridView
     Friend WithEvents sidebar As System.Windows.Forms.Panel
     Friend WithEvents spacer As System.Windows.Forms.Panel

@@ -23,7 +23,7 @@ Partial Class DblDedouPointageView
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.dctl = New prisarex.DblDedouGrid()
-        Me.cmd = New prisarex.ui.DblCommandsCtl()
+        Me.cmd = New prisarex.ui.DblApplyCancelCtl()
         Me.SuspendLayout()
         '
         'dctl
@@ -55,6 +55,6 @@ Partial Class DblDedouPointageView
 
     End Sub
     Friend WithEvents dctl As DblDedouGrid
-    Friend WithEvents cmd As prisarex.ui.DblCommandsCtl
+    Friend WithEvents cmd As prisarex.ui.DblApplyCancelCtl
 
 End Class

@@ -23,7 +23,7 @@ Partial Class DblDedupPointageView
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.dctl = New prisarex.DblDedupGrid
-        Me.cmd = New prisarex.ui.DblCommandsCtl
+        Me.cmd = New prisarex.ui.DblApplyCancelCtl
         Me.SuspendLayout()
         '
         'dctl
@@ -54,6 +54,6 @@ Partial Class DblDedupPointageView
 
     End Sub
     Friend WithEvents dctl As prisarex.DblDedupGrid
-    Friend WithEvents cmd As prisarex.ui.DblCommandsCtl
+    Friend WithEvents cmd As prisarex.ui.DblApplyCancelCtl
 
 End Class
