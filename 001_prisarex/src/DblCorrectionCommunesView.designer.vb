@@ -140,6 +140,10 @@ Partial Class DblCorrectionCommunesView
         Me.dgvRef.Size = New System.Drawing.Size(379, 495)
         Me.dgvRef.TabIndex = 8
         '
+        'bindsrcRef
+        '
+        Me.bindsrcRef.DataSource = GetType(prisarex.DblVille)
+        '
         'dgcRefDep
         '
         Me.dgcRefDep.DataPropertyName = "Dept"

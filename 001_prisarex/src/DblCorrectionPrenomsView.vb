@@ -218,7 +218,7 @@ Public Class DblCorrectionPrenomsView
                         qx.Item(fname) = newValue
                         qx.Item(m_field.InitColumnName) = m_field.SqlUserChangeExpr(sqlf, oldValue)
                         qx.Item("updated_on") = cs.ExecDate
-                        qx.Item("in_fields") = m_field.SqlInitFlagsExpr("uc_fields")
+                        qx.Item("in_fields") = m_field.SqlInitFlagsExpr("in_fields")
                         qx.Item("uc_fields") = m_field.SqlInitFlagsExpr("uc_fields")
                         qx.Item("uc_date") = cs.ExecDate
                         ' An empty original is matched with "is null", since "= ''" would not

@@ -50,11 +50,14 @@ Public Class DblDataFileGridStruct
 
         Dim c As DataGridViewColumn
 
-        ' Fields with no known id go after the standard columns, read-only and 100 pixels wide.
+        ' The file's other fields go after the standard columns, 100 pixels wide; those with no
+        ' known id are read-only.
         For Each ch As DblField In file.Champs
             If ch.FieldId = DblFieldId.None Then
                 c = s.AddColumn(ch, String.Empty, 100)
                 c.ReadOnly = True
+            ElseIf s.GetFieldColumn(ch) Is Nothing Then
+                s.AddColumn(ch, String.Empty, 100)
             End If
         Next
 

@@ -98,6 +98,15 @@ Public Class TDataGridViewCtl
         Return MyBase.ProcessCmdKey(msg, keyData)
     End Function
 
+    ''' <summary>
+    ''' Mono's grid, when a reset of its list (a new filter, a new source) leaves fewer rows than
+    ''' the current cell's row, still leaves that cell, which no longer exists.
+    ''' </summary>
+    Protected Overrides Sub OnCellLeave(ByVal e As DataGridViewCellEventArgs)
+        If e.RowIndex >= Me.Rows.Count Then Return
+        MyBase.OnCellLeave(e)
+    End Sub
+
     Protected Overrides Sub OnCellMouseClick(ByVal e As DataGridViewCellMouseEventArgs)
         MyBase.OnCellMouseClick(e)
         If Not m_HandleClipboardContextMenu OrElse e.Button <> MouseButtons.Right Then Return
