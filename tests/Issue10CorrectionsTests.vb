@@ -119,8 +119,12 @@ Public Class Issue10CorrectionsTests
     ''' the loader does, then opens the project in the main form as Main does.
     ''' </summary>
     Private Function OuvrirFichier(ByVal ParamArray lignes As String()) As DblDatafile
+        Return OuvrirFichier(Colonnes, Ids, lignes)
+    End Function
+
+    Private Function OuvrirFichier(ByVal cols As String(), ByVal fids As DblFieldId(), ByVal lignes As String()) As DblDatafile
         Dim src As String = Path.Combine(m_dir, "clients.txt")
-        File.WriteAllText(src, String.Join(vbTab, Colonnes) & vbCrLf & String.Join(vbCrLf, lignes) & vbCrLf, System.Text.Encoding.GetEncoding(1252))
+        File.WriteAllText(src, String.Join(vbTab, cols) & vbCrLf & String.Join(vbCrLf, lignes) & vbCrLf, System.Text.Encoding.GetEncoding(1252))
         Dim prjPath As String = Path.Combine(m_dir, "essai.dbl")
         m_dbl.CreateProject(DblDbConnectInfo.CreateFromFile(prjPath), False).Dispose()
         m_frm = New DblMainForm()
@@ -133,8 +137,8 @@ Public Class Issue10CorrectionsTests
         par.datasource = st.Name
         par.name = "clients"
         par.struct = New List(Of DblFieldInfo)
-        For i As Integer = 0 To Ids.Length - 1
-            Dim fi As New DblFieldInfo(st.Columns(i), st.Columns(i), Ids(i))
+        For i As Integer = 0 To fids.Length - 1
+            Dim fi As New DblFieldInfo(st.Columns(i), st.Columns(i), fids(i))
             fi.Ordinal = i
             par.struct.Add(fi)
         Next
@@ -196,6 +200,28 @@ Public Class Issue10CorrectionsTests
     Private Shared Function ValeurInitiale(ByVal f As DblDatafile, ByVal r As DataRow, ByVal id As DblFieldId) As String
         Return trig.NStr(r(f(id).InitColumnName))
     End Function
+
+#End Region
+
+#Region "Left panel"
+
+    ''' <summary>
+    ''' Under the file's corrections heading, the towns, first names and civilities items appear
+    ''' only for a file holding their fields; the automatic and manual corrections always do.
+    ''' </summary>
+    <Test>
+    Public Sub CorrectionItemsFollowTheFieldsOfTheFile()
+        OuvrirFichier({"Nom", "Adresse", "Ville"}, {DblFieldId.Nom, DblFieldId.Adr1, DblFieldId.Ville}, {"DUPONT" & vbTab & "1 rue Foch" & vbTab & "LYON"})
+        Dim pmenu As Control = Tous(Of DblMainViewVPanel)(m_frm).Single().Controls.Find("pmenu", True).Single()
+        Dim vues As List(Of Type) = Tous(Of DblButton)(pmenu).Select(
+            Function(b)
+                Dim d As DblViewDescr = DirectCast(b.Parent.GetType().GetProperty("DblViewDescr").GetValue(b.Parent), DblViewDescr)
+                Return If(d Is Nothing, Nothing, d.ViewType)
+            End Function).ToList()
+        Assert.That(vues, Has.Member(GetType(DblCorrectionAutoView)).And.Member(GetType(DblCorrectionManuelleView)))
+        Assert.That(vues, Has.No.Member(GetType(DblCorrectionCommunesView)).And.No.Member(GetType(DblCorrectionPrenomsView)).And.No.Member(GetType(DblCorrectionCivilitesView)))
+        Ouvrir(Of DblCorrectionManuelleView)()
+    End Sub
 
 #End Region
 
@@ -279,7 +305,7 @@ Public Class Issue10CorrectionsTests
     Private Shared Sub Saisir(ByVal g As DataGridView, ByVal ligne As Integer, ByVal colonne As String, ByVal valeur As String)
         Dim c As DataGridViewColumn = g.Columns.Cast(Of DataGridViewColumn)().First(Function(x) x.DataPropertyName = colonne)
         g.CurrentCell = g.Rows(ligne).Cells(c.Index)
-        Assert.That(g.BeginEdit(True), [Is].True)
+        If Not g.IsCurrentCellInEditMode Then Assert.That(g.BeginEdit(True), [Is].True)
         g.EditingControl.Text = valeur
         Assert.That(g.EndEdit(), [Is].True)
         g.BindingContext(g.DataSource, g.DataMember).EndCurrentEdit()
@@ -433,6 +459,50 @@ Public Class Issue10CorrectionsTests
         Assert.That(st(DblFieldId.Ville), [Is].EqualTo(1))
         ' once saved, the pair is valid and the filtered grid is empty
         Assert.That(dgvFile.Rows.Count, [Is].EqualTo(0))
+    End Sub
+
+    ''' <summary>
+    ''' Typing a town lists the reference towns that start like it (the like search); the typed
+    ''' correction, copied with the grid's menu and pasted on another pair, and a postcode typed
+    ''' on a third pair, are applied to the records of each pair.
+    ''' </summary>
+    <Test>
+    Public Sub TownsTypedCopiedAndPastedAreApplied()
+        Dim f As DblDatafile = OuvrirFichier(
+            "M." & vbTab & "jean" & vbTab & "DUPONT" & vbTab & "1 rue Lecourbe" & vbTab & "75015" & vbTab & "PARIS 15",
+            "M." & vbTab & "paul" & vbTab & "MARTIN" & vbTab & "2 rue Cler" & vbTab & "75007" & vbTab & "PRIS",
+            "MME" & vbTab & "marie" & vbTab & "DURAND" & vbTab & "3 rue Foch" & vbTab & "6902" & vbTab & "LYON")
+        Dim v As DblCorrectionCommunesView = Ouvrir(Of DblCorrectionCommunesView)()
+        Dim dgvFile As DataGridView = DirectCast(v.Controls.Find("dgvFile", True).Single(), DataGridView)
+        Dim dgvRef As DataGridView = DirectCast(v.Controls.Find("dgvRef", True).Single(), DataGridView)
+        Dim ligneDe As Func(Of String, DataGridViewRow) = Function(ville) dgvFile.Rows.Cast(Of DataGridViewRow)().Single(Function(x) CStr(x.Cells("dgcFileVille").Value) = ville)
+
+        dgvFile.CurrentCell = ligneDe("PARIS 15").Cells("dgcFileVille")
+        Assert.That(dgvFile.IsCurrentCellInEditMode, [Is].True)
+        dgvFile.EditingControl.Text = "par"
+        Attendre(Function() dgvRef.Rows.Count = 1)
+        Assert.That(dgvRef.Rows(0).Cells("dgcRefVille").Value, [Is].EqualTo("Paris"))
+        dgvFile.EditingControl.Text = "PARIS"
+        Assert.That(dgvFile.EndEdit(), [Is].True)
+
+        Champ(Of ToolStripMenuItem)(v, "_mnuFileCopy").PerformClick()
+        dgvFile.CurrentCell = ligneDe("PRIS").Cells("dgcFileVille")
+        Champ(Of ToolStripMenuItem)(v, "_mnuFilePaste").PerformClick()
+        Saisir(dgvFile, ligneDe("LYON").Index, "CP", "69002")
+        Accepter(v)
+        Assert.That(m_dialogues, [Is].Empty)
+
+        Dim r As DataRow = Ligne(f, DblFieldId.Nom, "MARTIN")
+        Assert.That(Valeur(f, r, DblFieldId.Ville), [Is].EqualTo("PARIS"))
+        Assert.That(ValeurInitiale(f, r, DblFieldId.Ville), [Is].EqualTo("PRIS"))
+        Assert.That(Valeur(f, Ligne(f, DblFieldId.Nom, "DUPONT"), DblFieldId.Ville), [Is].EqualTo("PARIS"))
+        r = Ligne(f, DblFieldId.Nom, "DURAND")
+        Assert.That(Valeur(f, r, DblFieldId.CodePostal), [Is].EqualTo("69002"))
+        Assert.That(ValeurInitiale(f, r, DblFieldId.CodePostal), [Is].EqualTo("6902"))
+        Assert.That(r("in_fields"), [Is].EqualTo(128))
+        Dim st As DblCorrectionStats = DirectCast(f.LireStatsTraitement(GetType(DblCorrectionStats), DblCorrectionStats.IdStatsCommunes), DblCorrectionStats)
+        Assert.That(st(DblFieldId.Ville), [Is].EqualTo(2))
+        Assert.That(st(DblFieldId.CodePostal), [Is].EqualTo(1))
     End Sub
 
 #End Region
