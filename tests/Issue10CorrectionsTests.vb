@@ -115,8 +115,8 @@ Public Class Issue10CorrectionsTests
     End Function
 
     ''' <summary>
-    ''' Imports the rows (tab-separated, the columns of <see cref="Colonnes"/>) into a new project as
-    ''' the loader does, then opens the project in the main form as Main does.
+    ''' Opens a new project in the main form as Main does, then imports the rows (tab-separated, the
+    ''' columns of <see cref="Colonnes"/>) with the loader's worker; the left panel shows the file.
     ''' </summary>
     Private Function OuvrirFichier(ByVal ParamArray lignes As String()) As DblDatafile
         Return OuvrirFichier(Colonnes, Ids, lignes)
