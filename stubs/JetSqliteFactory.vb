@@ -428,11 +428,192 @@ Public Class JetSqliteCommand
         Dim rd As SqliteDataReader = cmd.ExecuteReader(behavior)
         m_running = Nothing
         m_conn.Track(cmd, rd)
-        Return rd
+        Return New JetSqliteDataReader(rd)
     End Function
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing Then m_params.Dispose()
+        MyBase.Dispose(disposing)
+    End Sub
+End Class
+
+''' <summary>
+''' The SQLite reader, but its whole-number columns (counters, declared "integer", and computed
+''' values such as "select 3 as rtype") read as Int32, as Jet's Long, Counter and numeric
+''' expressions do: Jet has no 64-bit integer, SQLite gives Int64.
+''' </summary>
+Public Class JetSqliteDataReader
+    Inherits DbDataReader
+
+    Private ReadOnly m_rd As SqliteDataReader
+
+    Friend Sub New(ByVal rd As SqliteDataReader)
+        m_rd = rd
+    End Sub
+
+    Private Function IsCounter(ByVal i As Integer) As Boolean
+        Return m_rd.GetFieldType(i) Is GetType(Long)
+    End Function
+
+    Public Overrides Function GetFieldType(ByVal i As Integer) As Type
+        If IsCounter(i) Then Return GetType(Integer)
+        Return m_rd.GetFieldType(i)
+    End Function
+
+    Public Overrides Function GetValue(ByVal i As Integer) As Object
+        Dim v As Object = m_rd.GetValue(i)
+        If TypeOf v Is Long AndAlso IsCounter(i) Then Return CInt(v)
+        Return v
+    End Function
+
+    Public Overrides Function GetValues(ByVal values() As Object) As Integer
+        Dim n As Integer = Math.Min(values.Length, m_rd.FieldCount)
+        For i As Integer = 0 To n - 1
+            values(i) = GetValue(i)
+        Next
+        Return n
+    End Function
+
+    Public Overrides Function GetSchemaTable() As DataTable
+        Dim t As DataTable = m_rd.GetSchemaTable()
+        For Each r As DataRow In t.Rows
+            If IsCounter(CInt(r("ColumnOrdinal"))) Then r("DataType") = GetType(Integer)
+        Next
+        Return t
+    End Function
+
+    Public Overrides Function GetInt32(ByVal i As Integer) As Integer
+        Return Convert.ToInt32(m_rd.GetValue(i))
+    End Function
+
+    Default Public Overrides ReadOnly Property Item(ByVal i As Integer) As Object
+        Get
+            Return GetValue(i)
+        End Get
+    End Property
+
+    Default Public Overrides ReadOnly Property Item(ByVal name As String) As Object
+        Get
+            Return GetValue(m_rd.GetOrdinal(name))
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Depth As Integer
+        Get
+            Return m_rd.Depth
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property FieldCount As Integer
+        Get
+            Return m_rd.FieldCount
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property HasRows As Boolean
+        Get
+            Return m_rd.HasRows
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property IsClosed As Boolean
+        Get
+            Return m_rd.IsClosed
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property RecordsAffected As Integer
+        Get
+            Return m_rd.RecordsAffected
+        End Get
+    End Property
+
+    Public Overrides Function GetBoolean(ByVal i As Integer) As Boolean
+        Return m_rd.GetBoolean(i)
+    End Function
+
+    Public Overrides Function GetByte(ByVal i As Integer) As Byte
+        Return m_rd.GetByte(i)
+    End Function
+
+    Public Overrides Function GetBytes(ByVal i As Integer, ByVal fieldOffset As Long, ByVal buffer() As Byte, ByVal bufferoffset As Integer, ByVal length As Integer) As Long
+        Return m_rd.GetBytes(i, fieldOffset, buffer, bufferoffset, length)
+    End Function
+
+    Public Overrides Function GetChar(ByVal i As Integer) As Char
+        Return m_rd.GetChar(i)
+    End Function
+
+    Public Overrides Function GetChars(ByVal i As Integer, ByVal fieldoffset As Long, ByVal buffer() As Char, ByVal bufferoffset As Integer, ByVal length As Integer) As Long
+        Return m_rd.GetChars(i, fieldoffset, buffer, bufferoffset, length)
+    End Function
+
+    Public Overrides Function GetDataTypeName(ByVal i As Integer) As String
+        Return m_rd.GetDataTypeName(i)
+    End Function
+
+    Public Overrides Function GetDateTime(ByVal i As Integer) As Date
+        Return m_rd.GetDateTime(i)
+    End Function
+
+    Public Overrides Function GetDecimal(ByVal i As Integer) As Decimal
+        Return m_rd.GetDecimal(i)
+    End Function
+
+    Public Overrides Function GetDouble(ByVal i As Integer) As Double
+        Return m_rd.GetDouble(i)
+    End Function
+
+    Public Overrides Function GetEnumerator() As System.Collections.IEnumerator
+        Return New DbEnumerator(Me)
+    End Function
+
+    Public Overrides Function GetFloat(ByVal i As Integer) As Single
+        Return m_rd.GetFloat(i)
+    End Function
+
+    Public Overrides Function GetGuid(ByVal i As Integer) As Guid
+        Return m_rd.GetGuid(i)
+    End Function
+
+    Public Overrides Function GetInt16(ByVal i As Integer) As Short
+        Return m_rd.GetInt16(i)
+    End Function
+
+    Public Overrides Function GetInt64(ByVal i As Integer) As Long
+        Return m_rd.GetInt64(i)
+    End Function
+
+    Public Overrides Function GetName(ByVal i As Integer) As String
+        Return m_rd.GetName(i)
+    End Function
+
+    Public Overrides Function GetOrdinal(ByVal name As String) As Integer
+        Return m_rd.GetOrdinal(name)
+    End Function
+
+    Public Overrides Function GetString(ByVal i As Integer) As String
+        Return m_rd.GetString(i)
+    End Function
+
+    Public Overrides Function IsDBNull(ByVal i As Integer) As Boolean
+        Return m_rd.IsDBNull(i)
+    End Function
+
+    Public Overrides Function NextResult() As Boolean
+        Return m_rd.NextResult()
+    End Function
+
+    Public Overrides Function Read() As Boolean
+        Return m_rd.Read()
+    End Function
+
+    Public Overrides Sub Close()
+        m_rd.Close()
+    End Sub
+
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then m_rd.Dispose()
         MyBase.Dispose(disposing)
     End Sub
 End Class

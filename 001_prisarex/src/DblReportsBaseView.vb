@@ -210,7 +210,7 @@ Partial Public Class DblReportsBaseView
         Dim excelVer As Integer = DblReportsWriter.CheckIfExcelIsInstalled()
         Dim ext As String = IO.Path.GetExtension(target).ToLower()
         Select Case ext
-            Case ".txt", ".csv", ".html", ".htm", ".xlm"
+            Case ".txt", ".csv", ".html", ".htm", ".xml"
                 ' *** no check
 
             Case ".xls", ".xlsx"
