@@ -36,7 +36,7 @@ Public Class DblDedouReportsViewDescr
 
     Public Overrides ReadOnly Property Text() As String
         Get
-            Return My.Resources.menu_DedupReports
+            Return My.Resources.menu_DedouReports
         End Get
     End Property
 End Class

@@ -329,6 +329,7 @@ ByVal tabdelim As Boolean)
         writer.WriteHeader(args)
         ' args is reused for every record and keeps the header's length. Fields must therefore
         ' yield the same count on every enumeration, or the index overruns.
+        Dim rowctr As Integer = 0
         For Each record In rdata
             ctr = 0
             For Each rf In rdata.Fields()
@@ -336,6 +337,11 @@ ByVal tabdelim As Boolean)
                 ctr += 1
             Next
             writer.WriteValues(args)
+            ' The licence's export limit, as in the XML writer: 0 or less means none.
+            rowctr += 1
+            If rdata.MaxRecords() > 0 AndAlso rowctr >= rdata.MaxRecords() Then
+                Exit For
+            End If
         Next
         writer.Close()
     End Sub
