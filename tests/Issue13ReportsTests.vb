@@ -441,4 +441,35 @@ Public Class Issue13ReportsTests
 
 #End Region
 
+#Region "Above 50,000 records"
+
+    ''' <summary>
+    ''' Above 50,000 records the duplicates report offers no groups and refuses a workbook or a
+    ''' page (only xml, csv or txt), before anything is written.
+    ''' </summary>
+    <Test>
+    Public Sub LargeFileReportRefusesExcelAndOffersNoGroups()
+        Dim lignes As New List(Of String)
+        lignes.Add("Nom" & vbTab & "CP")
+        For i As Integer = 1 To 50001
+            lignes.Add("NOM" & i & vbTab & "75001")
+        Next
+        Dim f As DblDatafile = Importer("grand", lignes.ToArray(), {DblFieldId.Nom, DblFieldId.CodePostal})
+        Assert.That(f.RecordCount, [Is].EqualTo(50001))
+        ' the search's date, as the duplicate search records it, puts the report in the left panel
+        f.DdblEnregistrer({DblFieldId.Nom}, m_prj.Param.Score1, m_prj.Param.Score2, m_prj.Param.PerfIndex, Nothing)
+        Dim v As DblView = OuvrirVue(New DblDedouReportsViewDescr(f))
+        Dim recflt As DblDedupRecFilterCtl = v.Controls.Find("recflt", True).OfType(Of DblDedupRecFilterCtl)().Single()
+        Assert.That(recflt.DblEnableGroups, [Is].False)
+        Assert.That(recflt.DblValue, [Is].EqualTo(DblDedupRecFilter.FichierDdbl).Or.EqualTo(DblDedupRecFilter.FichierDoublons))
+        Dim cible As String = Path.Combine(m_dir, "grand.xls")
+        Fsel(v).FsCurrentFile = cible
+        Boutons(v).Single(Function(b) b.Text = "&Exporter les résultats").PerformClick()
+        Attendre(Function() m_dialogues.Count > 0)
+        Assert.That(m_dialogues.Single(), Does.Contain("50001"))
+        Assert.That(v.DblTraitementEnCours, [Is].False)
+    End Sub
+
+#End Region
+
 End Class
