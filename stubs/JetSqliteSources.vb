@@ -249,7 +249,9 @@ Friend Class JetSqliteSources
                             ElseIf t Is GetType(Boolean) Then
                                 types(c) = "bit"
                             Else
-                                types(c) = "double"
+                                ' read as a source of an insert, a whole number goes into a text column
+                                ' as Jet writes it (42, not 42.0): numeric affinity keeps it an integer
+                                types(c) = If(tableName Is Nothing, "double", "numeric")
                             End If
                         Next
                         CreateAndFill(cn, If(tableName, "[" & rd.Name & "$]"), cols, types, rows)
