@@ -80,7 +80,7 @@ Public Class Issue9ImportTests
     Private Sub FermerDialogues(ByVal sender As Object, ByVal e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
             ' Mono's message box draws its text: it is read from the form's string fields.
-            Dim t As String = f.Text
+            Dim t As String = String.Join("|", Textes(f))
             For Each fi As FieldInfo In f.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
                 If fi.FieldType Is GetType(String) Then t &= "|" & CStr(fi.GetValue(f))
             Next
@@ -376,6 +376,101 @@ Public Class Issue9ImportTests
                 End Using
             End Using
         End Using
+    End Sub
+
+#End Region
+
+#Region "Licence limits"
+
+    ''' <summary>
+    ''' The limits of an evaluation licence (DblLicense's defaults: 50000 records, 2 files), as a
+    ''' fresh install gets it: the installer's flag in the registry makes the licence start an
+    ''' evaluation when it finds no licence data. No key is made. The licence data written to the
+    ''' isolated store is removed after the test, and the shared DblLicense.Current put back.
+    ''' </summary>
+    Private Shared Function LicenceEvaluation(ByRef ancienne As DblLicense) As DblLicense
+        Using store As IO.IsolatedStorage.IsolatedStorageFile = Magasin(DblLicense.Current)
+            If store.GetFileNames("dbl").Length > 0 Then Assert.Ignore("des données de licence existent déjà pour cet utilisateur")
+        End Using
+        Using k As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\Trig\Prisarex")
+            k.SetValue("rubulon", 1)
+        End Using
+        Dim lic As New DblLicense()
+        Dim fi As FieldInfo = GetType(DblLicense).GetField("Current", BindingFlags.Public Or BindingFlags.Static)
+        ancienne = DblLicense.Current
+        fi.SetValue(Nothing, lic)
+        Return lic
+    End Function
+
+    ' The isolated store the licence keeps its data in (TLicense.GetStore).
+    Private Shared Function Magasin(ByVal lic As DblLicense) As IO.IsolatedStorage.IsolatedStorageFile
+        Return DirectCast(GetType(trig.TLicense).GetMethod("GetStore", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lic, Nothing), IO.IsolatedStorage.IsolatedStorageFile)
+    End Function
+
+    Private Shared Sub RetablirLicence(ByVal ancienne As DblLicense)
+        Dim lic As DblLicense = DblLicense.Current
+        GetType(DblLicense).GetField("Current", BindingFlags.Public Or BindingFlags.Static).SetValue(Nothing, ancienne)
+        Using store As IO.IsolatedStorage.IsolatedStorageFile = Magasin(lic)
+            If store.GetFileNames("dbl").Length > 0 Then store.DeleteFile("dbl")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Accepting a file with more records than the licence allows, or a file more than the
+    ''' licence's file count, shows the refusal message and imports nothing.
+    ''' </summary>
+    <Test>
+    Public Sub LicenceLimitsRefuseTheImportWithAMessage()
+        DblApp.SetCurrentTheme()
+        Dim ancienne As DblLicense = Nothing
+        Dim lic As DblLicense = LicenceEvaluation(ancienne)
+        Try
+            Assert.That(lic.Status, [Is].EqualTo(trig.TLicense.TLicenseStatus.EvaluationMode))
+            Assert.That(lic.MaxRecords, [Is].EqualTo(DblLicense.DefMaxRecords))
+            Dim gros As String = Path.Combine(m_dir, "gros.txt")
+            Using w As New StreamWriter(gros, False, Text.Encoding.GetEncoding(1252))
+                w.WriteLine("Nom" & vbTab & "Ville")
+                For i As Integer = 0 To lic.MaxRecords
+                    w.WriteLine("NOM" & i & vbTab & "PARIS")
+                Next
+            End Using
+            Using dbl As DblApp = AppDansDossier()
+                Using prj As DblProjet = dbl.CreateProject(DblDbConnectInfo.CreateFromFile(Path.Combine(m_dir, "essai.dbl")), False)
+                    Using frm As New Form()
+                        Dim v As New DblFileLoaderView()
+                        frm.Controls.Add(v)
+                        frm.Show()
+                        Assert.That(v.DblInitialiser(prj, Nothing, DblViewOpenMode.Append), [Is].True)
+
+                        ChoisirFichier(v, gros)
+                        Accepter(v)
+                        Attendre(Function() m_dialogues.Count = 1)
+                        Assert.That(m_dialogues(0), Does.Contain(String.Format(Ressource("prj_load_maxRecords"), lic.MaxRecords + 1, lic.MaxRecords)))
+                        Assert.That(v.DblTraitementEnCours, [Is].False)
+                        Assert.That(prj.Fichiers, [Is].Empty)
+
+                        For n As Integer = 1 To lic.MaxFiles
+                            Importer(prj, Echantillon(), False)
+                        Next
+                        ' a new loader view, as the menu opens it (under Mono, picking a second
+                        ' file in the same view fails inside Mono's DataGridView rebinding)
+                        frm.Controls.Remove(v)
+                        v.Dispose()
+                        v = New DblFileLoaderView()
+                        frm.Controls.Add(v)
+                        Assert.That(v.DblInitialiser(prj, Nothing, DblViewOpenMode.Append), [Is].True)
+                        ChoisirFichier(v, Echantillon())
+                        Accepter(v)
+                        Attendre(Function() m_dialogues.Count = 2)
+                        Assert.That(m_dialogues(1), Does.Contain(String.Format(Ressource("prj_load_maxFiles"), lic.MaxFiles)))
+                        Assert.That(v.DblTraitementEnCours, [Is].False)
+                        Assert.That(prj.Fichiers.Count, [Is].EqualTo(lic.MaxFiles))
+                    End Using
+                End Using
+            End Using
+        Finally
+            RetablirLicence(ancienne)
+        End Try
     End Sub
 
 #End Region
