@@ -251,6 +251,12 @@ Public Class Issue9ImportTests
                         .ToDictionary(Function(c) c.ColumnName, Function(c) c.FieldId)
                     Assert.That(champs("Nom"), [Is].EqualTo(DblFieldId.Nom))
                     Assert.That(champs("Ville"), [Is].EqualTo(DblFieldId.Ville))
+                    If src = Echantillon() Then
+                        ' the user maps the postcode column, which no built-in pattern knows
+                        Assert.That(champs("CodePostal"), [Is].EqualTo(DblFieldId.Undefined))
+                        dg.Rows.Cast(Of DataGridViewRow)().Single(Function(r) r.Cells("dgcColumnName").Value.Equals("CodePostal")) _
+                            .Cells("dgcFieldId").Value = DblFieldId.CodePostal
+                    End If
 
                     Accepter(v)
                     Attendre(Function() TypeOf vh.DblCurrentView Is DblFileView)
@@ -262,6 +268,11 @@ Public Class Issue9ImportTests
                 Dim clients As DblDatafile = prj.Fichiers(0)
                 Assert.That(clients.RecordCount, [Is].EqualTo(12))
                 Assert.That(Valeurs(clients, DblFieldId.Nom), Has.Member("DUPONT"))
+                Assert.That(Valeurs(clients, DblFieldId.CodePostal), Has.Member("69002"))
+                ' the mapping is kept for the next files (associations.xml)
+                Using dbl2 As DblApp = AppDansDossier()
+                    Assert.That(dbl2.FieldMapper.GetAssociatedField("CodePostal"), [Is].EqualTo(DblFieldId.CodePostal))
+                End Using
                 Dim ventes As DblDatafile = prj.Fichiers(1)
                 Assert.That(ventes.RecordCount, [Is].EqualTo(3))
                 Assert.That(Valeurs(ventes, DblFieldId.Ville), [Is].EqualTo({"PARIS", "MARSEILLE", "TOULOUSE"}))
