@@ -118,7 +118,7 @@ Public Class Issue9ImportTests
         Return DirectCast(Activator.CreateInstance(GetType(DblApp), BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Object() {userDir}, Nothing), DblApp)
     End Function
 
-    ''' <summary>A workbook (NPOI) with a sheet of clients and an empty sheet.</summary>
+    ''' <summary>A workbook (NPOI) with a sheet of clients, an empty sheet and a sheet of one address.</summary>
     Private Function Classeur(ByVal nom As String) As String
         Dim wb As NPOI.SS.UserModel.IWorkbook
         If nom.EndsWith(".xls") Then
@@ -143,6 +143,9 @@ Public Class Issue9ImportTests
             Next
         Next
         wb.CreateSheet("Vide")
+        Dim ex As NPOI.SS.UserModel.ISheet = wb.CreateSheet("Export")
+        ex.CreateRow(0).CreateCell(0).SetCellValue("Email")
+        ex.CreateRow(1).CreateCell(0).SetCellValue("paul@example.org")
         Dim f As String = Path.Combine(m_dir, nom)
         Using s As New FileStream(f, FileMode.Create)
             wb.Write(s)
@@ -244,8 +247,16 @@ Public Class Issue9ImportTests
 
                     ChoisirFichier(v, src)
                     Dim cbws As ComboBox = Trouver(Of ComboBox)(v, "cbws")
-                    Assert.That(cbws.Items.Count, [Is].EqualTo(1))
                     Dim dg As DataGridView = Trouver(Of DataGridView)(v, "dg")
+                    If src = xlsx Then
+                        ' the sheets with records; choosing one shows its columns
+                        Assert.That(cbws.Items.Cast(Of DblDatafileLoaderStruct)().Select(Function(x) x.Name), [Is].EqualTo({"Clients", "Export"}))
+                        cbws.SelectedIndex = 1
+                        Assert.That(dg.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells("dgcColumnName").Value), [Is].EqualTo({"Email"}))
+                        cbws.SelectedIndex = 0
+                    Else
+                        Assert.That(cbws.Items.Count, [Is].EqualTo(1))
+                    End If
                     Dim champs As Dictionary(Of String, DblFieldId) = dg.Rows.Cast(Of DataGridViewRow)() _
                         .Select(Function(r) DirectCast(r.DataBoundItem, DblDatafileLoaderField)) _
                         .ToDictionary(Function(c) c.ColumnName, Function(c) c.FieldId)
@@ -264,7 +275,7 @@ Public Class Issue9ImportTests
                 Assert.That(m_dialogues.Count, [Is].EqualTo(2))
                 Assert.That(m_dialogues, Has.All.Contains(Ressource("prj_load_conf")))
 
-                Assert.That(prj.Fichiers.Select(Function(f) f.Nom), [Is].EqualTo({"clients", "ventes"}))
+                Assert.That(prj.Fichiers.Select(Function(f) f.Nom), [Is].EqualTo({"clients", "ventes - Clients"}))
                 Dim clients As DblDatafile = prj.Fichiers(0)
                 Assert.That(clients.RecordCount, [Is].EqualTo(12))
                 Assert.That(Valeurs(clients, DblFieldId.Nom), Has.Member("DUPONT"))
@@ -287,7 +298,7 @@ Public Class Issue9ImportTests
                 ' both files in the left panel
                 Dim t As List(Of String) = Textes(vh)
                 Assert.That(t, Has.Member("clients"))
-                Assert.That(t, Has.Member("ventes"))
+                Assert.That(t, Has.Member("ventes - Clients"))
             Finally
                 frm.Close()
                 frm.Dispose()
@@ -330,7 +341,7 @@ Public Class Issue9ImportTests
     <Test>
     Public Sub XlsWorkbookHidesEmptySheetsAndImportsAllFieldsAsText()
         Dim src As String = Classeur("ventes.xls")
-        Assert.That(DblDatafileLoader.LireStructure(src).Select(Function(x) x.Name), [Is].EqualTo({"Clients"}))
+        Assert.That(DblDatafileLoader.LireStructure(src).Select(Function(x) x.Name), [Is].EqualTo({"Clients", "Export"}))
         Using dbl As DblApp = AppDansDossier()
             Using prj As DblProjet = dbl.CreateProject(DblDbConnectInfo.CreateFromFile(Path.Combine(m_dir, "essai.dbl")), False)
                 Dim f As DblDatafile = Importer(prj, src, True)
@@ -463,13 +474,6 @@ Public Class Issue9ImportTests
                         For n As Integer = 1 To lic.MaxFiles
                             Importer(prj, Echantillon(), False)
                         Next
-                        ' a new loader view, as the menu opens it (under Mono, picking a second
-                        ' file in the same view fails inside Mono's DataGridView rebinding)
-                        frm.Controls.Remove(v)
-                        v.Dispose()
-                        v = New DblFileLoaderView()
-                        frm.Controls.Add(v)
-                        Assert.That(v.DblInitialiser(prj, Nothing, DblViewOpenMode.Append), [Is].True)
                         ChoisirFichier(v, Echantillon())
                         Accepter(v)
                         Attendre(Function() m_dialogues.Count = 2)

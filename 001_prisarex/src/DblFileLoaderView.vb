@@ -141,6 +141,9 @@ Public Class DblFileLoaderView
         End If
 
         ' Mise à jour de la data-grid view
+        ' (an edit in progress is dropped first: under Mono, the field combo that EditOnEnter opens
+        ' cannot commit its empty text, and the rebinding fails on it)
+        Me.dg.CancelEdit()
         Me.bindsrc.DataSource = flst
         m_flst = flst
     End Sub
