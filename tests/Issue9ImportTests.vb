@@ -295,10 +295,14 @@ Public Class Issue9ImportTests
                 Assert.That(Trouver(Of Control)(page, "f_records").Text, [Is].EqualTo("3"))
                 Assert.That(Trouver(Of Control)(page, "f_source").Text, [Is].EqualTo(xlsx))
 
-                ' both files in the left panel
-                Dim t As List(Of String) = Textes(vh)
-                Assert.That(t, Has.Member("clients"))
-                Assert.That(t, Has.Member("ventes - Clients"))
+                ' both files in the left panel; a click on the first opens its page
+                Dim items As List(Of Control) = Tous(vh).Where(Function(c) c.GetType().Name = "PanelItem").ToList()
+                Assert.That(items.Select(Function(c) c.Text), Has.Member("clients").And.Member("ventes - Clients"))
+                Dim item As Control = items.First(Function(c) c.Text = "clients")
+                item.GetType().GetMethod("DoClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(item, New Object() {False})
+                Assert.That(vh.DblCurrentView, [Is].InstanceOf(GetType(DblFileView)))
+                Assert.That(vh.DblCurrentView.DblCurrentFile, [Is].SameAs(clients))
+                Assert.That(Trouver(Of Control)(vh.DblCurrentView, "f_records").Text, [Is].EqualTo("12"))
             Finally
                 frm.Close()
                 frm.Dispose()
