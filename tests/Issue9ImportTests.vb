@@ -80,7 +80,7 @@ Public Class Issue9ImportTests
     Private Sub FermerDialogues(ByVal sender As Object, ByVal e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
             ' Mono's message box draws its text: it is read from the form's string fields.
-            Dim t As String = String.Join("|", Textes(f))
+            Dim t As String = String.Join("|", {f.Text}.Concat(Tous(f).Select(Function(c) c.Text)))
             For Each fi As FieldInfo In f.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
                 If fi.FieldType Is GetType(String) Then t &= "|" & CStr(fi.GetValue(f))
             Next
@@ -101,15 +101,6 @@ Public Class Issue9ImportTests
 
     Private Shared Function Trouver(Of T As Control)(ByVal c As Control, ByVal nom As String) As T
         Return DirectCast(c.Controls.Find(nom, True).Single(), T)
-    End Function
-
-    Private Shared Function Textes(ByVal c As Control) As List(Of String)
-        Dim l As New List(Of String)
-        l.Add(c.Text)
-        For Each e As Control In c.Controls
-            l.AddRange(Textes(e))
-        Next
-        Return l
     End Function
 
     Private Function AppDansDossier() As DblApp
@@ -192,7 +183,7 @@ Public Class Issue9ImportTests
 
     ''' <summary>Clicks the accept button of the view's command bar.</summary>
     Private Shared Sub Accepter(ByVal v As DblView)
-        Dim cmd As DblCommandsCtl = TrouverType(Of DblCommandsCtl)(v)
+        Dim cmd As DblCommandsCtl = Tous(v).OfType(Of DblCommandsCtl)().First()
         Dim bt As Button = Tous(cmd).OfType(Of Button)() _
             .First(Function(b) b.Text = cmd.DblAcceptButtonText)
         bt.PerformClick()
@@ -203,16 +194,7 @@ Public Class Issue9ImportTests
     End Function
 
     Private Shared Function Hote(ByVal frm As DblMainForm) As DblViewHost
-        Return TrouverType(Of DblViewHost)(frm)
-    End Function
-
-    Private Shared Function TrouverType(Of T As Control)(ByVal c As Control) As T
-        If TypeOf c Is T Then Return DirectCast(c, T)
-        For Each e As Control In c.Controls
-            Dim r As T = TrouverType(Of T)(e)
-            If r IsNot Nothing Then Return r
-        Next
-        Return Nothing
+        Return Tous(frm).OfType(Of DblViewHost)().First()
     End Function
 
 #End Region
@@ -399,6 +381,8 @@ Public Class Issue9ImportTests
                         Assert.That(dg.Rows.Count, [Is].GreaterThan(0))
                         Assert.That(dg.Rows.Cast(Of DataGridViewRow)().All(Function(r) Convert.ToInt32(r.Cells(3).Value) = 0), [Is].True)
                     Next
+                    Application.DoEvents()
+                    Assert.That(m_dialogues, [Is].Empty)
                 End Using
             End Using
         End Using
