@@ -92,6 +92,10 @@ Public Class JetSqliteConnection
     ' The SQLite commands of the open readers: SQLite keeps a file locked while a statement of a
     ' closed connection is not finalized, Jet does not.
     Private m_readers As New List(Of KeyValuePair(Of SqliteCommand, SqliteDataReader))
+    ' The database files that connections of this process hold open, with their number: Jet
+    ' refuses an exclusive open while anyone has the file open, which SQLite's locks do not see.
+    Private Shared ReadOnly s_held As New Dictionary(Of String, Integer)
+    Private m_held As String
 
     Public Sub New()
     End Sub
@@ -159,6 +163,7 @@ Public Class JetSqliteConnection
         Dim cs As String = String.Format("Data Source={0};Default Timeout=1", m_source)
         If m_mode.Trim().Equals("Read", StringComparison.OrdinalIgnoreCase) Then cs &= ";Read Only=True"
         m_cn.ConnectionString = cs
+        Hold(Path.GetFullPath(m_source))
         Try
             m_cn.Open()
             If Me.Exclusive Then
@@ -177,6 +182,7 @@ Public Class JetSqliteConnection
         Catch x As SqliteException
             ' The provider reports every failure to open as its own error, with Jet's number.
             m_cn.Close()
+            Release()
             If x.ErrorCode = SQLiteErrorCode.Busy OrElse x.ErrorCode = SQLiteErrorCode.Locked Then
                 Throw New JetSqliteException("3356", String.Format( _
                     "Vous avez tenté d'ouvrir une base de données déjà ouverte en mode exclusif par un autre utilisateur : '{0}'.", m_source), x)
@@ -186,6 +192,28 @@ Public Class JetSqliteConnection
                 Throw New JetSqliteException("3051", String.Format("Le moteur de base de données ne peut pas ouvrir le fichier '{0}'.", m_source), x)
             End If
         End Try
+    End Sub
+
+    ''' <summary>Counts the file as held by this connection; an exclusive open of a file held by another fails.</summary>
+    Private Sub Hold(ByVal file As String)
+        SyncLock s_held
+            Dim n As Integer = 0
+            s_held.TryGetValue(file, n)
+            If n > 0 AndAlso Me.Exclusive Then
+                Throw New JetSqliteException("3356", String.Format( _
+                    "Vous avez tenté d'ouvrir en mode exclusif une base de données déjà ouverte par un autre utilisateur : '{0}'.", m_source), Nothing)
+            End If
+            s_held(file) = n + 1
+        End SyncLock
+        m_held = file
+    End Sub
+
+    Private Sub Release()
+        If m_held Is Nothing Then Exit Sub
+        SyncLock s_held
+            If s_held(m_held) > 1 Then s_held(m_held) -= 1 Else s_held.Remove(m_held)
+        End SyncLock
+        m_held = Nothing
     End Sub
 
     Friend Sub Track(ByVal cmd As SqliteCommand, ByVal rd As SqliteDataReader)
@@ -211,12 +239,14 @@ Public Class JetSqliteConnection
     Public Overrides Sub Close()
         ReleaseReaders(True)
         m_cn.Close()
+        Release()
     End Sub
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing Then
             ReleaseReaders(True)
             m_cn.Dispose()
+            Release()
         End If
         MyBase.Dispose(disposing)
     End Sub
@@ -421,11 +451,21 @@ Public Class JetSqliteCommand
         End Try
     End Function
 
-    ''' <summary>The SQLite command lives as long as its reader; the connection ends both when it closes.</summary>
+    ''' <summary>
+    ''' The SQLite command lives as long as its reader; the connection ends both when it closes.
+    ''' A command whose reader fails to start is ended at once: its statement would keep the file
+    ''' locked after the connection closes.
+    ''' </summary>
     Protected Overrides Function ExecuteDbDataReader(ByVal behavior As CommandBehavior) As DbDataReader
         Dim st As JetSqlStatement = Nothing
         Dim cmd As SqliteCommand = Prepared(st)
-        Dim rd As SqliteDataReader = cmd.ExecuteReader(behavior)
+        Dim rd As SqliteDataReader
+        Try
+            rd = cmd.ExecuteReader(behavior)
+        Catch
+            Done(cmd, st)
+            Throw
+        End Try
         m_running = Nothing
         m_conn.Track(cmd, rd)
         Return New JetSqliteDataReader(rd)

@@ -173,14 +173,27 @@ Public Class DbTests
     End Sub
 
     <Test>
-    Public Sub ExclusiveOpen_AfterExecuteDataTableAndClose_Succeeds()
-        Dim cn As TDbConnection = TDbOleDbJetConnection.OpenOleDbJetConnection(m_db, True)
-        cn.ExecuteNonQuery("create table [t] ([a] varchar(10) null)")
-        cn.ExecuteNonQuery("insert into [t] ([a]) values ('x')")
-        Assert.That(cn.ExecuteDataTable("select * from [t]").Rows.Count, [Is].EqualTo(1))
-        cn.Close()
-        TDbOleDbJetConnection.OpenOleDbJetConnection(m_db, True).Dispose()
+    Public Sub ClosingAfterQueries_ReleasesTheFileAtOnce()
+        Dim db As DblDb = OpenWithTable()
+        Assert.That(db.Connection.ExecuteDataTable("select * from [dbl_f1]").Rows.Count, [Is].EqualTo(0))
+        ' a query that fails while it runs (integer overflow) leaves no statement behind either
+        Assert.Catch(Of DbException)(Sub() db.Connection.ExecuteDataTable("select abs(-9223372036854775807 - 1) as [x]"))
+        db.Connection.Close()
+        DblDbJet.Open(DblDbConnectInfo.CreateFromFile(m_db)).Dispose()
+        db.Dispose()
+    End Sub
+
+    <Test>
+    Public Sub ExclusiveOpen_OfAProjectHeldOpenElsewhere_GivesDblDbOpenExclusiveException()
+        Dim ci As DblDbConnectInfo = DblDbConnectInfo.CreateFromFile(m_db)
+        Dim db As DblDb = DblDbJet.Open(ci)
+        Assert.Throws(Of DblDbOpenExclusiveException)(Sub() DblDbJet.Open(ci))
+        db.Dispose()
+        ' as Jet, an exclusive open fails while anyone has the file open, even shared
+        Dim cn As TDbConnection = TDbOleDbJetConnection.OpenOleDbJetConnection(m_db, False)
+        Assert.Throws(Of DblDbOpenExclusiveException)(Sub() DblDbJet.Open(ci))
         cn.Dispose()
+        DblDbJet.Open(ci).Dispose()
     End Sub
 
     ''' <summary>A workbook (.xlsx) whose first sheet holds rows (first row: names), the others nothing.</summary>

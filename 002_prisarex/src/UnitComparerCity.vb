@@ -13,7 +13,7 @@ Partial Public Class UnitComparerCity
         If f1_cp Is Nothing AndAlso f1_v Is Nothing Then Return Nothing
         If f2_cp Is Nothing AndAlso f2_v Is Nothing Then Return Nothing
         ' Mixed availability falls back to a plain multi-field comparison.
-        Return New UnitComparer(New DblField() {f1_cp, f1_v}, New DblField() {f2_cp, f2_v}, True)
+        Return UnitComparer.Create(f1, f2, New DblFieldId() {DblFieldId.CodePostal, DblFieldId.Ville}, True)
     End Function
 
     ''' <summary>

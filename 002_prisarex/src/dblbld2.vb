@@ -453,10 +453,12 @@ Public Class DblDbJet
             Else
                 cn = TDbOleDbJetConnection.OpenOleDbJetConnection(ci.File, ci.ExclusiveMode)
             End If
-        Catch x As OleDb.OleDbException
+        Catch x As Data.Common.DbException
             ' Only this SQLState becomes DblDbOpenExclusiveException, so callers can tell it
-            ' apart. Any other OleDb error is rethrown.
-            If (x.Errors.Count > 0) AndAlso (x.Errors(0).SQLState = "3356") Then
+            ' apart. Any other provider error is rethrown. Errors is read late-bound: the
+            ' provider's exception, OleDbException or another, carries Jet's number there.
+            Dim e As Object = x
+            If (e.Errors.Count > 0) AndAlso (e.Errors(0).SQLState = "3356") Then
                 Throw New DblDbOpenExclusiveException(x)
             Else
                 Throw x
