@@ -266,8 +266,6 @@ Public Class CoreDbTests
         ' The history is kept in the user directory, once per project.
         Assert.That(New DblController(m_dir).MruProjects, [Is].EqualTo(New String() {m_path}))
         m_ctrl.Dispose()
-        ' The closed project's statements are finalized, so its file can be opened again.
-        GC.Collect() : GC.WaitForPendingFinalizers()
         m_ctrl = New DblController(m_dir)
         OpenProject()
         Assert.That(m_ctrl.MruProjects, [Is].EqualTo(New String() {m_path}))
