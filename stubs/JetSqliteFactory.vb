@@ -92,6 +92,10 @@ Public Class JetSqliteConnection
     ' The SQLite commands of the open readers: SQLite keeps a file locked while a statement of a
     ' closed connection is not finalized, Jet does not.
     Private m_readers As New List(Of KeyValuePair(Of SqliteCommand, SqliteDataReader))
+    ' The database files that connections of this process hold open, with their number: Jet
+    ' refuses an exclusive open while anyone has the file open, which SQLite's locks do not see.
+    Private Shared ReadOnly s_held As New Dictionary(Of String, Integer)
+    Private m_held As String
 
     Public Sub New()
     End Sub
@@ -159,6 +163,7 @@ Public Class JetSqliteConnection
         Dim cs As String = String.Format("Data Source={0};Default Timeout=1", m_source)
         If m_mode.Trim().Equals("Read", StringComparison.OrdinalIgnoreCase) Then cs &= ";Read Only=True"
         m_cn.ConnectionString = cs
+        Hold(Path.GetFullPath(m_source))
         Try
             m_cn.Open()
             If Me.Exclusive Then
@@ -177,6 +182,7 @@ Public Class JetSqliteConnection
         Catch x As SqliteException
             ' The provider reports every failure to open as its own error, with Jet's number.
             m_cn.Close()
+            Release()
             If x.ErrorCode = SQLiteErrorCode.Busy OrElse x.ErrorCode = SQLiteErrorCode.Locked Then
                 Throw New JetSqliteException("3356", String.Format( _
                     "Vous avez tenté d'ouvrir une base de données déjà ouverte en mode exclusif par un autre utilisateur : '{0}'.", m_source), x)
@@ -186,6 +192,28 @@ Public Class JetSqliteConnection
                 Throw New JetSqliteException("3051", String.Format("Le moteur de base de données ne peut pas ouvrir le fichier '{0}'.", m_source), x)
             End If
         End Try
+    End Sub
+
+    ''' <summary>Counts the file as held by this connection; an exclusive open of a file held by another fails.</summary>
+    Private Sub Hold(ByVal file As String)
+        SyncLock s_held
+            Dim n As Integer = 0
+            s_held.TryGetValue(file, n)
+            If n > 0 AndAlso Me.Exclusive Then
+                Throw New JetSqliteException("3356", String.Format( _
+                    "Vous avez tenté d'ouvrir en mode exclusif une base de données déjà ouverte par un autre utilisateur : '{0}'.", m_source), Nothing)
+            End If
+            s_held(file) = n + 1
+        End SyncLock
+        m_held = file
+    End Sub
+
+    Private Sub Release()
+        If m_held Is Nothing Then Exit Sub
+        SyncLock s_held
+            If s_held(m_held) > 1 Then s_held(m_held) -= 1 Else s_held.Remove(m_held)
+        End SyncLock
+        m_held = Nothing
     End Sub
 
     Friend Sub Track(ByVal cmd As SqliteCommand, ByVal rd As SqliteDataReader)
@@ -211,12 +239,14 @@ Public Class JetSqliteConnection
     Public Overrides Sub Close()
         ReleaseReaders(True)
         m_cn.Close()
+        Release()
     End Sub
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing Then
             ReleaseReaders(True)
             m_cn.Dispose()
+            Release()
         End If
         MyBase.Dispose(disposing)
     End Sub
@@ -421,18 +451,209 @@ Public Class JetSqliteCommand
         End Try
     End Function
 
-    ''' <summary>The SQLite command lives as long as its reader; the connection ends both when it closes.</summary>
+    ''' <summary>
+    ''' The SQLite command lives as long as its reader; the connection ends both when it closes.
+    ''' A command whose reader fails to start is ended at once: its statement would keep the file
+    ''' locked after the connection closes.
+    ''' </summary>
     Protected Overrides Function ExecuteDbDataReader(ByVal behavior As CommandBehavior) As DbDataReader
         Dim st As JetSqlStatement = Nothing
         Dim cmd As SqliteCommand = Prepared(st)
-        Dim rd As SqliteDataReader = cmd.ExecuteReader(behavior)
+        Dim rd As SqliteDataReader
+        Try
+            rd = cmd.ExecuteReader(behavior)
+        Catch
+            Done(cmd, st)
+            Throw
+        End Try
         m_running = Nothing
         m_conn.Track(cmd, rd)
-        Return rd
+        Return New JetSqliteDataReader(rd)
     End Function
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing Then m_params.Dispose()
+        MyBase.Dispose(disposing)
+    End Sub
+End Class
+
+''' <summary>
+''' The SQLite reader, but its whole-number columns (counters, declared "integer", and computed
+''' values such as "select 3 as rtype") read as Int32, as Jet's Long, Counter and numeric
+''' expressions do: Jet has no 64-bit integer, SQLite gives Int64.
+''' </summary>
+Public Class JetSqliteDataReader
+    Inherits DbDataReader
+
+    Private ReadOnly m_rd As SqliteDataReader
+
+    Friend Sub New(ByVal rd As SqliteDataReader)
+        m_rd = rd
+    End Sub
+
+    Private Function IsCounter(ByVal i As Integer) As Boolean
+        Return m_rd.GetFieldType(i) Is GetType(Long)
+    End Function
+
+    Public Overrides Function GetFieldType(ByVal i As Integer) As Type
+        If IsCounter(i) Then Return GetType(Integer)
+        Return m_rd.GetFieldType(i)
+    End Function
+
+    Public Overrides Function GetValue(ByVal i As Integer) As Object
+        Dim v As Object = m_rd.GetValue(i)
+        If TypeOf v Is Long AndAlso IsCounter(i) Then Return CInt(v)
+        Return v
+    End Function
+
+    Public Overrides Function GetValues(ByVal values() As Object) As Integer
+        Dim n As Integer = Math.Min(values.Length, m_rd.FieldCount)
+        For i As Integer = 0 To n - 1
+            values(i) = GetValue(i)
+        Next
+        Return n
+    End Function
+
+    Public Overrides Function GetSchemaTable() As DataTable
+        Dim t As DataTable = m_rd.GetSchemaTable()
+        For Each r As DataRow In t.Rows
+            If IsCounter(CInt(r("ColumnOrdinal"))) Then r("DataType") = GetType(Integer)
+        Next
+        Return t
+    End Function
+
+    Public Overrides Function GetInt32(ByVal i As Integer) As Integer
+        Return Convert.ToInt32(m_rd.GetValue(i))
+    End Function
+
+    Default Public Overrides ReadOnly Property Item(ByVal i As Integer) As Object
+        Get
+            Return GetValue(i)
+        End Get
+    End Property
+
+    Default Public Overrides ReadOnly Property Item(ByVal name As String) As Object
+        Get
+            Return GetValue(m_rd.GetOrdinal(name))
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Depth As Integer
+        Get
+            Return m_rd.Depth
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property FieldCount As Integer
+        Get
+            Return m_rd.FieldCount
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property HasRows As Boolean
+        Get
+            Return m_rd.HasRows
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property IsClosed As Boolean
+        Get
+            Return m_rd.IsClosed
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property RecordsAffected As Integer
+        Get
+            Return m_rd.RecordsAffected
+        End Get
+    End Property
+
+    Public Overrides Function GetBoolean(ByVal i As Integer) As Boolean
+        Return m_rd.GetBoolean(i)
+    End Function
+
+    Public Overrides Function GetByte(ByVal i As Integer) As Byte
+        Return m_rd.GetByte(i)
+    End Function
+
+    Public Overrides Function GetBytes(ByVal i As Integer, ByVal fieldOffset As Long, ByVal buffer() As Byte, ByVal bufferoffset As Integer, ByVal length As Integer) As Long
+        Return m_rd.GetBytes(i, fieldOffset, buffer, bufferoffset, length)
+    End Function
+
+    Public Overrides Function GetChar(ByVal i As Integer) As Char
+        Return m_rd.GetChar(i)
+    End Function
+
+    Public Overrides Function GetChars(ByVal i As Integer, ByVal fieldoffset As Long, ByVal buffer() As Char, ByVal bufferoffset As Integer, ByVal length As Integer) As Long
+        Return m_rd.GetChars(i, fieldoffset, buffer, bufferoffset, length)
+    End Function
+
+    Public Overrides Function GetDataTypeName(ByVal i As Integer) As String
+        Return m_rd.GetDataTypeName(i)
+    End Function
+
+    Public Overrides Function GetDateTime(ByVal i As Integer) As Date
+        Return m_rd.GetDateTime(i)
+    End Function
+
+    Public Overrides Function GetDecimal(ByVal i As Integer) As Decimal
+        Return m_rd.GetDecimal(i)
+    End Function
+
+    Public Overrides Function GetDouble(ByVal i As Integer) As Double
+        Return m_rd.GetDouble(i)
+    End Function
+
+    Public Overrides Function GetEnumerator() As System.Collections.IEnumerator
+        Return New DbEnumerator(Me)
+    End Function
+
+    Public Overrides Function GetFloat(ByVal i As Integer) As Single
+        Return m_rd.GetFloat(i)
+    End Function
+
+    Public Overrides Function GetGuid(ByVal i As Integer) As Guid
+        Return m_rd.GetGuid(i)
+    End Function
+
+    Public Overrides Function GetInt16(ByVal i As Integer) As Short
+        Return m_rd.GetInt16(i)
+    End Function
+
+    Public Overrides Function GetInt64(ByVal i As Integer) As Long
+        Return m_rd.GetInt64(i)
+    End Function
+
+    Public Overrides Function GetName(ByVal i As Integer) As String
+        Return m_rd.GetName(i)
+    End Function
+
+    Public Overrides Function GetOrdinal(ByVal name As String) As Integer
+        Return m_rd.GetOrdinal(name)
+    End Function
+
+    Public Overrides Function GetString(ByVal i As Integer) As String
+        Return m_rd.GetString(i)
+    End Function
+
+    Public Overrides Function IsDBNull(ByVal i As Integer) As Boolean
+        Return m_rd.IsDBNull(i)
+    End Function
+
+    Public Overrides Function NextResult() As Boolean
+        Return m_rd.NextResult()
+    End Function
+
+    Public Overrides Function Read() As Boolean
+        Return m_rd.Read()
+    End Function
+
+    Public Overrides Sub Close()
+        m_rd.Close()
+    End Sub
+
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then m_rd.Dispose()
         MyBase.Dispose(disposing)
     End Sub
 End Class
