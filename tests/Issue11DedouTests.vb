@@ -16,11 +16,15 @@ Public Class Issue11DedouTests
 
     Private m_dir As String
     Private m_ctx As SynchronizationContext
-    Private m_file As FileAttente
+    Private m_queue As FileAttente
     Private m_dbl As DblApp
     Private m_frm As DblMainForm
     Private m_vp As DblMainViewVPanel
     Private m_f As DblDatafile
+    Private m_dialogues As List(Of String)
+    Private m_timer As System.Windows.Forms.Timer
+    ''' <summary>Answers a dialog the test expects (True when it did); others are closed with OK/yes.</summary>
+    Private m_repondre As Func(Of Form, Boolean)
 
     ''' <summary>
     ''' Mono's WindowsFormsSynchronizationContext posts to a control made by the first thread that
@@ -48,29 +52,50 @@ Public Class Issue11DedouTests
         End Sub
     End Class
 
+    ''' <summary>
+    ''' The main form as Main opens it, in dev mode (swe4wuw4.xml in the user folder), with a new
+    ''' project; the file clients.txt (Dupont and Dupond, near-identical, and Arnaud) is imported
+    ''' into it as the loader does.
+    ''' </summary>
     <SetUp>
     Public Sub Ouvrir()
         m_dir = Path.Combine(Path.GetTempPath(), "prisarex-i11-" & Guid.NewGuid().ToString("N"))
         Dim userDir As String = Path.Combine(m_dir, "Prisarex")
         Directory.CreateDirectory(userDir)
-        ' dev mode (the score details menu)
         File.WriteAllText(Path.Combine(userDir, "swe4wuw4.xml"), "<config/>")
         m_ctx = SynchronizationContext.Current
         WindowsFormsSynchronizationContext.AutoInstall = False
-        m_file = New FileAttente()
-        SynchronizationContext.SetSynchronizationContext(m_file)
+        m_queue = New FileAttente()
+        SynchronizationContext.SetSynchronizationContext(m_queue)
+
+        ' a dialog would wait for a user: it is answered and its texts kept
+        m_repondre = Nothing
+        m_dialogues = New List(Of String)
+        m_timer = New System.Windows.Forms.Timer()
+        m_timer.Interval = 100
+        AddHandler m_timer.Tick, Sub()
+                                     For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
+                                         If m_repondre IsNot Nothing AndAlso m_repondre(f) Then Continue For
+                                         m_dialogues.Add(String.Join(" | ", Textes(f)))
+                                         Dim ok As Button = Tous(Of Button)(f).FirstOrDefault(Function(b) b.DialogResult = DialogResult.OK OrElse b.DialogResult = DialogResult.Yes)
+                                         If ok IsNot Nothing Then ok.PerformClick() Else f.DialogResult = DialogResult.OK
+                                     Next
+                                 End Sub
+        m_timer.Start()
 
         DblApp.SetCurrentTheme()
         m_dbl = DirectCast(Activator.CreateInstance(GetType(DblApp), BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Object() {userDir}, Nothing), DblApp)
+        Dim prjPath As String = Path.Combine(m_dir, "essai.dbl")
+        m_dbl.CreateProject(DblDbConnectInfo.CreateFromFile(prjPath), False).Dispose()
         m_frm = New DblMainForm()
-        m_frm.DblInitialiser(m_dbl, Nothing)
+        Assert.That(m_frm.DblInitialiser(m_dbl, prjPath), [Is].True)
+        Assert.That(m_dbl.DevMode, [Is].True)
         m_vp = Trouver(Of DblMainViewVPanel)(m_frm)
 
-        ' the file, imported as the loader view does
         Dim src As String = Path.Combine(m_dir, "clients.txt")
         File.WriteAllText(src, "Prenom" & vbTab & "Nom" & vbTab & "Adresse" & vbTab & "CP" & vbTab & "Ville" & vbCrLf &
                                "Jean" & vbTab & "Dupont" & vbTab & "12 rue des Lilas" & vbTab & "75011" & vbTab & "Paris" & vbCrLf &
-                               "Marie" & vbTab & "Martin" & vbTab & "5 avenue Foch" & vbTab & "69002" & vbTab & "Lyon" & vbCrLf &
+                               "Paul" & vbTab & "Arnaud" & vbTab & "5 avenue Foch" & vbTab & "69002" & vbTab & "Lyon" & vbCrLf &
                                "Jean" & vbTab & "Dupond" & vbTab & "12 r des Lilas" & vbTab & "75011" & vbTab & "PARIS" & vbCrLf, System.Text.Encoding.GetEncoding(1252))
         Dim st As DblDatafileLoaderStruct = DblDatafileLoader.LireStructure(src).Single()
         Dim ids As DblFieldId() = {DblFieldId.Prénom, DblFieldId.Nom, DblFieldId.Adr1, DblFieldId.CodePostal, DblFieldId.Ville}
@@ -86,6 +111,7 @@ Public Class Issue11DedouTests
         Next
         m_f = m_dbl.Projet.ImporterFichier(par, Nothing)
         Attendre(Function() True)
+        Assert.That(m_dialogues, [Is].Empty)
     End Sub
 
     <TearDown>
@@ -95,6 +121,7 @@ Public Class Issue11DedouTests
                 m_frm.Close()
                 m_frm.Dispose()
             End If
+            If m_timer IsNot Nothing Then m_timer.Dispose()
             If m_dbl IsNot Nothing Then
                 If m_dbl.Projet IsNot Nothing Then m_dbl.Projet.Dispose()
                 m_dbl.Dispose()
@@ -111,32 +138,36 @@ Public Class Issue11DedouTests
 
 #Region "Helpers"
 
-    Private Shared Function Trouver(Of T As Control)(ByVal c As Control) As T
-        If TypeOf c Is T Then Return DirectCast(c, T)
+    Private Shared Function Textes(ByVal c As Control) As List(Of String)
+        Dim l As New List(Of String)
+        If Not String.IsNullOrEmpty(c.Text) Then l.Add(c.Text)
         For Each e As Control In c.Controls
-            Dim r As T = Trouver(Of T)(e)
-            If r IsNot Nothing Then Return r
+            l.AddRange(Textes(e))
         Next
-        Return Nothing
+        Return l
+    End Function
+
+    Private Shared Function Tous(Of T As Control)(ByVal c As Control) As List(Of T)
+        Dim l As New List(Of T)
+        If TypeOf c Is T Then l.Add(DirectCast(c, T))
+        For Each e As Control In c.Controls
+            l.AddRange(Tous(Of T)(e))
+        Next
+        Return l
+    End Function
+
+    Private Shared Function Trouver(Of T As Control)(ByVal c As Control) As T
+        Return Tous(Of T)(c).FirstOrDefault()
     End Function
 
     Private Shared Function Nomme(Of T As Control)(ByVal c As Control, ByVal name As String) As T
         Return DirectCast(c.Controls.Find(name, True).Single(), T)
     End Function
 
-    Private Shared Function Bouton(ByVal c As Control, ByVal text As String) As Button
-        If TypeOf c Is Button AndAlso c.Text = text Then Return DirectCast(c, Button)
-        For Each e As Control In c.Controls
-            Dim r As Button = Bouton(e, text)
-            If r IsNot Nothing Then Return r
-        Next
-        Return Nothing
-    End Function
-
     Private Sub Attendre(ByVal cond As Func(Of Boolean))
         Dim fin As Date = Date.Now.AddSeconds(60)
         Do
-            m_file.Executer()
+            m_queue.Executer()
             Application.DoEvents()
             If cond() Then Exit Do
             Thread.Sleep(5)
@@ -144,57 +175,213 @@ Public Class Issue11DedouTests
         Assert.That(cond(), [Is].True, "délai dépassé")
     End Sub
 
-    ''' <summary>The rows of the file's ddbl table, by record id.</summary>
-    Private Function Ddbl() As Dictionary(Of Integer, DataRow)
-        Dim t As DataTable = m_f.Cn.ExecuteDataTable("select * from " & m_f.TableDdbl)
-        Return t.Rows.Cast(Of DataRow)().ToDictionary(Function(r) CInt(r("id")))
-    End Function
-
-    Private Function IdDe(ByVal nom As String) As Integer
-        Return m_f.Cn.ExecuteScalarInteger(String.Format("select id from {0} where {1} = '{2}'", m_f.Table, m_f(DblFieldId.Nom).ColumnName, nom))
+    Private Function Nom() As String
+        Return m_f(DblFieldId.Nom).ColumnName
     End Function
 
     ''' <summary>
-    ''' Opens the search view from the left panel, keeps the fields and thresholds it proposes, sets
-    ''' the two thresholds and clicks "Rechercher les doublons"; waits for the review view.
+    ''' Opens the search view from the left panel, sets the two thresholds and clicks "Rechercher
+    ''' les doublons" with the fields the view proposes; waits for the review view.
     ''' </summary>
     Private Function Rechercher(ByVal sc1 As Integer, ByVal sc2 As Integer) As DblView
         m_vp.DblOpenView(New DblDedouTraitementViewDescr(m_f), DblViewOpenMode.VrcClicked)
         Dim v As DblView = m_vp.DblCurrentView
         Assert.That(v, [Is].InstanceOf(Of DblDedouTraitementView))
         Dim scc As DblScoreConfigCtl = Nomme(Of DblScoreConfigCtl)(v, "scc")
+        ' the minimum score is shown (setting ddblEnableScoreFilter)
+        scc.DblValue1Visible = True
         scc.DblValue1 = sc1
         scc.DblValue2 = sc2
         Dim cmd As DblCommandsCtl = Nomme(Of DblCommandsCtl)(v, "cmd")
-        Bouton(cmd, cmd.DblAcceptButtonText).PerformClick()
+        Tous(Of Button)(cmd).Single(Function(b) b.Text = cmd.DblAcceptButtonText).PerformClick()
         Attendre(Function() TypeOf m_vp.DblCurrentView Is DblDedouPointageView)
         Return m_vp.DblCurrentView
+    End Function
+
+    ''' <summary>The stored state of each record in the ddbl table: "rtype/rstate/name of id_ref".</summary>
+    Private Function Etat() As Dictionary(Of String, String)
+        Dim t As DataTable = m_f.Cn.ExecuteDataTable(String.Format("select d.*, b.{0} as nom, r.{0} as nom_ref from ({1} as d inner join {2} as b on b.id = d.id) left join {2} as r on r.id = d.id_ref", Nom(), m_f.TableDdbl, m_f.Table))
+        Return t.Rows.Cast(Of DataRow)().ToDictionary(Function(r) CStr(r("nom")), Function(r) String.Format("{0}/{1}/{2}", r("rtype"), r("rstate"), r("nom_ref")))
+    End Function
+
+    Private Shared Function Grille(ByVal v As DblView) As DblDedouGrid
+        Return Nomme(Of DblDedouGrid)(v, "dctl")
+    End Function
+
+    Private Shared Function Barre(ByVal g As DblDedouGrid) As ToolStrip
+        Return Tous(Of ToolStrip)(g).Single(Function(t) t.Items.OfType(Of ToolStripComboBox)().Any())
+    End Function
+
+    ''' <summary>The grid's rows as the user sees them: "name:rtype".</summary>
+    Private Function Lignes(ByVal g As DblDedouGrid) As List(Of String)
+        Return g.dgv.Rows.Cast(Of DataGridViewRow)().Select(Function(r) String.Format("{0}:{1}", DirectCast(r.DataBoundItem, DataRowView)(Nom()), DirectCast(r.DataBoundItem, DataRowView)("rtype"))).ToList()
+    End Function
+
+    ''' <summary>Clicks options of the toolbar's filter drop-down in turn.</summary>
+    Private Sub Filtrer(ByVal g As DblDedouGrid, ByVal ParamArray opts As String())
+        Dim ctl As Control = Barre(g).Items.OfType(Of ToolStripDropDownButton)().Select(Function(b) b.DropDown.Items.OfType(Of ToolStripControlHost)().Select(Function(h) h.Control).FirstOrDefault()).Single(Function(c) TypeOf c Is DblDedupRecFilterCtl)
+        For Each opt As String In opts
+            Nomme(Of RadioButton)(ctl, opt).Checked = True
+            Attendre(Function() True)
+        Next
+    End Sub
+
+    Private Sub Trier(ByVal g As DblDedouGrid, ByVal so As DblDedupSortOrder)
+        Dim cb As ToolStripComboBox = Barre(g).Items.OfType(Of ToolStripComboBox)().Single()
+        cb.SelectedItem = cb.Items.Cast(Of trig.TNamedValue)().Single(Function(n) CInt(n.Value) = CInt(so))
+        Attendre(Function() True)
+    End Sub
+
+    ''' <summary>Selects the rows of the named records, as the user does with Ctrl+click.</summary>
+    Private Sub Choisir(ByVal g As DblDedouGrid, ByVal ParamArray noms As String())
+        g.dgv.ClearSelection()
+        For Each n As String In noms
+            g.dgv.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(DirectCast(r.DataBoundItem, DataRowView)(Nom())) = n).Selected = True
+        Next
+        Attendre(Function() True)
+    End Sub
+
+    ''' <summary>A toolbar button of the grid, by its text.</summary>
+    Private Shared Function Commande(ByVal g As DblDedouGrid, ByVal text As String) As ToolStripItem
+        Return Barre(g).Items.Cast(Of ToolStripItem)().Single(Function(i) i.Text = text)
+    End Function
+
+    ''' <summary>The undo button, the last of the toolbar.</summary>
+    Private Shared Function Defaire(ByVal g As DblDedouGrid) As ToolStripItem
+        Return Barre(g).Items.Cast(Of ToolStripItem)().Last()
+    End Function
+
+    ''' <summary>An item of the grid's context menu.</summary>
+    Private Shared Function Menu(ByVal g As DblDedouGrid, ByVal name As String) As ToolStripMenuItem
+        Return DirectCast(GetType(DblDedouGrid).GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(g), ToolStripMenuItem)
+    End Function
+
+    ''' <summary>Clicks the review view's apply button (or its cancel button).</summary>
+    Private Sub Valider(ByVal v As DblView, ByVal accept As Boolean)
+        Dim cmd As DblCommandsCtl = Nomme(Of DblCommandsCtl)(v, "cmd")
+        Dim b As List(Of Button) = Tous(Of Button)(cmd).Where(Function(x) x.Visible).ToList()
+        b(If(accept, 0, 1)).PerformClick()
+        Attendre(Function() True)
+    End Sub
+
+    ''' <summary>
+    ''' Runs a command of the review view: the grid changes, nothing is stored until "apply", which
+    ''' stores one of the expected states; undo then puts back the initial state.
+    ''' </summary>
+    Private Sub Faire(ByVal v As DblView, ByVal init As Dictionary(Of String, String), ByVal action As Action, ByVal ParamArray attendus As Dictionary(Of String, String)())
+        Dim g As DblDedouGrid = Grille(v)
+        action()
+        Attendre(Function() True)
+        Assert.That(v.DblState, [Is].EqualTo(DblViewState.Modified))
+        Assert.That(Etat(), [Is].EquivalentTo(init), "rien n'est enregistré avant d'appliquer")
+        Valider(v, True)
+        Assert.That(attendus, Has.Some.EquivalentTo(Etat()))
+        Assert.That(Defaire(g).Enabled, [Is].True)
+        Defaire(g).PerformClick()
+        Attendre(Function() True)
+        Assert.That(Etat(), [Is].EquivalentTo(init))
+    End Sub
+
+    Private Shared Function D(ByVal ParamArray kv As String()) As Dictionary(Of String, String)
+        Dim r As New Dictionary(Of String, String)
+        For i As Integer = 0 To kv.Length - 1 Step 2
+            r(kv(i)) = kv(i + 1)
+        Next
+        Return r
     End Function
 
 #End Region
 
     ''' <summary>
-    ''' The search finds Dupont and Dupond as one group (the referent and its detail, marked at
-    ''' the automatic threshold) and leaves Martin out; the file's date and scores are stored, the
-    ''' review view opens and its grid shows the group.
+    ''' The search finds Dupont and Dupond as one group (Dupont the referent, Dupond its detail,
+    ''' marked at the automatic threshold) and leaves Arnaud out; the file's date and scores are
+    ''' stored and the review view opens.
     ''' </summary>
     <Test>
     Public Sub SearchFindsTheTwoNearIdenticalRecordsAsOneGroup()
-        Dim v As DblView = Rechercher(60, 80)
+        Rechercher(60, 80)
 
-        Dim d As Dictionary(Of Integer, DataRow) = Ddbl()
-        Dim id1 As Integer = IdDe("Dupont"), id2 As Integer = IdDe("Dupond"), id3 As Integer = IdDe("Martin")
-        Assert.That(d.Keys, [Is].EquivalentTo({id1, id2}))
-        Assert.That(d(id1)("rtype"), [Is].EqualTo(CInt(DblDedupRecType.Referent)))
-        Assert.That(d(id1)("id_ref"), [Is].EqualTo(id1))
-        Assert.That(d(id2)("rtype"), [Is].EqualTo(CInt(DblDedupRecType.Detail)))
-        Assert.That(d(id2)("id_ref"), [Is].EqualTo(id1))
-        Assert.That(d(id2)("rstate"), [Is].EqualTo(CInt(DblDedupRecState.Pointe)))
-        Assert.That(CDbl(d(id2)("score_ref")), [Is].GreaterThanOrEqualTo(80))
-
+        Assert.That(Etat(), [Is].EquivalentTo(D("Dupont", "1/0/Dupont", "Dupond", "2/2/Dupont")))
+        Assert.That(m_f.Cn.ExecuteScalarInteger("select score_ref from " & m_f.TableDdbl & " where rtype = 2"), [Is].InRange(80, 99))
         Assert.That(m_f.DdblDate, [Is].Not.EqualTo(trig.TDateTime.NullDate))
         Assert.That(m_f.DdblScore1, [Is].EqualTo(60))
         Assert.That(m_f.DdblScore2, [Is].EqualTo(80))
+        Assert.That(m_dialogues, [Is].Empty)
+    End Sub
+
+    ''' <summary>
+    ''' The review grid shows the group, its reference first; the filters found, marked and all,
+    ''' and the file views (deduplicated file, duplicates) choose the rows; the sort orders put
+    ''' the single record Arnaud first by name and last by best score or number of duplicates.
+    ''' </summary>
+    <Test>
+    Public Sub ReviewGridFiltersAndSortsTheGroups()
+        Dim g As DblDedouGrid = Grille(Rechercher(60, 80))
+        Dim grp As String() = {"Dupont:1", "Dupond:2"}
+
+        Filtrer(g, "optTrouvés")
+        Trier(g, DblDedupSortOrder.Name)
+        Filtrer(g, "optPointés")
+        Assert.That(Lignes(g), [Is].EqualTo(grp))
+        Filtrer(g, "optToutes")
+        Assert.That(Lignes(g), [Is].EqualTo({"Arnaud:3", "Dupont:1", "Dupond:2"}))
+        Trier(g, DblDedupSortOrder.MaxScore)
+        Assert.That(Lignes(g), [Is].EqualTo({"Dupont:1", "Dupond:2", "Arnaud:3"}))
+        Trier(g, DblDedupSortOrder.Matches)
+        Assert.That(Lignes(g), [Is].EqualTo({"Dupont:1", "Dupond:2", "Arnaud:3"}))
+        Filtrer(g, "optLignes", "optLDdbl")
+        Assert.That(Lignes(g), [Is].EquivalentTo({"Arnaud:3", "Dupont:1"}))
+        Filtrer(g, "optLDoublons")
+        Assert.That(Lignes(g), [Is].EqualTo({"Dupond:2"}))
+        Assert.That(m_dialogues, [Is].Empty)
+    End Sub
+
+    ''' <summary>
+    ''' Each review command changes the grid; "apply" stores the change in the ddbl table and undo
+    ''' puts the stored state back: ungroup, set the reference, group into the existing group or a
+    ''' new one, keep and delete.
+    ''' </summary>
+    <Test>
+    Public Sub ReviewCommandsAreStoredAndUndone()
+        Dim v As DblView = Rechercher(60, 80)
+        Dim g As DblDedouGrid = Grille(v)
+        Filtrer(g, "optToutes")
+        Dim init As Dictionary(Of String, String) = Etat()
+
+
+        ' ungroup the duplicate: both records are single
+        Faire(v, init, Sub()
+                  Choisir(g, "Dupond")
+                  Commande(g, Menu(g, "mnuRemoveFromGroup").Text).PerformClick()
+              End Sub, D("Dupont", "3/0/Dupont", "Dupond", "3/0/Dupond"))
+        ' the duplicate becomes the reference
+        Faire(v, init, Sub()
+                  Choisir(g, "Dupond")
+                  Commande(g, Menu(g, "mnuSetRef").Text).PerformClick()
+              End Sub, D("Dupont", "2/2/Dupond", "Dupond", "1/0/Dupond"))
+        ' Arnaud joins the existing group as a duplicate
+        Faire(v, init, Sub()
+                  Choisir(g, "Dupont", "Arnaud")
+                  Menu(g, "mnuGroupAsExisting").PerformClick()
+              End Sub, D("Dupont", "1/0/Dupont", "Dupond", "2/2/Dupont", "Arnaud", "2/2/Dupont"))
+        ' Arnaud and the duplicate form a new group (the first selected row is its reference),
+        ' Dupont is left alone
+        Faire(v, init, Sub()
+                  Choisir(g, "Arnaud", "Dupond")
+                  Menu(g, "mnuGroupAsNew").PerformClick()
+              End Sub, D("Dupont", "3/0/Dupont", "Dupond", "2/2/Arnaud", "Arnaud", "1/0/Arnaud"),
+                       D("Dupont", "3/0/Dupont", "Dupond", "1/0/Dupond", "Arnaud", "2/2/Dupond"))
+        ' keep the duplicate
+        Faire(v, init, Sub()
+                  Choisir(g, "Dupond")
+                  Menu(g, "mnuRetain").PerformClick()
+              End Sub, D("Dupont", "1/0/Dupont", "Dupond", "2/1/Dupont"))
+        ' delete the reference
+        Faire(v, init, Sub()
+                  Choisir(g, "Dupont")
+                  Menu(g, "mnuDelete").PerformClick()
+              End Sub, D("Dupont", "1/2/Dupont", "Dupond", "2/2/Dupont"))
+        Assert.That(m_dialogues, [Is].Empty)
     End Sub
 
 End Class

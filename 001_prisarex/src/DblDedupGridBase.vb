@@ -324,6 +324,8 @@ Public Class DblDedupGridBase
       m_binding = True
       m_pwrk.SuspendDataEvents()
       dv = DblCreateView(flt)
+      ' Mono's BindingSource puts its own Filter on the view it is given: it gets the view's.
+      Me.bindsrc.Filter = dv.RowFilter
       Me.bindsrc.DataSource = dv
       DblUpdateRecordCount()
     Finally
