@@ -384,4 +384,78 @@ Public Class Issue11DedouTests
         Assert.That(m_dialogues, [Is].Empty)
     End Sub
 
+    ''' <summary>
+    ''' Cancel, once confirmed, drops the changes not applied: the grid shows the group again and
+    ''' nothing was stored.
+    ''' </summary>
+    <Test>
+    Public Sub CancelDropsTheChangesNotApplied()
+        Dim v As DblView = Rechercher(60, 80)
+        Dim g As DblDedouGrid = Grille(v)
+        Filtrer(g, "optToutes")
+        Dim init As Dictionary(Of String, String) = Etat()
+        Dim avant As List(Of String) = Lignes(g)
+        Choisir(g, "Dupond")
+        Commande(g, Menu(g, "mnuRemoveFromGroup").Text).PerformClick()
+        Attendre(Function() True)
+        Assert.That(Lignes(g), [Is].Not.EqualTo(avant))
+
+        Valider(v, False)
+
+        Assert.That(m_dialogues.Count, [Is].EqualTo(1), "confirmation")
+        Assert.That(Lignes(g), [Is].EqualTo(avant))
+        Assert.That(v.DblState, [Is].Not.EqualTo(DblViewState.Modified))
+        Assert.That(Etat(), [Is].EquivalentTo(init))
+    End Sub
+
+    ''' <summary>
+    ''' "Modifier l'adresse" opens the record in the edit dialog; the town typed there is stored in
+    ''' the file and shown in the grid.
+    ''' </summary>
+    <Test>
+    Public Sub EditDialogStoresTheRecordChanged()
+        Dim g As DblDedouGrid = Grille(Rechercher(60, 80))
+        Dim ville As DblField = m_f(DblFieldId.Ville)
+        Dim vu As Boolean = False
+        m_repondre = Function(f As Form)
+                         If Not TypeOf f Is DblRecordEditDlg Then Return False
+                         If vu Then Return True
+                         vu = True
+                         Tous(Of trig.windows.TTextbox)(f).Single(Function(t) t.TLabelText = ville.Text).Text = "Paris"
+                         Dim cmd As DblCommandsCtl = Tous(Of DblCommandsCtl)(f).Single()
+                         Tous(Of Button)(cmd).Single(Function(b) b.Text = cmd.DblAcceptButtonText).PerformClick()
+                         Return True
+                     End Function
+        Choisir(g, "Dupond")
+        Menu(g, "mnuEdit").PerformClick()
+        Attendre(Function() True)
+
+        Assert.That(vu, [Is].True)
+        Assert.That(m_f.Cn.ExecuteScalar(String.Format("select {0} from {1} where {2} = 'Dupond'", ville.ColumnName, m_f.Table, Nom())), [Is].EqualTo("Paris"))
+        Dim r As DataGridViewRow = g.dgv.Rows.Cast(Of DataGridViewRow)().Single(Function(x) CStr(DirectCast(x.DataBoundItem, DataRowView)(Nom())) = "Dupond")
+        Assert.That(DirectCast(r.DataBoundItem, DataRowView)(ville.ColumnName), [Is].EqualTo("Paris"))
+        Assert.That(m_dialogues, [Is].Empty)
+    End Sub
+
+    ''' <summary>
+    ''' In dev mode, two rows selected offer "Détails du % de similarité": the details show the
+    ''' score of the pair and the comparison of each field.
+    ''' </summary>
+    <Test>
+    Public Sub ScoreDetailsOfTwoRowsInDevMode()
+        Dim g As DblDedouGrid = Grille(Rechercher(60, 80))
+        Dim details As ToolStripMenuItem = Menu(g, "mnuDevScoreDetails")
+        Choisir(g, "Dupond")
+        Assert.That(details.Available, [Is].False)
+        Choisir(g, "Dupont", "Dupond")
+        Assert.That(details.Available, [Is].True)
+
+        details.PerformClick()
+        Attendre(Function() m_dialogues.Count > 0)
+
+        Dim score As Integer = m_f.Cn.ExecuteScalarInteger("select score_ref from " & m_f.TableDdbl & " where rtype = 2")
+        Assert.That(m_dialogues.Single(), Does.Contain(String.Format("Score: {0}%", score)))
+        Assert.That(m_dialogues.Single(), Does.Contain("Field: Nom: "))
+    End Sub
+
 End Class
