@@ -306,6 +306,16 @@ Public Class Issue11DedouTests
         Assert.That(m_f.DdblDate, [Is].Not.EqualTo(trig.TDateTime.NullDate))
         Assert.That(m_f.DdblScore1, [Is].EqualTo(60))
         Assert.That(m_f.DdblScore2, [Is].EqualTo(80))
+
+        ' the file's page counts them: Dupond found, Dupont undetermined, Arnaud not found; in
+        ' groups, one group found
+        m_vp.DblOpenView(New DblFileViewDescr(m_f), DblViewOpenMode.VrcClicked)
+        Dim stats As DataGridView = DirectCast(m_vp.DblCurrentView.Controls.Find("stddbl", True).Single().Controls("dgv"), DataGridView)
+        Dim res As New Resources.ResourceManager("prisarex.Resources", GetType(DblApp).Assembly)
+        Dim courant = Function(cle As String) stats.Rows.Cast(Of DataGridViewRow)().Where(Function(r) CStr(r.Cells(0).Value) = res.GetString(cle)).Select(Function(r) Convert.ToInt32(r.Cells(2).Value)).ToList()
+        Assert.That(courant("file_stat_found"), [Is].EqualTo({1, 1}))
+        Assert.That(courant("file_stat_undet"), [Is].EqualTo({1, 0}))
+        Assert.That(courant("file_stat_nf"), [Is].EqualTo({1}))
         Assert.That(m_dialogues, [Is].Empty)
     End Sub
 
