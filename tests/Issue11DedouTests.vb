@@ -306,6 +306,8 @@ Public Class Issue11DedouTests
         Assert.That(m_f.DdblDate, [Is].Not.EqualTo(trig.TDateTime.NullDate))
         Assert.That(m_f.DdblScore1, [Is].EqualTo(60))
         Assert.That(m_f.DdblScore2, [Is].EqualTo(80))
+        Assert.That(m_f.DdblPerfIndex, [Is].EqualTo(m_dbl.Projet.Param.PerfIndex))
+        Assert.That(m_f.DdblFields, [Is].SupersetOf({DblFieldId.Nom, DblFieldId.Adr1, DblFieldId.CodePostal, DblFieldId.Ville}))
 
         ' the file's page counts them: Dupond found, Dupont undetermined, Arnaud not found; in
         ' groups, one group found
