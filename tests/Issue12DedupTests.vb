@@ -1,0 +1,364 @@
+Imports System.IO
+Imports System.Linq
+Imports System.Reflection
+Imports System.Threading
+Imports System.Windows.Forms
+Imports prisarex
+Imports prisarex.ui
+
+''' <summary>
+''' A file against a reference file (Dedup): the search from its view, and the review grid with
+''' its commands, driven through the main form as the user runs them.
+''' </summary>
+<TestFixture, Apartment(ApartmentState.STA)>
+Public Class Issue12DedupTests
+
+    Private m_dir As String
+    Private m_ctx As SynchronizationContext
+    Private m_file As FileAttente
+    Private m_dbl As DblApp
+    Private m_frm As DblMainForm
+
+    <SetUp>
+    Public Sub Preparer()
+        m_dir = Path.Combine(Path.GetTempPath(), "prisarex-i12-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(m_dir)
+        m_ctx = SynchronizationContext.Current
+        WindowsFormsSynchronizationContext.AutoInstall = False
+        m_file = New FileAttente()
+        SynchronizationContext.SetSynchronizationContext(m_file)
+        DblApp.SetCurrentTheme()
+    End Sub
+
+    <TearDown>
+    Public Sub Nettoyer()
+        If m_frm IsNot Nothing Then
+            m_frm.Dispose()
+            m_frm = Nothing
+        End If
+        If m_dbl IsNot Nothing Then
+            If m_dbl.Projet IsNot Nothing Then m_dbl.Projet.Dispose()
+            m_dbl.Dispose()
+            m_dbl = Nothing
+        End If
+        WindowsFormsSynchronizationContext.AutoInstall = True
+        SynchronizationContext.SetSynchronizationContext(m_ctx)
+        Try
+            Directory.Delete(m_dir, True)
+        Catch ex As IOException
+        End Try
+    End Sub
+
+#Region "Helpers"
+
+    ''' <summary>
+    ''' The background job's events are queued and run on the test thread by Attendre, as the
+    ''' form's message loop runs them in the program (see UiTests).
+    ''' </summary>
+    Private Class FileAttente
+        Inherits SynchronizationContext
+
+        Private ReadOnly m_q As New Concurrent.ConcurrentQueue(Of Action)
+
+        Public Overrides Sub Post(ByVal d As SendOrPostCallback, ByVal state As Object)
+            m_q.Enqueue(Sub() d(state))
+        End Sub
+
+        Public Overrides Function CreateCopy() As SynchronizationContext
+            Return Me
+        End Function
+
+        Public Sub Executer()
+            Dim a As Action = Nothing
+            While m_q.TryDequeue(a)
+                a()
+            End While
+        End Sub
+    End Class
+
+    Private Sub Attendre(ByVal cond As Func(Of Boolean))
+        Dim fin As Date = Date.Now.AddSeconds(60)
+        Do Until cond() OrElse Date.Now > fin
+            m_file.Executer()
+            Application.DoEvents()
+            Thread.Sleep(5)
+        Loop
+        Assert.That(cond(), [Is].True, "délai dépassé")
+    End Sub
+
+    ''' <summary>
+    ''' Answers the message boxes shown while the action runs, with the button whose text is the
+    ''' answer (Yes/Oui, OK), and returns their texts.
+    ''' </summary>
+    Private Shared Function Repondre(ByVal action As Action, ByVal ParamArray reponses As String()) As List(Of String)
+        Dim l As New List(Of String)
+        Dim t As New System.Windows.Forms.Timer()
+        t.Interval = 200
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
+                                   l.Add(String.Join(" ", Textes(f)))
+                                   Dim b As Button = Boutons(f).FirstOrDefault(Function(x) reponses.Contains(x.Text.Replace("&", "")))
+                                   If b IsNot Nothing Then b.PerformClick() Else f.Close()
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            action()
+        Finally
+            t.Stop()
+            t.Dispose()
+        End Try
+        Return l
+    End Function
+
+    Private Shared Function Textes(ByVal c As Control) As List(Of String)
+        Dim l As New List(Of String)
+        If Not String.IsNullOrEmpty(c.Text) Then l.Add(c.Text)
+        For Each e As Control In c.Controls
+            l.AddRange(Textes(e))
+        Next
+        Return l
+    End Function
+
+    Private Shared Function Boutons(ByVal c As Control) As List(Of Button)
+        Dim l As New List(Of Button)
+        If TypeOf c Is Button Then l.Add(DirectCast(c, Button))
+        For Each e As Control In c.Controls
+            l.AddRange(Boutons(e))
+        Next
+        Return l
+    End Function
+
+    Private Shared Function Trouver(Of T As Control)(ByVal c As Control) As T
+        If TypeOf c Is T Then Return DirectCast(c, T)
+        For Each e As Control In c.Controls
+            Dim r As T = Trouver(Of T)(e)
+            If r IsNot Nothing Then Return r
+        Next
+        Return Nothing
+    End Function
+
+    Private Shared Function Champ(Of T)(ByVal o As Object, ByVal nom As String) As T
+        Dim ty As Type = o.GetType()
+        Do
+            Dim f As FieldInfo = ty.GetField(nom, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.DeclaredOnly)
+            If f IsNot Nothing Then Return DirectCast(f.GetValue(o), T)
+            ty = ty.BaseType
+        Loop While ty IsNot Nothing
+        Throw New MissingFieldException(o.GetType().Name, nom)
+    End Function
+
+    Private Const Entete As String = "Nom" & vbTab & "Prenom" & vbTab & "Adresse" & vbTab & "CP" & vbTab & "Ville"
+
+    ''' <summary>Imports a tab-separated file the way the loader view does.</summary>
+    Private Function Importer(ByVal prj As DblProjet, ByVal nom As String, ByVal ParamArray lignes As String()) As DblDatafile
+        Dim src As String = Path.Combine(m_dir, nom & ".txt")
+        File.WriteAllText(src, Entete & vbCrLf & String.Join(vbCrLf, lignes) & vbCrLf, System.Text.Encoding.GetEncoding(1252))
+        Dim st As DblDatafileLoaderStruct = DblDatafileLoader.LireStructure(src).Single()
+        Dim ids As DblFieldId() = {DblFieldId.Nom, DblFieldId.Prénom, DblFieldId.Adr1, DblFieldId.CodePostal, DblFieldId.Ville}
+        Dim par As New DblDatafileLoaderParameters()
+        par.file = src
+        par.datasource = st.Name
+        par.name = nom
+        par.struct = New List(Of DblFieldInfo)
+        For i As Integer = 0 To ids.Length - 1
+            Dim fi As New DblFieldInfo(st.Columns(i), st.Columns(i), ids(i))
+            fi.Ordinal = i
+            par.struct.Add(fi)
+        Next
+        Return prj.ImporterFichier(par, Nothing)
+    End Function
+
+    Private Function Ligne(ByVal ParamArray v As String()) As String
+        Return String.Join(vbTab, v)
+    End Function
+
+    ''' <summary>
+    ''' Makes a project with the given files (the first one is searched against the second), then
+    ''' opens it in the main form as Main does.
+    ''' </summary>
+    Private Function OuvrirProjet(ByVal deuxFichiers As Boolean) As DblMainViewVPanel
+        Dim userDir As String = Path.Combine(m_dir, "Prisarex")
+        Directory.CreateDirectory(userDir)
+        m_dbl = DirectCast(Activator.CreateInstance(GetType(DblApp), BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Object() {userDir}, Nothing), DblApp)
+        Dim prjPath As String = Path.Combine(m_dir, "essai.dbl")
+        Using prj As DblProjet = m_dbl.CreateProject(DblDbConnectInfo.CreateFromFile(prjPath), False)
+            Importer(prj, "clients",
+                     Ligne("DUPONT", "Jean", "12 rue de la Paix", "69002", "LYON"),
+                     Ligne("MARTIN", "Sophie", "5 avenue Foch", "75016", "PARIS"),
+                     Ligne("BERNARD", "Luc", "8 place Bellecour", "69002", "LYON"),
+                     Ligne("PETIT", "Anne", "3 boulevard Victor Hugo", "06000", "NICE"),
+                     Ligne("ROBERT", "Paul", "21 rue Nationale", "59000", "LILLE"))
+            If deuxFichiers Then
+                Importer(prj, "reference",
+                         Ligne("DURAND", "Marc", "40 cours Mirabeau", "13100", "AIX EN PROVENCE"),
+                         Ligne("DUPOND", "Jean", "12 r de la Paix", "69002", "LYON"),
+                         Ligne("LEROY", "Claire", "7 quai des Chartrons", "33000", "BORDEAUX"),
+                         Ligne("MARTIN", "Sofie", "5 av Foch", "75016", "PARIS"),
+                         Ligne("MOREAU", "Henri", "15 rue de Siam", "29200", "BREST"))
+            End If
+        End Using
+
+        m_frm = New DblMainForm()
+        Assert.That(m_frm.DblInitialiser(m_dbl, prjPath), [Is].True)
+        Application.DoEvents()
+        Assert.That(m_dbl.Projet.Path, [Is].EqualTo(prjPath))
+        Return Trouver(Of DblMainViewVPanel)(m_frm)
+    End Function
+
+    Private Function Fichier(ByVal nom As String) As DblDatafile
+        Return m_dbl.Projet.Fichiers.Single(Function(f) f.Nom = nom)
+    End Function
+
+    ''' <summary>Ids of the records of the file whose Nom is one of the given names.</summary>
+    Private Shared Function Ids(ByVal f As DblDatafile, ByVal ParamArray noms As String()) As Integer()
+        Dim t As DataTable = f.LireEnregistrements(False, DblFieldsSelection.Tous)
+        Return t.Rows.Cast(Of DataRow)().Where(Function(r) noms.Contains(CStr(r(f(DblFieldId.Nom).ColumnName)))).Select(Function(r) CInt(r("id"))).OrderBy(Function(i) i).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Opens the search view of clients from the left panel, accepts it (answering yes to its
+    ''' confirmation) and waits for the job and the review view it opens.
+    ''' </summary>
+    Private Function Rechercher(ByVal vh As DblMainViewVPanel) As DblDedupPointageView
+        Dim clients As DblDatafile = Fichier("clients")
+        vh.DblOpenView(New DblDedupTraitementViewDescr(clients), DblViewOpenMode.SingleClick)
+        Dim tv As DblDedupTraitementView = TryCast(vh.DblCurrentView, DblDedupTraitementView)
+        Assert.That(tv, [Is].Not.Null)
+        Dim cb As ComboBox = tv.Controls.Find("cbDdpFile", True).OfType(Of ComboBox)().Single()
+        Assert.That(DirectCast(cb.SelectedItem, DblDatafile).Nom, [Is].EqualTo("reference"))
+
+        Dim msgs As List(Of String) = Repondre(Sub() tv.DblAccept(), "Yes", "Oui")
+        Assert.That(msgs.Count, [Is].EqualTo(1), String.Join(" | ", msgs))
+        Attendre(Function() TypeOf vh.DblCurrentView Is DblDedupPointageView)
+        Return DirectCast(vh.DblCurrentView, DblDedupPointageView)
+    End Function
+
+    ''' <summary>The rows of dbl_f{id}_dedup: (id, id_ref) -> rstate.</summary>
+    Private Shared Function Associations(ByVal f As DblDatafile) As Dictionary(Of String, Integer)
+        Dim d As New Dictionary(Of String, Integer)
+        For Each r As DataRow In f.Cn.ExecuteDataTable("select id, id_ref, rstate from " & f.TableDedup).Rows
+            d(String.Format("{0}-{1}", r("id"), r("id_ref"))) = CInt(r("rstate"))
+        Next
+        Return d
+    End Function
+
+    ''' <summary>The rows the review grid shows: rtype, id, id_ref, rstate.</summary>
+    Private Shared Function Lignes(ByVal g As DblDedupGrid) As List(Of Integer())
+        Dim l As New List(Of Integer())
+        For Each r As DataGridViewRow In g.dgv.Rows
+            Dim d As DataRow = DirectCast(r.DataBoundItem, DataRowView).Row
+            l.Add({d("rtype"), d("id"), d("id_ref"), d("rstate")}.Select(Function(o) If(IsDBNull(o), -1, CInt(o))).ToArray())
+        Next
+        Return l
+    End Function
+
+    Private Shared Function Grille(ByVal pv As DblDedupPointageView) As DblDedupGrid
+        Return pv.Controls.Find("dctl", True).OfType(Of DblDedupGrid)().Single()
+    End Function
+
+    ''' <summary>Selects the parent row of the record id, as a click on it does.</summary>
+    Private Sub Choisir(ByVal g As DblDedupGrid, ByVal id As Integer)
+        g.dgv.ClearSelection()
+        g.dgv.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(DirectCast(r.DataBoundItem, DataRowView)("id")) = id AndAlso CInt(DirectCast(r.DataBoundItem, DataRowView)("id_ref")) = 0).Selected = True
+        Attendre(Function() True)
+    End Sub
+
+    ''' <summary>An item of the grid's context menu.</summary>
+    Private Shared Function Menu(ByVal g As DblDedupGrid, ByVal name As String) As ToolStripMenuItem
+        Return DirectCast(GetType(DblDedupGrid).GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(g), ToolStripMenuItem)
+    End Function
+
+    ''' <summary>The grid's undo button.</summary>
+    Private Shared Function Defaire(ByVal g As DblDedupGrid) As ToolStripItem
+        Return Champ(Of ToolStripItem)(g, "_m_cmdUndo")
+    End Function
+
+    ''' <summary>Clicks the review view's apply button, or its cancel button.</summary>
+    Private Sub Valider(ByVal pv As DblDedupPointageView, ByVal accept As Boolean)
+        Dim cmd As DblCommandsCtl = pv.Controls.Find("cmd", True).OfType(Of DblCommandsCtl)().Single()
+        Dim b As Button = Boutons(cmd).Single(Function(x) x.Text = If(accept, cmd.DblAcceptButtonText, cmd.DblCancelButtonText))
+        b.PerformClick()
+        Attendre(Function() True)
+    End Sub
+
+#End Region
+
+    ''' <summary>
+    ''' The search of clients against reference finds the two records that stand, slightly
+    ''' changed, in the reference, and no other; the associations, the reference file, the scores
+    ''' and the date are stored, and the review view opens with each found record and its
+    ''' candidate.
+    ''' </summary>
+    <Test>
+    Public Sub SearchFindsTheTwoRecordsOfTheReferenceAndOpensTheReview()
+        Dim vh As DblMainViewVPanel = OuvrirProjet(True)
+        Dim pv As DblDedupPointageView = Rechercher(vh)
+
+        Dim clients As DblDatafile = Fichier("clients")
+        Dim reference As DblDatafile = Fichier("reference")
+        Dim a As Dictionary(Of String, Integer) = Associations(clients)
+        Dim c As Integer() = Ids(clients, "DUPONT", "MARTIN")
+        Dim r As Integer() = Ids(reference, "DUPOND", "MARTIN")
+        Assert.That(a.Keys, [Is].EquivalentTo({c(0) & "-" & r(0), c(1) & "-" & r(1)}))
+        Assert.That(clients.DdpFichierRéférence, [Is].SameAs(reference))
+        Assert.That(clients.DedupDate, [Is].Not.EqualTo(TDateTime.NullDate))
+        Assert.That(clients.DedupFields, [Is].Not.Empty)
+    End Sub
+
+    ''' <summary>
+    ''' The review grid shows each found record followed by its candidate in the reference, with
+    ''' the states the search stored (the sure match marked as a duplicate, the other kept). Keep
+    ''' and delete from the context menu change nothing stored until "apply"; apply stores them
+    ''' and the undo button puts back the stored state.
+    ''' </summary>
+    <Test>
+    Public Sub ReviewKeepAndDeleteAreStoredAndUndone()
+        Dim vh As DblMainViewVPanel = OuvrirProjet(True)
+        Dim pv As DblDedupPointageView = Rechercher(vh)
+        Dim g As DblDedupGrid = Grille(pv)
+        Dim clients As DblDatafile = Fichier("clients")
+        Dim c As Integer() = Ids(clients, "DUPONT", "MARTIN")
+        Dim r As Integer() = Ids(Fichier("reference"), "DUPOND", "MARTIN")
+        Dim dupont As String = c(0) & "-" & r(0)
+        Dim martin As String = c(1) & "-" & r(1)
+
+        ' the found records (best score first), each followed by its candidate
+        Dim rtype = Function() Lignes(g).Select(Function(l) String.Format("{0}:{1}:{2}", l(0), l(1), l(2))).ToList()
+        Assert.That(rtype(), [Is].EqualTo({"1:" & c(0) & ":0", "2:" & c(0) & ":" & r(0), "1:" & c(1) & ":0", "2:" & c(1) & ":" & r(1)}))
+        Dim init As Dictionary(Of String, Integer) = Associations(clients)
+        Assert.That(init(dupont), [Is].EqualTo(CInt(DblDedupRecState.awaiting_validation)))
+        Assert.That(init(martin), [Is].EqualTo(CInt(DblDedupRecState.Keep)))
+        Assert.That(Lignes(g)(0)(3), [Is].EqualTo(CInt(DblDedupRecState.Delete)), "the parent row shows its candidate's state")
+
+        Dim faire = Sub(id As Integer, menu As String, attendu As Dictionary(Of String, Integer))
+                        Choisir(g, id)
+                        Dim mi As ToolStripMenuItem = Me.Menu(g, menu)
+                        mi.PerformClick()
+                        Attendre(Function() True)
+                        Assert.That(pv.DblState, [Is].EqualTo(DblViewState.Changed))
+                        Assert.That(Associations(clients), [Is].EquivalentTo(init), "nothing is stored before apply")
+                        Valider(pv, True)
+                        Assert.That(pv.DblState, [Is].EqualTo(DblViewState.Initial))
+                        Assert.That(Associations(clients), [Is].EquivalentTo(attendu))
+                        Assert.That(clients.Cn.ExecuteScalarInteger("select count(*) from " & clients.TableDedupC0), [Is].EqualTo(1))
+                        Assert.That(Defaire(g).Enabled, [Is].True)
+                        Defaire(g).PerformClick()
+                        Attendre(Function() True)
+                        Assert.That(Associations(clients), [Is].EquivalentTo(init))
+                        Assert.That(clients.Cn.ExecuteScalarInteger("select count(*) from " & clients.TableDedupC0), [Is].EqualTo(0))
+                        Assert.That(Defaire(g).Enabled, [Is].False)
+                    End Sub
+
+        ' keep the sure match: it is no longer a duplicate, left pending
+        Dim garde As New Dictionary(Of String, Integer)(init)
+        garde(dupont) = CInt(DblDedupRecState.Pending)
+        faire(c(0), "mnuKeep", garde)
+
+        ' delete the kept one: a duplicate of the reference
+        Dim supprime As New Dictionary(Of String, Integer)(init)
+        supprime(martin) = CInt(DblDedupRecState.Delete)
+        faire(c(1), "mnuDelete", supprime)
+    End Sub
+
+End Class
