@@ -361,4 +361,61 @@ Public Class Issue12DedupTests
         faire(c(1), "mnuDelete", supprime)
     End Sub
 
+    ''' <summary>
+    ''' Runs the action and, in the edit dialog it opens, changes the field showing ancien into
+    ''' nouveau and accepts.
+    ''' </summary>
+    Private Sub Modifier(ByVal action As Action, ByVal ancien As String, ByVal nouveau As String)
+        Dim vu As Boolean = False
+        Dim t As New System.Windows.Forms.Timer()
+        t.Interval = 200
+        AddHandler t.Tick, Sub()
+                               Dim dlg As DblRecordEditDlg = Application.OpenForms.OfType(Of DblRecordEditDlg)().FirstOrDefault(Function(f) f.Visible)
+                               If dlg Is Nothing Then Return
+                               t.Stop()
+                               vu = True
+                               dlg.Controls.Find("pfields", True).Single().Controls.OfType(Of trig.windows.TTextbox)().Single(Function(x) x.Text = ancien).Text = nouveau
+                               Boutons(dlg).Single(Function(b) b.Text = dlg.DblAcceptButtonText).PerformClick()
+                           End Sub
+        t.Start()
+        Try
+            action()
+        Finally
+            t.Stop()
+            t.Dispose()
+        End Try
+        Assert.That(vu, [Is].True, "no edit dialog")
+    End Sub
+
+    Private Shared Function Adresse(ByVal f As DblDatafile, ByVal id As Integer) As String
+        Return CStr(f.LireEnregistrements(False, DblFieldsSelection.Tous).Select("id = " & id).Single()(f(DblFieldId.Adr1).ColumnName))
+    End Function
+
+    ''' <summary>
+    ''' "Modifier l'adresse" on a candidate row edits the record of the reference file, on a
+    ''' record's row the record of the searched file.
+    ''' </summary>
+    <Test>
+    Public Sub ReviewEditsARecordOfEitherFile()
+        Dim vh As DblMainViewVPanel = OuvrirProjet(True)
+        Dim g As DblDedupGrid = Grille(Rechercher(vh))
+        Dim clients As DblDatafile = Fichier("clients")
+        Dim reference As DblDatafile = Fichier("reference")
+        Dim c As Integer = Ids(clients, "DUPONT")(0)
+        Dim r As Integer = Ids(reference, "DUPOND")(0)
+        Assert.That(r, [Is].Not.EqualTo(c))
+
+        g.dgv.ClearSelection()
+        g.dgv.Rows.Cast(Of DataGridViewRow)().Single(Function(x) CInt(DirectCast(x.DataBoundItem, DataRowView)("id_ref")) = r).Selected = True
+        Modifier(Sub() Menu(g, "mnuEdit").PerformClick(), "12 r de la Paix", "12 rue de la Paix")
+        Assert.That(Adresse(reference, r), [Is].EqualTo("12 rue de la Paix"))
+        Assert.That(Adresse(clients, c), [Is].EqualTo("12 rue de la Paix"))
+        Assert.That(Adresse(reference, c), [Is].Not.EqualTo("12 rue de la Paix"))
+
+        Choisir(g, c)
+        Modifier(Sub() Menu(g, "mnuEdit").PerformClick(), "12 rue de la Paix", "14 rue de la Paix")
+        Assert.That(Adresse(clients, c), [Is].EqualTo("14 rue de la Paix"))
+        Assert.That(Adresse(reference, r), [Is].EqualTo("12 rue de la Paix"))
+    End Sub
+
 End Class

@@ -20,6 +20,7 @@ Public Class DblDedupGrid
         ' The reference file is passed to the base under the key "_ref", alongside the main file.
         a.Add("_ref", refile)
         MyBase.DblInitialiser(file, a)
+        m_refile = refile
 
         m_ddp = New DblDedupPointageWorker(file, refile)
         ' The base class reaches the same worker through m_pwrk, so the row-state checks in

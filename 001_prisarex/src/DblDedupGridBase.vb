@@ -578,7 +578,9 @@ Public Class DblDedupGridBase
     Try
       If m_editDlg Is Nothing Then m_editDlg = New DblRecordEditDlg()
       Dim m As String = String.Format(My.Resources.cor_editRecordTitle, TString.FormatDataRecord(m_file.FormatString, r))
-      If m_editDlg.DblShowEditDlg(Me.ParentForm, m_file, r, m) Then
+      ' A record of the reference file shows in a row of this file: its id there is id_ref.
+      m_editDlg.DblRecordIdColumn = If(pfile Is m_file, "id", "id_ref")
+      If m_editDlg.DblShowEditDlg(Me.ParentForm, pfile, r, m) Then
         r.AcceptChanges()
         Me.Refresh()
       End If

@@ -11,6 +11,12 @@ Public Class DblRecordEditDlg
     Private m_init As New List(Of String)
     Private m_changed As Boolean
 
+    ''' <summary>
+    ''' The column of the row that holds the record's id in the file: id, or id_ref when the row
+    ''' shows a record of another file (the reference file of the review grid).
+    ''' </summary>
+    Public Property DblRecordIdColumn As String = "id"
+
     Public Sub New()
 
         ' This call is required by the Windows Form Designer.
@@ -89,7 +95,20 @@ Public Class DblRecordEditDlg
                 cnx.BeginTransaction()
                 Try
                     Dim upd As New DblDatafileUpdater(m_file, Now)
-                    upd.UpdateRow(m_row)
+                    If DblRecordIdColumn = "id" Then
+                        upd.UpdateRow(m_row)
+                    Else
+                        ' the record as the file's table holds it gets the changed values
+                        Dim cmd As TDbCommand = cnx.CreateCommand(String.Format("select * from {0} where id = ?", m_file.Table))
+                        cmd.AddParameter(CInt(m_row(DblRecordIdColumn)))
+                        Dim t As New DataTable
+                        t.Load(cmd.ExecuteReader())
+                        Dim rec As DataRow = t.Rows(0)
+                        For Each cn As String In old.Keys
+                            rec(cn) = m_row(cn)
+                        Next
+                        upd.UpdateRow(rec)
+                    End If
                     cnx.CommitCurrentTransaction()
                 Finally
                     If cnx.IsInTransaction Then cnx.RollbackCurrentTransaction()
