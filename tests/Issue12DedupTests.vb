@@ -418,4 +418,37 @@ Public Class Issue12DedupTests
         Assert.That(Adresse(reference, r), [Is].EqualTo("12 rue de la Paix"))
     End Sub
 
+    ''' <summary>The names of a report written by the reference-match report worker.</summary>
+    Private Function Rapport(ByVal flt As DblDedupRecFilter) As List(Of String)
+        Dim f As DblDatafile = Fichier("clients")
+        Dim cible As String = Path.Combine(m_dir, flt.ToString() & ".txt")
+        Dim wrk As New DblDedupReportsWorker(f, Fichier("reference"), cible, flt, DblDedupSortOrder.MaxScore, False)
+        Dim bgw As New System.ComponentModel.BackgroundWorker()
+        bgw.WorkerReportsProgress = True
+        wrk.Execute(New DblWorkerHelper(wrk, bgw))
+        Dim l As List(Of String()) = File.ReadAllLines(cible, System.Text.Encoding.Default).Where(Function(x) x.Length > 0).Select(Function(x) x.Split(CChar(vbTab))).ToList()
+        Dim i As Integer = Array.IndexOf(l(0), "Nom")
+        Return l.Skip(1).Select(Function(x) x(i).Trim(""""c)).ToList()
+    End Function
+
+    ''' <summary>
+    ''' The file reports after the review agree with the grid: the duplicates are the records the
+    ''' review marks deleted (the sure match, and the record the user deleted), the deduplicated
+    ''' file the others.
+    ''' </summary>
+    <Test>
+    Public Sub ReportAfterReviewListsTheRecordsTheReviewDeleted()
+        Dim vh As DblMainViewVPanel = OuvrirProjet(True)
+        Dim pv As DblDedupPointageView = Rechercher(vh)
+        Dim g As DblDedupGrid = Grille(pv)
+        Assert.That(Rapport(DblDedupRecFilter.FichierDoublons), [Is].EquivalentTo({"DUPONT"}))
+
+        Choisir(g, Ids(Fichier("clients"), "MARTIN")(0))
+        Menu(g, "mnuDelete").PerformClick()
+        Valider(pv, True)
+
+        Assert.That(Rapport(DblDedupRecFilter.FichierDoublons), [Is].EquivalentTo({"DUPONT", "MARTIN"}))
+        Assert.That(Rapport(DblDedupRecFilter.FichierDdbl), [Is].EquivalentTo({"BERNARD", "PETIT", "ROBERT"}))
+    End Sub
+
 End Class

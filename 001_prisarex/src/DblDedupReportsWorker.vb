@@ -41,8 +41,8 @@ Public Class DblDedupReportsWorker
                 ' comme doublons dans le pointage
                 sb.AppendFormat("select b.*, null as id_ref, null as rstate, null as score_ref from {0} as b", m_file.Table)
                 sb.Append(" where not exists (")
-                ' A record is left out as soon as one of its dedup rows is Valid.
-                sb.AppendFormat("select null from {0} as d where (b.id = d.id) and (d.rstate = {1})", m_file.TableDedup, CInt(DblDedupRecState.Valid))
+                ' A record is left out as soon as one of its dedup rows is deleted (a duplicate).
+                sb.AppendFormat("select null from {0} as d where (b.id = d.id) and (d.rstate = {1})", m_file.TableDedup, CInt(DblDedupRecState.Delete))
                 sb.Append(")")
 
             Case DblDedupRecFilter.FichierDoublons
@@ -65,7 +65,7 @@ Public Class DblDedupReportsWorker
                 sb.AppendFormat(" inner join {0} as dd on (d.id_ref = dd.id)", m_refile.Table)
 
                 ' condition
-                sb.AppendFormat(" where (d.rstate = {0})", CInt(DblDedupRecState.Valid))
+                sb.AppendFormat(" where (d.rstate = {0})", CInt(DblDedupRecState.Delete))
         End Select
         Return sb.ToString
     End Function
