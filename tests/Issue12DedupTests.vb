@@ -96,7 +96,9 @@ Public Class Issue12DedupTests
         t.Interval = 200
         AddHandler t.Tick, Sub()
                                For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
-                                   l.Add(String.Join(" ", Textes(f)))
+                                   ' Mono's message box draws its text itself and keeps it in a field
+                                   Dim t2 As IEnumerable(Of String) = f.GetType().GetFields(BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.DeclaredOnly).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) CStr(x.GetValue(f)))
+                                   l.Add(String.Join(" ", Textes(f).Concat(t2)))
                                    Dim b As Button = Boutons(f).FirstOrDefault(Function(x) reponses.Contains(x.Text.Replace("&", "")))
                                    If b IsNot Nothing Then b.PerformClick() Else f.Close()
                                Next
@@ -217,8 +219,8 @@ Public Class Issue12DedupTests
     End Function
 
     ''' <summary>
-    ''' Opens the search view of clients from the left panel, accepts it (answering yes to its
-    ''' confirmation) and waits for the job and the review view it opens.
+    ''' Opens the search view of clients from the left panel, clicks its search button (answering
+    ''' yes to its confirmation) and waits for the job and the review view it opens.
     ''' </summary>
     Private Function Rechercher(ByVal vh As DblMainViewVPanel) As DblDedupPointageView
         Dim clients As DblDatafile = Fichier("clients")
@@ -228,8 +230,11 @@ Public Class Issue12DedupTests
         Dim cb As ComboBox = tv.Controls.Find("cbDdpFile", True).OfType(Of ComboBox)().Single()
         Assert.That(DirectCast(cb.SelectedItem, DblDatafile).Nom, [Is].EqualTo("reference"))
 
-        Dim msgs As List(Of String) = Repondre(Sub() tv.DblAccept(), "Yes", "Oui")
+        Dim cmd As DblCommandsCtl = Trouver(Of DblCommandsCtl)(tv)
+        Dim bt As Button = Boutons(cmd).Single(Function(b) b.Text = cmd.DblAcceptButtonText)
+        Dim msgs As List(Of String) = Repondre(Sub() bt.PerformClick(), "Yes", "Oui")
         Assert.That(msgs.Count, [Is].EqualTo(1), String.Join(" | ", msgs))
+        Assert.That(msgs(0), Does.Contain("clients").And.Contain("reference"))
         Attendre(Function() TypeOf vh.DblCurrentView Is DblDedupPointageView)
         Return DirectCast(vh.DblCurrentView, DblDedupPointageView)
     End Function
@@ -286,9 +291,8 @@ Public Class Issue12DedupTests
 
     ''' <summary>
     ''' The search of clients against reference finds the two records that stand, slightly
-    ''' changed, in the reference, and no other; the associations, the reference file, the scores
-    ''' and the date are stored, and the review view opens with each found record and its
-    ''' candidate.
+    ''' changed, in the reference, and no other; the associations, the reference file, the fields,
+    ''' the automatic threshold and the date are stored, and the review view opens.
     ''' </summary>
     <Test>
     Public Sub SearchFindsTheTwoRecordsOfTheReferenceAndOpensTheReview()
@@ -304,6 +308,7 @@ Public Class Issue12DedupTests
         Assert.That(clients.DdpFichierRéférence, [Is].SameAs(reference))
         Assert.That(clients.DedupDate, [Is].Not.EqualTo(TDateTime.NullDate))
         Assert.That(clients.DedupFields, [Is].Not.Empty)
+        Assert.That(clients.DedupScore2, [Is].EqualTo(m_dbl.Projet.Param.Score2))
     End Sub
 
     ''' <summary>
@@ -449,6 +454,21 @@ Public Class Issue12DedupTests
 
         Assert.That(Rapport(DblDedupRecFilter.FichierDoublons), [Is].EquivalentTo({"DUPONT", "MARTIN"}))
         Assert.That(Rapport(DblDedupRecFilter.FichierDdbl), [Is].EquivalentTo({"BERNARD", "PETIT", "ROBERT"}))
+    End Sub
+
+    ''' <summary>
+    ''' With one file only, the search view refuses to open: it says a reference file is needed
+    ''' and the view shown stays.
+    ''' </summary>
+    <Test>
+    Public Sub SearchIsRefusedWhenTheProjectHasOneFile()
+        Dim vh As DblMainViewVPanel = OuvrirProjet(False)
+        Dim avant As DblView = vh.DblCurrentView
+        Dim msgs As List(Of String) = Repondre(Sub() vh.DblOpenView(New DblDedupTraitementViewDescr(Fichier("clients")), DblViewOpenMode.SingleClick), "OK")
+        Dim attendu As String = New Resources.ResourceManager("prisarex.Resources", GetType(DblApp).Assembly).GetString("DedupTraitementUnSeulFichier")
+        Assert.That(msgs.Count, [Is].EqualTo(1))
+        Assert.That(msgs(0), Does.Contain(attendu))
+        Assert.That(vh.DblCurrentView, [Is].SameAs(avant))
     End Sub
 
 End Class
