@@ -471,4 +471,26 @@ Public Class Issue12DedupTests
         Assert.That(vh.DblCurrentView, [Is].SameAs(avant))
     End Sub
 
+    ''' <summary>
+    ''' The file's "Rapprochement" statistics read the states stored: one record found after the
+    ''' search (the sure match), two once the review deletes the other one.
+    ''' </summary>
+    <Test>
+    Public Sub StatisticsCountTheRecordsTheSearchAndTheReviewMarked()
+        Dim vh As DblMainViewVPanel = OuvrirProjet(True)
+        Dim pv As DblDedupPointageView = Rechercher(vh)
+        Dim g As DblDedupGrid = Grille(pv)
+        Choisir(g, Ids(Fichier("clients"), "MARTIN")(0))
+        Menu(g, "mnuDelete").PerformClick()
+        Valider(pv, True)
+
+        Assert.That(vh.DblOpenView("DblFileStatsDedupView-" & Fichier("clients").Id, DblViewOpenMode.SingleClick), [Is].True)
+        Dim sv As DblView = vh.DblCurrentView
+        Assert.That(sv, [Is].InstanceOf(Of DblFileStatsDedupView))
+        ' the records: found, undetermined, not found; each initial (after the search), current
+        ' (after the review) and the difference
+        Dim l As List(Of String) = Trouver(Of DataGridView)(sv).Rows.Cast(Of DataGridViewRow)().Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(If(c.FormattedValue, ""))))).ToList()
+        Assert.That(l.GetRange(1, 3), [Is].EqualTo({"Trouvés|1|2|1", "Indéterminés|0|0|0", "Non trouvés|4|3|-1"}))
+    End Sub
+
 End Class
