@@ -493,4 +493,30 @@ Public Class Issue12DedupTests
         Assert.That(l.GetRange(1, 3), [Is].EqualTo({"Trouvés|1|2|1", "Indéterminés|0|0|0", "Non trouvés|4|3|-1"}))
     End Sub
 
+    ''' <summary>
+    ''' "Annuler", once confirmed, drops the change made in the grid: the record shows its stored
+    ''' state again and nothing is written.
+    ''' </summary>
+    <Test>
+    Public Sub ReviewCancelDropsTheChange()
+        Dim vh As DblMainViewVPanel = OuvrirProjet(True)
+        Dim pv As DblDedupPointageView = Rechercher(vh)
+        Dim g As DblDedupGrid = Grille(pv)
+        Dim init As Dictionary(Of String, Integer) = Associations(Fichier("clients"))
+        Dim martin As Integer = Ids(Fichier("clients"), "MARTIN")(0)
+        Dim etat = Function() Lignes(g).Single(Function(l) l(1) = martin AndAlso l(2) = 0)(3)
+        Assert.That(etat(), [Is].EqualTo(CInt(DblDedupRecState.Keep)))
+
+        Choisir(g, martin)
+        Menu(g, "mnuDelete").PerformClick()
+        Attendre(Function() True)
+        Assert.That(etat(), [Is].EqualTo(CInt(DblDedupRecState.Delete)))
+        Dim msgs As List(Of String) = Repondre(Sub() Valider(pv, False), "OK")
+        Assert.That(msgs.Count, [Is].EqualTo(1))
+
+        Assert.That(pv.DblState, [Is].EqualTo(DblViewState.Initial))
+        Assert.That(etat(), [Is].EqualTo(CInt(DblDedupRecState.Keep)))
+        Assert.That(Associations(Fichier("clients")), [Is].EquivalentTo(init))
+    End Sub
+
 End Class
