@@ -324,10 +324,9 @@ Public Class DblDedupGridBase
       m_binding = True
       m_pwrk.SuspendDataEvents()
       dv = DblCreateView(flt)
-      ' Mono's BindingSource puts its own Filter on the view it takes: it gets the view's filter.
-      Dim rowFilter As String = dv.RowFilter
+      ' Mono's BindingSource puts its own Filter on the view it is given: it gets the view's.
+      Me.bindsrc.Filter = dv.RowFilter
       Me.bindsrc.DataSource = dv
-      Me.bindsrc.Filter = rowFilter
       DblUpdateRecordCount()
     Finally
       m_pwrk.ResumeDataEvents()
