@@ -120,6 +120,10 @@ Public Class Issue14SupportTests
         End Sub
     End Class
 
+    Private Shared Function AppDansDossier(ByVal userDir As String) As DblApp
+        Return DirectCast(Activator.CreateInstance(GetType(DblApp), BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Object() {userDir}, Nothing), DblApp)
+    End Function
+
     Private Shared Function Ouverte(Of T As Form)() As T
         Return Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible)
     End Function
@@ -200,6 +204,230 @@ Public Class Issue14SupportTests
         Assert.That(p.Expire, [Is].False)
         Assert.That(p.Messages, [Is].EqualTo({Res("activationKeyFormatInv")}))
         Assert.That(JournalLignes(), [Is].EqualTo(avant))
+    End Sub
+
+#End Region
+
+#Region "Updates"
+
+    ''' <summary>
+    ''' Menu Vérifier les mises à jour (DblUpdaterDlg.DblInitierMiseàJour, checking now): the
+    ''' service's version.xml names a newer version; the user accepts the download, which lands in
+    ''' the user folder's update directory, is announced (updater_installprompt) and started.
+    ''' </summary>
+    <Test>
+    Public Sub UpdateCheckFindsANewerVersionDownloadsItsFileAndStartsIt()
+        ' the update: a small program that leaves a mark when it is started
+        Dim marque As String = Path.Combine(m_dir, "installee.txt")
+        Dim maj As String = Path.Combine(m_web.UpdatesDirectory, "prisarex-maj.exe")
+        Dim prm As New System.CodeDom.Compiler.CompilerParameters()
+        prm.GenerateExecutable = True
+        prm.OutputAssembly = maj
+        Dim cr = New Microsoft.CSharp.CSharpCodeProvider().CompileAssemblyFromSource(prm,
+            "class P { static void Main() { System.IO.File.WriteAllText(@""" & marque & """, ""ok""); } }")
+        Assert.That(cr.Errors.HasErrors, [Is].False)
+        File.WriteAllText(Path.Combine(m_web.UpdatesDirectory, "version.xml"), "<update version=""99.1"" href=""prisarex-maj.exe""/>")
+
+        Dim dossier As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), DblApp.AppName, Res("updater_dldir"))
+        Dim existait As Boolean = Directory.Exists(dossier)
+        Dim vu As String = Nothing
+        Dim p As New Pilote(
+            Function()
+                Dim d As DblUpdaterDlg = Ouverte(Of DblUpdaterDlg)()
+                If d Is Nothing Then Return False
+                vu = Ctl(Of Label)(d, "lbMessage").Text
+                Accepter(d)
+                Return True
+            End Function)
+        Try
+            Using app As DblApp = AppDansDossier(Path.Combine(m_dir, "Prisarex"))
+                DblUpdaterDlg.DblInitierMiseàJour(app, Nothing, True)
+            End Using
+            p.Fin()
+
+            Assert.That(p.Expire, [Is].False)
+            Assert.That(vu, [Is].EqualTo(Res("updater_updprompt")))
+            Assert.That(p.Messages, [Is].EqualTo({Res("updater_installprompt")}))
+            Assert.That(File.ReadAllBytes(Path.Combine(dossier, "prisarex-maj.exe")), [Is].EqualTo(File.ReadAllBytes(maj)))
+            Dim fin As DateTime = DateTime.Now.AddSeconds(20)
+            Do While Not File.Exists(marque) AndAlso DateTime.Now < fin
+                Thread.Sleep(200)
+            Loop
+            Assert.That(File.Exists(marque), [Is].True, "mise à jour démarrée")
+        Finally
+            p.Fin()
+            ' InstallerMiseàJour ends with Application.Exit, which leaves a quit message for the next
+            ' message loop of this thread: a loop of its own takes it.
+            Using f As New Form()
+                Dim t As New System.Windows.Forms.Timer()
+                t.Interval = 500
+                AddHandler t.Tick, Sub() f.Close()
+                t.Start()
+                f.ShowDialog()
+                t.Dispose()
+            End Using
+            If existait Then
+                File.Delete(Path.Combine(dossier, "prisarex-maj.exe"))
+            ElseIf Directory.Exists(dossier) Then
+                Directory.Delete(dossier, True)
+            End If
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The menu when the background check found nothing (not checking now): the dialog asks
+    ''' first; on accept it checks, and with the service's version not newer tells the user there
+    ''' is no update and closes.
+    ''' </summary>
+    <Test>
+    Public Sub UpdateCheckWithNoNewerVersionSaysSo()
+        File.WriteAllText(Path.Combine(m_web.UpdatesDirectory, "version.xml"), "<update version=""0.0.0.0"" href=""prisarex-maj.exe""/>")
+        Dim vu As String = Nothing
+        Dim p As New Pilote(
+            Function()
+                Dim d As DblUpdaterDlg = Ouverte(Of DblUpdaterDlg)()
+                If d Is Nothing Then Return False
+                vu = Ctl(Of Label)(d, "lbMessage").Text
+                Accepter(d)
+                Return True
+            End Function)
+        Using app As DblApp = AppDansDossier(Path.Combine(m_dir, "Prisarex"))
+            DblUpdaterDlg.DblInitierMiseàJour(app, Nothing, False)
+        End Using
+        p.Fin()
+        Assert.That(p.Expire, [Is].False)
+        Assert.That(p.Messages, [Is].EqualTo({Res("updater_noupd")}))
+        Assert.That(vu, [Is].EqualTo(Res("updater_prompt")))
+    End Sub
+
+#End Region
+
+#Region "Support reports"
+
+    Private Shared Function SupportPilote(ByVal nom As String, ByVal ParamArray suite As Func(Of Boolean)()) As Pilote
+        Dim etapes As New List(Of Func(Of Boolean))
+        etapes.Add(Function()
+                       Dim d As DblExceptionDlg = Ouverte(Of DblExceptionDlg)()
+                       If d Is Nothing Then Return False
+                       Ctl(Of TextBox)(d, "txtsnom").Text = nom
+                       Ctl(Of TextBox)(d, "txtscontact").Text = "jean@exemple.test"
+                       Ctl(Of TextBox)(d, "txtscomment").Text = "La correction des communes s'arrête."
+                       Ctl(Of Button)(d, "btssend").PerformClick()
+                       Return True
+                   End Function)
+        etapes.AddRange(suite)
+        Return New Pilote(etapes.ToArray())
+    End Function
+
+    ''' <summary>
+    ''' Menu Envoyer une demande d'assistance (DblExceptionDlg.DisplayException(Nothing)): the
+    ''' support form's name, contact and description go into the XML report, which is posted to
+    ''' the report service (dbl.UrlRapportsErreurs) and stored there; the user is told where the
+    ''' file sent is.
+    ''' </summary>
+    <Test>
+    Public Sub SupportRequestPostsTheXmlReportToTheService()
+        Dim p As Pilote = SupportPilote("Jean Essai")
+        DblExceptionDlg.DisplayException(Nothing)
+        p.Fin()
+
+        Assert.That(p.Expire, [Is].False)
+        Assert.That(p.Messages.Count, [Is].EqualTo(1))
+        Assert.That(p.Messages(0), Does.StartWith("Le rapport a été envoyé."))
+        Dim recu As String = Directory.GetFiles(m_web.ReportsDirectory).Single()
+        Dim doc As New Xml.XmlDocument()
+        doc.Load(recu)
+        Assert.That(doc.DocumentElement.Name, [Is].EqualTo("Prisarex"))
+        Dim nom As Xml.XmlElement = DirectCast(doc.SelectSingleNode("/Prisarex/Config/Section[@name='UserData']/Item[@name='Nom']"), Xml.XmlElement)
+        Assert.That(nom.GetAttribute("value"), [Is].EqualTo("Jean Essai"))
+        Assert.That(doc.SelectSingleNode("/Prisarex/LoadedAssemblies/Assembly"), [Is].Not.Null)
+    End Sub
+
+    ''' <summary>When the report cannot be sent, the user is given the file and the support address.</summary>
+    <Test>
+    Public Sub FailedReportSendNamesTheFileAndTheSupportAddress()
+        m_web.Stop()
+        m_web = Nothing
+        Dim p As Pilote = SupportPilote("Jean Essai",
+            Function()
+                Dim d As DblExceptionDlg = Ouverte(Of DblExceptionDlg)()
+                Ctl(Of Button)(d, "btscancel").PerformClick()
+                Return True
+            End Function)
+        DblExceptionDlg.DisplayException(Nothing)
+        p.Fin()
+
+        Assert.That(p.Expire, [Is].False)
+        Assert.That(p.Messages.Count, [Is].EqualTo(1))
+        Assert.That(p.Messages(0), Does.Contain("support@product.example").And.Contain("Rapport d'erreur Prisarex.xml"))
+    End Sub
+
+#End Region
+
+#Region "Developer menu"
+
+    ''' <summary>
+    ''' In dev mode (swe4wuw4.xml in the user folder) the main form's Développement › Thèmes menu
+    ''' lists the folder themes of themesDirectory beside the built-in ones; choosing one applies
+    ''' it and keeps it as currentTheme.
+    ''' </summary>
+    <Test>
+    Public Sub ThemesMenuAppliesAFolderTheme()
+        Dim theme As String
+        Using s As Stream = GetType(themes.DblThemes).Assembly.GetManifestResourceStream("prisarex.themes.dubul1.theme.xml")
+            theme = New StreamReader(s).ReadToEnd()
+        End Using
+        Dim dossierTheme As String = Path.Combine(m_dir, "Themes", "essai")
+        Directory.CreateDirectory(dossierTheme)
+        File.WriteAllText(Path.Combine(dossierTheme, "theme.xml"), theme.Replace("<Theme name=""dubul1"">", "<Theme name=""essai"">").Replace("<BackColor>White</BackColor>", "<BackColor>LightYellow</BackColor>"))
+
+        Dim userDir As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), DblApp.AppName)
+        Dim existait As Boolean = Directory.Exists(userDir)
+        Dim dev As String = Path.Combine(userDir, "swe4wuw4.xml")
+        Dim prj As String = Path.Combine(userDir, "Prisarex.dbl")
+        Dim prjExistait As Boolean = File.Exists(prj)
+        Directory.CreateDirectory(userDir)
+        File.WriteAllText(dev, "<dev/>")
+        Reglages()("themesDirectory") = Path.Combine(m_dir, "Themes")
+        Dim dbl As DblApp = Nothing
+        Dim frm As DblMainForm = Nothing
+        Try
+            dbl = DblApp.Initialiser()
+            Assert.That(dbl.DevMode, [Is].True)
+            frm = New DblMainForm()
+            frm.DblInitialiser(dbl, Nothing)
+            Application.DoEvents()
+
+            Dim mnu As MenuStrip = frm.Controls.OfType(Of MenuStrip)().Single()
+            Dim dvpt As ToolStripMenuItem = mnu.Items.OfType(Of ToolStripMenuItem)().Single(Function(i) i.Name = "mnuDvpt")
+            Assert.That(dvpt.Visible, [Is].True)
+            Dim themesMnu As ToolStripMenuItem = dvpt.DropDownItems.OfType(Of ToolStripMenuItem)().Single(Function(i) i.Name = "mnuDvptThemes")
+            Assert.That(themesMnu.DropDownItems.Cast(Of ToolStripItem)().Select(Function(i) i.Text), [Is].SupersetOf({"essai", "dubul1"}))
+            themesMnu.DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "essai").PerformClick()
+
+            Assert.That(DblTheme.Current.Name, [Is].EqualTo("essai"))
+            Assert.That(Path.GetFullPath(DblTheme.Current.Location), [Is].EqualTo(Path.GetFullPath(Path.Combine(dossierTheme, "theme.xml"))))
+            Assert.That(CStr(Reglages()("currentTheme")), [Is].EqualTo(DblTheme.Current.Location))
+            Assert.That(themesMnu.DropDownItems.OfType(Of ToolStripMenuItem)().Single(Function(i) i.Checked).Text, [Is].EqualTo("essai"))
+        Finally
+            Reglages()("themesDirectory") = String.Empty
+            Reglages()("currentTheme") = String.Empty
+            DblApp.SetCurrentTheme()
+            If frm IsNot Nothing Then
+                frm.Close()
+                frm.Dispose()
+            End If
+            If dbl IsNot Nothing Then
+                If dbl.Projet IsNot Nothing Then dbl.Projet.Dispose()
+                dbl.Dispose()
+            End If
+            If Not existait Then
+                Directory.Delete(userDir, True)
+            Else
+                File.Delete(dev)
+                If Not prjExistait AndAlso File.Exists(prj) Then File.Delete(prj)
+            End If
+        End Try
     End Sub
 
 #End Region
