@@ -208,6 +208,64 @@ Public Class Issue14SupportTests
 
 #End Region
 
+#Region "EULA"
+
+    ''' <summary>
+    ''' Main's EULA step (DblEulaDlg.DblAfficherEula): closed with Refuse preselected it stops the
+    ''' start; accepted, the acceptance is kept against eula.rtf's hash and the next start passes
+    ''' without asking; a changed text is asked again.
+    ''' </summary>
+    <Test>
+    Public Sub EulaIsAcceptedOnceForTheTextItShows()
+        Dim acceptation As String = Path.Combine(trig.TApplication.LocalAppDir, "eula")
+        Dim cote As String = Path.Combine(m_dir, "eula")
+        If File.Exists(acceptation) Then File.Move(acceptation, cote)
+        Dim texte As String = String.Empty
+        Assert.That(DblEulaDlg.DblLocaliserEula(texte), [Is].True)
+        Dim fermer As Func(Of Boolean) = Function()
+                                             Dim d As DblEulaDlg = Ouverte(Of DblEulaDlg)()
+                                             If d Is Nothing Then Return False
+                                             d.Close()
+                                             Return True
+                                         End Function
+        Try
+            Dim p As New Pilote(fermer)
+            Assert.That(DblEulaDlg.DblAfficherEula(), [Is].False)
+            p.Fin()
+            Assert.That(File.Exists(acceptation), [Is].False)
+
+            p = New Pilote(Function()
+                               Dim d As DblEulaDlg = Ouverte(Of DblEulaDlg)()
+                               If d Is Nothing Then Return False
+                               Ctl(Of RadioButton)(d, "optAccept").Checked = True
+                               d.Close()
+                               Return True
+                           End Function)
+            Assert.That(DblEulaDlg.DblAfficherEula(), [Is].True)
+            p.Fin()
+            Dim doc As New Xml.XmlDocument()
+            doc.Load(acceptation)
+            Assert.That(doc.DocumentElement.GetAttribute("hash"), [Is].EqualTo(trig.TFile.GetBase64MD5Hash(texte)))
+
+            ' the next start: were the dialog shown again, it would be closed, which refuses
+            p = New Pilote(fermer)
+            Assert.That(DblEulaDlg.DblAfficherEula(), [Is].True)
+            p.Fin()
+
+            doc.DocumentElement.SetAttribute("hash", "autre texte")
+            doc.Save(acceptation)
+            p = New Pilote(fermer)
+            Assert.That(DblEulaDlg.DblAfficherEula(), [Is].False)
+            p.Fin()
+            Assert.That(p.Expire, [Is].False)
+        Finally
+            If File.Exists(acceptation) Then File.Delete(acceptation)
+            If File.Exists(cote) Then File.Move(cote, acceptation)
+        End Try
+    End Sub
+
+#End Region
+
 #Region "Updates"
 
     ''' <summary>
