@@ -422,7 +422,75 @@ Public Class Issue14SupportTests
 
 #End Region
 
-#Region "Developer menu"
+#Region "Main form"
+
+    ''' <summary>
+    ''' Opens the main form as Main does behind the licence check (Initialiser, New DblMainForm,
+    ''' DblInitialiser), in dev mode if asked (a swe4wuw4.xml in the user folder), runs the action
+    ''' and puts the user folder back as it was.
+    ''' </summary>
+    Private Sub AvecFenetrePrincipale(ByVal devMode As Boolean, ByVal action As Action(Of DblApp, DblMainForm))
+        Dim userDir As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), DblApp.AppName)
+        Dim existait As Boolean = Directory.Exists(userDir)
+        Dim dev As String = Path.Combine(userDir, "swe4wuw4.xml")
+        Dim prj As String = Path.Combine(userDir, "Prisarex.dbl")
+        Dim prjExistait As Boolean = File.Exists(prj)
+        Directory.CreateDirectory(userDir)
+        If devMode Then File.WriteAllText(dev, "<dev/>")
+        Dim dbl As DblApp = Nothing
+        Dim frm As DblMainForm = Nothing
+        Try
+            dbl = DblApp.Initialiser()
+            Assert.That(dbl.DevMode, [Is].EqualTo(devMode))
+            frm = New DblMainForm()
+            frm.DblInitialiser(dbl, Nothing)
+            Application.DoEvents()
+            action(dbl, frm)
+        Finally
+            If frm IsNot Nothing Then
+                frm.Close()
+                frm.Dispose()
+            End If
+            If dbl IsNot Nothing Then
+                If dbl.Projet IsNot Nothing Then dbl.Projet.Dispose()
+                dbl.Dispose()
+            End If
+            If Not existait Then
+                Directory.Delete(userDir, True)
+            Else
+                If devMode Then File.Delete(dev)
+                If Not prjExistait AndAlso File.Exists(prj) Then File.Delete(prj)
+            End If
+        End Try
+    End Sub
+
+    Private Shared Function MenuDvpt(ByVal frm As DblMainForm, ByVal nom As String) As ToolStripMenuItem
+        Dim mnu As MenuStrip = frm.Controls.OfType(Of MenuStrip)().Single()
+        Dim dvpt As ToolStripMenuItem = mnu.Items.OfType(Of ToolStripMenuItem)().Single(Function(i) i.Name = "mnuDvpt")
+        If nom Is Nothing Then Return dvpt
+        Return dvpt.DropDownItems.OfType(Of ToolStripMenuItem)().Single(Function(i) i.Name = nom)
+    End Function
+
+    ''' <summary>
+    ''' At start-up the main form checks the update service in the background and, the service
+    ''' naming a newer version, shows the notification bar with that version.
+    ''' </summary>
+    <Test>
+    Public Sub StartUpCheckShowsTheUpdateBar()
+        File.WriteAllText(Path.Combine(m_web.UpdatesDirectory, "version.xml"), "<update version=""99.1"" href=""prisarex-maj.exe""/>")
+        AvecFenetrePrincipale(False,
+            Sub(dbl, frm)
+                Dim barre As Control = frm.Controls.Find("appUpdateNotif", True).Single()
+                Dim fin As DateTime = DateTime.Now.AddSeconds(20)
+                Do While Not barre.Visible AndAlso DateTime.Now < fin
+                    Application.DoEvents()
+                    Thread.Sleep(50)
+                Loop
+                Assert.That(barre.Visible, [Is].True)
+                Assert.That(DirectCast(Champ(barre, "_prompt"), Label).Text, [Is].EqualTo(String.Format(Res("updaterNotification"), "99.1.0.0")))
+                Assert.That(MenuDvpt(frm, Nothing).Visible, [Is].False)
+            End Sub)
+    End Sub
 
     ''' <summary>
     ''' In dev mode (swe4wuw4.xml in the user folder) the main form's Développement › Thèmes menu
@@ -439,53 +507,63 @@ Public Class Issue14SupportTests
         Directory.CreateDirectory(dossierTheme)
         File.WriteAllText(Path.Combine(dossierTheme, "theme.xml"), theme.Replace("<Theme name=""dubul1"">", "<Theme name=""essai"">").Replace("<BackColor>White</BackColor>", "<BackColor>LightYellow</BackColor>"))
 
-        Dim userDir As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), DblApp.AppName)
-        Dim existait As Boolean = Directory.Exists(userDir)
-        Dim dev As String = Path.Combine(userDir, "swe4wuw4.xml")
-        Dim prj As String = Path.Combine(userDir, "Prisarex.dbl")
-        Dim prjExistait As Boolean = File.Exists(prj)
-        Directory.CreateDirectory(userDir)
-        File.WriteAllText(dev, "<dev/>")
         Reglages()("themesDirectory") = Path.Combine(m_dir, "Themes")
-        Dim dbl As DblApp = Nothing
-        Dim frm As DblMainForm = Nothing
         Try
-            dbl = DblApp.Initialiser()
-            Assert.That(dbl.DevMode, [Is].True)
-            frm = New DblMainForm()
-            frm.DblInitialiser(dbl, Nothing)
-            Application.DoEvents()
+            AvecFenetrePrincipale(True,
+                Sub(dbl, frm)
+                    Assert.That(MenuDvpt(frm, Nothing).Visible, [Is].True)
+                    Dim themesMnu As ToolStripMenuItem = MenuDvpt(frm, "mnuDvptThemes")
+                    Assert.That(themesMnu.DropDownItems.Cast(Of ToolStripItem)().Select(Function(i) i.Text), [Is].SupersetOf({"essai", "dubul1"}))
+                    themesMnu.DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "essai").PerformClick()
 
-            Dim mnu As MenuStrip = frm.Controls.OfType(Of MenuStrip)().Single()
-            Dim dvpt As ToolStripMenuItem = mnu.Items.OfType(Of ToolStripMenuItem)().Single(Function(i) i.Name = "mnuDvpt")
-            Assert.That(dvpt.Visible, [Is].True)
-            Dim themesMnu As ToolStripMenuItem = dvpt.DropDownItems.OfType(Of ToolStripMenuItem)().Single(Function(i) i.Name = "mnuDvptThemes")
-            Assert.That(themesMnu.DropDownItems.Cast(Of ToolStripItem)().Select(Function(i) i.Text), [Is].SupersetOf({"essai", "dubul1"}))
-            themesMnu.DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "essai").PerformClick()
-
-            Assert.That(DblTheme.Current.Name, [Is].EqualTo("essai"))
-            Assert.That(Path.GetFullPath(DblTheme.Current.Location), [Is].EqualTo(Path.GetFullPath(Path.Combine(dossierTheme, "theme.xml"))))
-            Assert.That(CStr(Reglages()("currentTheme")), [Is].EqualTo(DblTheme.Current.Location))
-            Assert.That(themesMnu.DropDownItems.OfType(Of ToolStripMenuItem)().Single(Function(i) i.Checked).Text, [Is].EqualTo("essai"))
+                    Assert.That(DblTheme.Current.Name, [Is].EqualTo("essai"))
+                    Assert.That(Path.GetFullPath(DblTheme.Current.Location), [Is].EqualTo(Path.GetFullPath(Path.Combine(dossierTheme, "theme.xml"))))
+                    Assert.That(CStr(Reglages()("currentTheme")), [Is].EqualTo(DblTheme.Current.Location))
+                    Assert.That(themesMnu.DropDownItems.OfType(Of ToolStripMenuItem)().Single(Function(i) i.Checked).Text, [Is].EqualTo("essai"))
+                End Sub)
         Finally
             Reglages()("themesDirectory") = String.Empty
             Reglages()("currentTheme") = String.Empty
             DblApp.SetCurrentTheme()
-            If frm IsNot Nothing Then
-                frm.Close()
-                frm.Dispose()
-            End If
-            If dbl IsNot Nothing Then
-                If dbl.Projet IsNot Nothing Then dbl.Projet.Dispose()
-                dbl.Dispose()
-            End If
-            If Not existait Then
-                Directory.Delete(userDir, True)
-            Else
-                File.Delete(dev)
-                If Not prjExistait AndAlso File.Exists(prj) Then File.Delete(prj)
-            End If
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Dev mode: Développement › Configuration shows the program's settings in a grid, and
+    ''' Ctrl+F11 shows the main form's control layout.
+    ''' </summary>
+    <Test>
+    Public Sub DevModeShowsTheSettingsGridAndTheLayoutDump()
+        AvecFenetrePrincipale(True,
+            Sub(dbl, frm)
+                Dim grille As Object = Nothing
+                Dim p As New Pilote(
+                    Function()
+                        Dim d As DblDvptConfig = Ouverte(Of DblDvptConfig)()
+                        If d Is Nothing Then Return False
+                        grille = Ctl(Of PropertyGrid)(d, "pg").SelectedObject
+                        d.Close()
+                        Return True
+                    End Function)
+                MenuDvpt(frm, "mnuDvptConfig").PerformClick()
+                p.Fin()
+                Assert.That(grille, [Is].SameAs(Reglages()))
+
+                Dim dump As String = Nothing
+                p = New Pilote(
+                    Function()
+                        Dim d As trig.windows.TMessageWDetailsDlg = Ouverte(Of trig.windows.TMessageWDetailsDlg)()
+                        If d Is Nothing Then Return False
+                        dump = Ctl(Of TextBox)(d, "txtDetails").Text
+                        d.Close()
+                        Return True
+                    End Function)
+                GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, New Object() {New KeyEventArgs(Keys.Control Or Keys.F11)})
+                p.Fin()
+                Assert.That(p.Expire, [Is].False)
+                Assert.That(dump, Does.StartWith("DblMainForm, DblMainForm, bounds="))
+                Assert.That(dump, Does.Contain("  MenuStrip, mnu, bounds="))
+            End Sub)
     End Sub
 
 #End Region
