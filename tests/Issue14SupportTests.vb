@@ -264,6 +264,44 @@ Public Class Issue14SupportTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Menus À propos and Consulter la licence (DblAboutDlg.DblShowDialog): the About tab shows
+    ''' the product, its version and the licence status text (here: no valid licence); the Licence
+    ''' tab shows eula.rtf. Each menu opens its own tab.
+    ''' </summary>
+    <Test>
+    Public Sub AboutBoxShowsVersionLicenceStatusAndTheEula()
+        Dim apropos As String = Nothing, eula As String = Nothing, onglet As String = Nothing
+        Dim lire As Func(Of Boolean) = Function()
+                                           Dim d As DblAboutDlg = Ouverte(Of DblAboutDlg)()
+                                           If d Is Nothing Then Return False
+                                           apropos = Ctl(Of RichTextBox)(d, "about").Text
+                                           eula = Ctl(Of RichTextBox)(d, "eula").Text
+                                           onglet = Ctl(Of TabControl)(d, "tcAbout").SelectedTab.Name
+                                           d.Close()
+                                           Return True
+                                       End Function
+        Dim p As New Pilote(lire)
+        Using dlg As New DblAboutDlg()
+            dlg.DblShowDialog(Nothing, True)
+        End Using
+        p.Fin()
+        Assert.That(p.Expire, [Is].False)
+        Assert.That(onglet, [Is].EqualTo("tpgAbout"))
+        Assert.That(apropos, Does.StartWith("Prisarex"))
+        Assert.That(apropos, Does.Contain("Version " & GetType(DblApp).Assembly.GetName().Version.ToString(3) & " - "))
+        Assert.That(apropos, Does.Contain("Prisarex contrôle et corrige les adresses postales"))
+        Assert.That(apropos, Does.Contain("Licence non valide"))
+        Assert.That(eula, Does.StartWith("Contrat de licence d'utilisation de Prisarex"))
+
+        p = New Pilote(lire)
+        Using dlg As New DblAboutDlg()
+            dlg.DblShowDialog(Nothing, False)
+        End Using
+        p.Fin()
+        Assert.That(onglet, [Is].EqualTo("tpgEula"))
+    End Sub
+
 #End Region
 
 #Region "Updates"
