@@ -7,9 +7,9 @@ Imports prisarex
 Imports prisarex.ui
 
 ''' <summary>
-''' Licence activation, EULA, updates, support reports and the developer menu's themes, driven
+''' Licence activation, EULA, About box, updates, support reports and the developer menu, driven
 ''' through the program's own dialogs and forms. The web services are the stand-in
-''' (stubs/WebServices.vb) on the port the tests' config names (127.0.0.1:8765).
+''' (stubs/WebServices.vb), started here on the port the tests' config names (127.0.0.1:8765).
 ''' </summary>
 <TestFixture, Apartment(ApartmentState.STA)>
 Public Class Issue14SupportTests
@@ -128,7 +128,8 @@ Public Class Issue14SupportTests
         Return Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible)
     End Function
 
-    Private Shared Function JournalLignes() As Integer
+    ''' <summary>How many refusals (HTTP 403) of the licence service the program's log holds.</summary>
+    Private Shared Function RefusJournalises() As Integer
         Dim f As String = trig.TLog.Current.CurrentFile
         If Not File.Exists(f) Then Return 0
         Using s As New FileStream(f, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
@@ -173,7 +174,7 @@ Public Class Issue14SupportTests
     ''' </summary>
     <Test>
     Public Sub ActivationIsRefusedByTheLicenceService()
-        Dim avant As Integer = JournalLignes()
+        Dim avant As Integer = RefusJournalises()
         Dim statut As trig.TLicense.TLicenseStatus = DblLicense.Current.Status
         Assert.That(statut, [Is].Not.EqualTo(trig.TLicense.TLicenseStatus.Licensed))
 
@@ -187,14 +188,14 @@ Public Class Issue14SupportTests
         Assert.That(p.Expire, [Is].False)
         Assert.That(ok, [Is].False)
         Assert.That(p.Messages, [Is].EqualTo({Res("activationErr")}))
-        Assert.That(JournalLignes(), [Is].EqualTo(avant + 1), "refus du service de licences (403) journalisé")
+        Assert.That(RefusJournalises(), [Is].EqualTo(avant + 1), "refus du service de licences (403) journalisé")
         Assert.That(DblLicense.Current.Status, [Is].EqualTo(statut))
     End Sub
 
     ''' <summary>A key not made of four groups of four letters or digits is refused before any request.</summary>
     <Test>
     Public Sub MalformedKeyIsRejectedBeforeAnyRequest()
-        Dim avant As Integer = JournalLignes()
+        Dim avant As Integer = RefusJournalises()
         Dim p As Pilote = ActivationPilote("client@exemple.test", "AB12-CD34-EF56")
         Using dlg As New DblActivationDlg()
             Assert.That(dlg.DblShowActivationDlg(Nothing), [Is].False)
@@ -203,7 +204,7 @@ Public Class Issue14SupportTests
 
         Assert.That(p.Expire, [Is].False)
         Assert.That(p.Messages, [Is].EqualTo({Res("activationKeyFormatInv")}))
-        Assert.That(JournalLignes(), [Is].EqualTo(avant))
+        Assert.That(RefusJournalises(), [Is].EqualTo(avant))
     End Sub
 
 #End Region
