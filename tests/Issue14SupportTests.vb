@@ -23,6 +23,8 @@ Public Class Issue14SupportTests
         m_dir = Path.Combine(Path.GetTempPath(), "prisarex-i14-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(m_dir)
         DblApp.SetCurrentTheme()
+        ' As Main does behind the licence check: the application and its user folder (FinalizeSetup).
+        Directory.CreateDirectory(DblApp.Initialiser().UserDir)
         m_web = stubs.WebServicesServer.Start(Port, Path.Combine(m_dir, "web"))
         ' Mono reads My.Settings from the entry program's config, here the test runner's: the
         ' settings that point the web services at the stand-in are given as the program's config does.
