@@ -34,7 +34,13 @@ Public Class TWindowsShell
 
 		' Only zero, meaning failure, is tested. On success fi.hIcon holds a new icon handle that
 		' must be destroyed.
-		Dim hImageList As IntPtr = SHGetFileInfo(path, 0, fi, cbFileInfo, flags)
+		' Where the shell has no shell32 (Mono on Linux), no icon is returned.
+		Dim hImageList As IntPtr
+		Try
+			hImageList = SHGetFileInfo(path, 0, fi, cbFileInfo, flags)
+		Catch ex As DllNotFoundException
+			Return Nothing
+		End Try
 
 		If hImageList = IntPtr.Zero Then
 			Return Nothing
