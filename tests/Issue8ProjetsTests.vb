@@ -207,6 +207,29 @@ Public Class Issue8ProjetsTests
         Assert.That(m_frm.Text, Does.Contain(cible).Or.Not.Contain(":"))
     End Sub
 
+    ''' <summary>
+    ''' A licence of at most 50000 records hides the storage choice and gives it no items: the
+    ''' project is then a Jet file.
+    ''' </summary>
+    <Test>
+    Public Sub NouveauWithoutTheStorageChoiceCreatesAJetFile()
+        Demarrer()
+        m_reponses.Enqueue(Sub(f)
+                               Dim cc As Object = Membre(f, "cc")
+                               Dim cb As trig.windows.TCombobox = DirectCast(Membre(cc, "cbType"), trig.windows.TCombobox)
+                               ' as DblInitialiser leaves it under such a licence
+                               cb.Visible = False
+                               cb.Items = Nothing
+                               cb.TValue = Nothing
+                               DirectCast(Membre(cc, "txtNom"), Control).Text = "petit"
+                               DirectCast(Membre(cc, "txtPath"), Control).Text = m_dir
+                               Appeler(f, "OnDblAccept")
+                           End Sub)
+        Appeler(m_frm, "mnuNouveauProjet_Click", Nothing, EventArgs.Empty)
+        Assert.That(m_erreurs, [Is].Empty)
+        Assert.That(m_dbl.Projet.Path, [Is].EqualTo(Path.Combine(m_dir, "petit.dbl")))
+    End Sub
+
     ''' <summary>Empty name: the prj_new_nullFields warning, and the dialog stays open.</summary>
     <Test>
     Public Sub NouveauWithAnEmptyNameWarnsAndCreatesNothing()
@@ -522,7 +545,7 @@ Public Class Issue8ProjetsTests
         m_dbl.Projet.Settings.Set("dbl_ref_communes_insee.version", 0)
         m_dbl.Projet.Settings.Save(True)
 
-        Appeler(m_frm, "DblCheckForRefUpdates", CObj(Nothing))
+        Appeler(m_frm, "DblCheckForRefUpdates", New Object() {Nothing})
         Dim bar As DblAppUpdateNotifCtl = DirectCast(Membre(m_frm, "refUpdateNotif"), DblAppUpdateNotifCtl)
         Assert.That(bar.Visible, [Is].True)
         Assert.That(Textes(bar), Has.Member(String.Format(Ressource("updaterRefNotification"), 1)))

@@ -35,11 +35,13 @@ Public Class DblProjetCreateCtl
     End Sub
     ''' <summary>
     ''' Shows any error and returns False, so the caller does not accept. The selected item's value
-    ''' is used as the creation handler.
+    ''' is used as the creation handler; without the storage choice (hidden, no items) the project
+    ''' is a Jet file.
     ''' </summary>
     Function DblCreerProjet() As Boolean
         Try
             Dim cm As DblProjectCreateHandler = cbType.TValue
+            If cm Is Nothing Then cm = New DblProjectCreateHandlerJet
             Return cm.Create(m_app, Me)
         Catch ex As Exception
             DblExceptionDlg.DisplayException(ex)
