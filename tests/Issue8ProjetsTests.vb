@@ -230,6 +230,29 @@ Public Class Issue8ProjetsTests
         Assert.That(m_dbl.Projet.Path, [Is].EqualTo(Path.Combine(m_dir, "petit.dbl")))
     End Sub
 
+    ''' <summary>
+    ''' A project file already there: the prj_new_replacePrompt, answered OK, puts a new project in
+    ''' its place, and the copy set aside meanwhile is gone.
+    ''' </summary>
+    <Test>
+    Public Sub NouveauOverAnExistingFileReplacesItAfterTheUserConfirms()
+        Demarrer()
+        Dim cible As String = Path.Combine(m_dir, "clients.dbl")
+        File.WriteAllText(cible, "ancien")
+        m_reponses.Enqueue(Sub(f)
+                               Dim cc As Object = Membre(f, "cc")
+                               DirectCast(Membre(cc, "txtNom"), Control).Text = "clients"
+                               DirectCast(Membre(cc, "txtPath"), Control).Text = m_dir
+                               Appeler(f, "OnDblAccept")
+                           End Sub)
+        m_reponses.Enqueue(Sub(f) Repondre(f, DialogResult.OK))
+        Appeler(m_frm, "mnuNouveauProjet_Click", Nothing, EventArgs.Empty)
+        Assert.That(m_erreurs, [Is].Empty)
+        Assert.That(m_vus, [Is].EqualTo({"DblProjetCreateFrm", Ressource("prj_new_replacePrompt")}))
+        Assert.That(m_dbl.Projet.Path, [Is].EqualTo(cible))
+        Assert.That(Directory.GetFiles(m_dir).Select(Function(x) Path.GetFileName(x)), [Is].EqualTo({"clients.dbl"}))
+    End Sub
+
     ''' <summary>Empty name: the prj_new_nullFields warning, and the dialog stays open.</summary>
     <Test>
     Public Sub NouveauWithAnEmptyNameWarnsAndCreatesNothing()
