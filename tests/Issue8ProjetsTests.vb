@@ -419,6 +419,7 @@ Public Class Issue8ProjetsTests
         Dim item As Object = Membre(vp, "m_prjitem")
         Dim cxm As ContextMenuStrip = DirectCast(Membre(item, "cmd"), Control).ContextMenuStrip
         Assert.That(cxm.Items.Cast(Of ToolStripItem)().Select(Function(i) CStr(i.Tag)), [Is].EqualTo({"rename"}))
+        ' the context menu's item runs the command on the heading (its IDblCommandTarget)
         DirectCast(item, IDblCommandTarget).Execute("rename", Nothing)
         Dim bt As DblButton = DirectCast(Membre(item, "cmd"), DblButton)
         Dim tb As TextBox = DirectCast(Membre(bt, "m_tb"), TextBox)
@@ -429,6 +430,8 @@ Public Class Issue8ProjetsTests
         Assert.That(m_dbl.Projet.Nom, [Is].EqualTo("Clients 2024"))
         Assert.That(m_dbl.Projet.Cn.ExecuteScalar("select [value] from dbl where [file_id] = 0 and [key] = 'prj.name'"), [Is].EqualTo("Clients 2024"))
         Assert.That(bt.Text, [Is].EqualTo("Clients 2024"))
+        ' the project view's title follows (DblNameChanged)
+        Assert.That(DirectCast(Membre(vp, "pcntTitle"), Control).Text, [Is].EqualTo("Clients 2024"))
     End Sub
 
     ''' <summary>Options du projet: the thresholds and performance index are saved in table dbl.</summary>
