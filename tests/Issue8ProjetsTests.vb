@@ -19,7 +19,6 @@ Public Class Issue8ProjetsTests
     Private m_aside As String
     Private m_dbl As DblApp
     Private m_frm As DblMainForm
-    Private m_ctx As SynchronizationContext
     ''' <summary>What each dialog the program shows gets done to it, in order; and what was shown.</summary>
     Private m_reponses As New Queue(Of Action(Of Form))
     Private m_vus As New List(Of String)
@@ -36,7 +35,6 @@ Public Class Issue8ProjetsTests
 
     <SetUp>
     Public Sub Preparer()
-        m_ctx = SynchronizationContext.Current
         m_dir = Path.Combine(Path.GetTempPath(), "prisarex-i8-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(m_dir)
         ' the user's own folder (default project, history) is set aside during the test
@@ -70,8 +68,6 @@ Public Class Issue8ProjetsTests
         Catch ex As IOException
         End Try
         If m_aside IsNot Nothing Then Directory.Move(m_aside, m_userDir)
-        WindowsFormsSynchronizationContext.AutoInstall = True
-        SynchronizationContext.SetSynchronizationContext(m_ctx)
         Assert.That(echecs, [Is].Empty, "réponse à un dialogue")
     End Sub
 
