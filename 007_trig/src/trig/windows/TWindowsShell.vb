@@ -34,7 +34,7 @@ Public Class TWindowsShell
 
 		' Only zero, meaning failure, is tested. On success fi.hIcon holds a new icon handle that
 		' must be destroyed.
-		' Where the shell has no shell32 (Mono on Linux), no icon is returned.
+		' Without the Windows shell (Mono on Linux) there is no file icon.
 		Dim hImageList As IntPtr
 		Try
 			hImageList = SHGetFileInfo(path, 0, fi, cbFileInfo, flags)
