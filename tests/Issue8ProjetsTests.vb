@@ -283,7 +283,7 @@ Public Class Issue8ProjetsTests
                                cb.SelectedIndex = 1
                                Dim psql As Object = Membre(cc, "psql")
                                Assert.That(DirectCast(psql, Control).Visible, [Is].True)
-                               DirectCast(Membre(psql, "txtServer"), Control).Text = "localhost,1"
+                               DirectCast(Membre(psql, "txtServer"), Control).Text = "serveur-absent.invalid"
                                DirectCast(Membre(psql, "txtDatabase"), Control).Text = "prisarex"
                                DirectCast(Membre(psql, "chkTrusted"), CheckBox).Checked = True
                                Appeler(f, "OnDblAccept")
