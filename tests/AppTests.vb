@@ -110,6 +110,7 @@ Public Class AppTests
             Assert.That(t, Has.Member(dbl.Projet.Nom))
             Assert.That(t, Has.Member(GetMenuText("menu_FileLoader")))
         Finally
+            m_timer.Dispose()
             If frm IsNot Nothing Then
                 frm.Close()
                 frm.Dispose()
@@ -137,9 +138,12 @@ Public Class AppTests
     ''' A dialog (an error shown by the form) would wait for a user: after 20 s, the dialogs open
     ''' are closed and their titles listed.
     ''' </summary>
+    Private Shared m_timer As New System.Windows.Forms.Timer()
+
     Private Shared Function FermerLesDialogues() As List(Of String)
         Dim l As New List(Of String)
         Dim t As New System.Windows.Forms.Timer()
+        m_timer = t
         t.Interval = 20000
         AddHandler t.Tick, Sub()
                                t.Stop()
