@@ -43,7 +43,7 @@ Public MustInherit Class DblProjectCreateHandler
 		Catch x As Exception
 			DblExceptionDlg.DisplayException(x)
 		Finally
-			TCurrentCursor.SetWait()
+			TCurrentCursor.SetDefault()
 		End Try
 		Return False
 	End Function
