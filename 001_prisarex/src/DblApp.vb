@@ -99,10 +99,12 @@ Public Class DblApp
 
     Public Shared Function GetFieldText(ByVal id As DblFieldId) As String
         ' The default value gives an empty label. Otherwise the resource "fieldName_" plus the
-        ' id's text is looked up, with that text used as is when the resource is missing or empty.
+        ' id's name is looked up, with that name used as is when the resource is missing or empty.
+        ' Other names stand for the same values, so the name is the first one declared.
         If id = Nothing Then Return String.Empty
-        Dim ret As String = My.Resources.ResourceManager.GetString("fieldName_" & id.ToString)
-        If String.IsNullOrEmpty(ret) Then ret = id.ToString
+        Dim name As String = GetType(DblFieldId).GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).First(Function(f) id.Equals(f.GetValue(Nothing))).Name
+        Dim ret As String = My.Resources.ResourceManager.GetString("fieldName_" & name)
+        If String.IsNullOrEmpty(ret) Then ret = name
         Return ret
     End Function
 

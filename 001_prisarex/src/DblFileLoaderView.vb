@@ -133,6 +133,8 @@ Public Class DblFileLoaderView
         If dgcFieldId.DataSource Is Nothing Then
             Dim fl As New List(Of trig.TNamedValue)()
             For Each ff As DblFieldId In [Enum].GetValues(GetType(DblFieldId))
+                ' Several names stand for one field: it is listed once.
+                If fl.Exists(Function(x) ff.Equals(x.Value)) Then Continue For
                 fl.Add(New trig.TNamedValue(ff, DblApp.GetFieldText(ff)))
             Next ff
             Me.dgcFieldId.ValueMember = "Value"
