@@ -1,12 +1,3 @@
-Imports System.Diagnostics
-Imports System.IO
-Imports System.Linq
-Imports System.Reflection
-Imports System.Threading
-Imports System.Windows.Forms
-Imports prisarex
-Imports prisarex.ui
-
 ''' <summary>
 ''' The application (001), behind the licence check of Main: the main form as Main opens it
 ''' (DblApp.Initialiser, New DblMainForm, DblInitialiser), Main's command-line project extraction
@@ -19,8 +10,7 @@ Public Class AppTests
 
     <SetUp>
     Public Sub CreateDir()
-        m_dir = Path.Combine(Path.GetTempPath(), "prisarex-app-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(m_dir)
+        m_dir = DossierTemporaire("prisarex-app-")
     End Sub
 
     <TearDown>
@@ -30,24 +20,6 @@ Public Class AppTests
 
     Private Shared Function ModuleMain(ByVal name As String) As MethodInfo
         Return GetType(DblApp).Assembly.GetType("prisarex.Main").GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Static)
-    End Function
-
-    Private Shared Function Textes(ByVal c As Control) As List(Of String)
-        Dim l As New List(Of String)
-        l.Add(c.Text)
-        For Each e As Control In c.Controls
-            l.AddRange(Textes(e))
-        Next
-        Return l
-    End Function
-
-    Private Shared Function Trouver(Of T As Control)(ByVal c As Control) As T
-        If TypeOf c Is T Then Return DirectCast(c, T)
-        For Each e As Control In c.Controls
-            Dim r As T = Trouver(Of T)(e)
-            If r IsNot Nothing Then Return r
-        Next
-        Return Nothing
     End Function
 
 #Region "Main form"
@@ -106,19 +78,13 @@ Public Class AppTests
             Assert.That(vp.Visible, [Is].True)
             Dim pmenu As Control = vp.Controls.Find("pmenu", True).Single()
             Assert.That(pmenu.Visible, [Is].True)
-            Dim t As List(Of String) = Textes(pmenu)
+            Dim t As List(Of String) = Textes(pmenu, True)
             Assert.That(t, Has.Member(dbl.Projet.Nom))
-            Assert.That(t, Has.Member(GetMenuText("menu_FileLoader")))
+            Assert.That(t, Has.Member(Ressource("menu_FileLoader")))
         Finally
             m_timer.Dispose()
-            If frm IsNot Nothing Then
-                frm.Close()
-                frm.Dispose()
-            End If
-            If dbl IsNot Nothing Then
-                If dbl.Projet IsNot Nothing Then dbl.Projet.Dispose()
-                dbl.Dispose()
-            End If
+            FermerFenetre(frm)
+            LibererApp(dbl)
             If Not existait Then
                 Directory.Delete(userDir, True)
             Else
@@ -154,10 +120,6 @@ Public Class AppTests
                            End Sub
         t.Start()
         Return l
-    End Function
-
-    Private Shared Function GetMenuText(ByVal key As String) As String
-        Return New Resources.ResourceManager("prisarex.Resources", GetType(DblApp).Assembly).GetString(key)
     End Function
 
 #End Region
@@ -214,10 +176,6 @@ Public Class AppTests
 
 #Region "FinalizeSetup"
 
-    Private Function AppDansDossier(ByVal userDir As String) As DblApp
-        Return DirectCast(Activator.CreateInstance(GetType(DblApp), BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Object() {userDir}, Nothing), DblApp)
-    End Function
-
     Private Shared Sub FinalizeSetup(ByVal dbl As DblApp)
         ModuleMain("FinalizeSetup").Invoke(Nothing, New Object() {dbl})
     End Sub
@@ -271,26 +229,15 @@ Public Class AppTests
     <Test>
     Public Sub AutoCorrectionNormalisesNamesAddressesTownsAndMovesCedex()
         Dim src As String = Path.Combine(m_dir, "clients.txt")
-        File.WriteAllText(src, "Prenom" & vbTab & "Adresse" & vbTab & "CP" & vbTab & "Ville" & vbTab & "Cedex" & vbCrLf &
-                               "jean" & vbTab & "12 r  de la paix" & vbTab & "69002" & vbTab & "Lyon Cedex 02" & vbTab & vbCrLf &
-                               "MARIE" & vbTab & "5 avenue Foch" & vbTab & "75016" & vbTab & "PARIS" & vbTab & vbCrLf, System.Text.Encoding.GetEncoding(1252))
+        EcrireFichierTexte(src, "Prenom" & vbTab & "Adresse" & vbTab & "CP" & vbTab & "Ville" & vbTab & "Cedex", {
+                               "jean" & vbTab & "12 r  de la paix" & vbTab & "69002" & vbTab & "Lyon Cedex 02" & vbTab,
+                               "MARIE" & vbTab & "5 avenue Foch" & vbTab & "75016" & vbTab & "PARIS" & vbTab})
         Dim userDir As String = Path.Combine(m_dir, "Prisarex")
         Directory.CreateDirectory(userDir)
         Using dbl As DblApp = AppDansDossier(userDir)
             Using prj As DblProjet = dbl.CreateProject(DblDbConnectInfo.CreateFromFile(Path.Combine(m_dir, "essai.dbl")), False)
-                Dim st As DblDatafileLoaderStruct = DblDatafileLoader.LireStructure(src).Single()
                 Dim ids As DblFieldId() = {DblFieldId.Prénom, DblFieldId.Adr1, DblFieldId.CodePostal, DblFieldId.Ville, DblFieldId.Cedex}
-                Dim par As New DblDatafileLoaderParameters()
-                par.file = src
-                par.datasource = st.Name
-                par.name = "clients"
-                par.struct = New List(Of DblFieldInfo)
-                For i As Integer = 0 To ids.Length - 1
-                    Dim fi As New DblFieldInfo(st.Columns(i), st.Columns(i), ids(i))
-                    fi.Ordinal = i
-                    par.struct.Add(fi)
-                Next
-                Dim f As DblDatafile = prj.ImporterFichier(par, Nothing)
+                Dim f As DblDatafile = prj.ImporterFichier(ParametresImport(src, "clients", ids), Nothing)
 
                 Dim wrk As New DblNormePostaleWorker(f, False, DblCorrectionOptionsCasse.MajLettre1, DblCorrectionOptionsCasse.Majuscules)
                 Dim bgw As New System.ComponentModel.BackgroundWorker()

@@ -1,6 +1,3 @@
-Imports System.IO
-Imports prisarex
-
 ''' <summary>
 ''' The core's own rules (002, 003): edit distance, the comparison settings and the column-name
 ''' associations.
@@ -12,8 +9,7 @@ Public Class CoreTests
 
     <SetUp>
     Public Sub CreateUserDir()
-        m_dir = Path.Combine(Path.GetTempPath(), "prisarex-core-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(m_dir)
+        m_dir = DossierTemporaire("prisarex-core-")
     End Sub
 
     <TearDown>
@@ -204,8 +200,7 @@ Public Class CoreDbTests
 
     <SetUp>
     Public Sub CreateUserDir()
-        m_dir = Path.Combine(Path.GetTempPath(), "prisarex-coredb-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(m_dir)
+        m_dir = DossierTemporaire("prisarex-coredb-")
         m_path = Path.Combine(m_dir, "essai.dbl")
         m_ctrl = New DblController(m_dir)
     End Sub

@@ -1,10 +1,3 @@
-Imports System.Data.Common
-Imports System.IO
-Imports System.IO.Compression
-Imports System.Linq
-Imports System.Text
-Imports prisarex
-
 ''' <summary>
 ''' trig's database connections (TDbOleDbJetConnection, TDbOleDbConnection, TDbOleDbExcelReader),
 ''' with the Jet/ACE stand-in of stubs/ behind them (registered in App.config).
@@ -17,8 +10,7 @@ Public Class DbTests
 
     <SetUp>
     Public Sub SetUp()
-        m_dir = Path.Combine(Path.GetTempPath(), "dbtests_" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(m_dir)
+        m_dir = DossierTemporaire("dbtests_")
         m_db = Path.Combine(m_dir, "projet.dbl")
         ' an empty file is an empty database
         File.Create(m_db).Close()

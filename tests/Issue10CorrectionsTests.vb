@@ -1,11 +1,3 @@
-Imports System.IO
-Imports System.Linq
-Imports System.Reflection
-Imports System.Threading
-Imports System.Windows.Forms
-Imports prisarex
-Imports prisarex.ui
-
 ''' <summary>
 ''' The corrections of a loaded file (issue 10), each started from its left-panel item under the
 ''' file's "corrections" heading in the main form, on a file imported as the program imports one:
@@ -25,94 +17,33 @@ Public Class Issue10CorrectionsTests
     Private Shared ReadOnly Colonnes As String() = {"Civilite", "Prenom", "Nom", "Adresse", "CP", "Ville"}
     Private Shared ReadOnly Ids As DblFieldId() = {DblFieldId.Civilité, DblFieldId.Prénom, DblFieldId.Nom, DblFieldId.Adr1, DblFieldId.CodePostal, DblFieldId.Ville}
 
-    ''' <summary>
-    ''' Background jobs post their events to the sync context of the thread that starts them; under
-    ''' NUnit they are queued and run on the test thread while it waits, as the form's message loop
-    ''' runs them in the program.
-    ''' </summary>
-    Private Class FileAttente
-        Inherits SynchronizationContext
-
-        Private ReadOnly m_q As New Concurrent.ConcurrentQueue(Of Action)
-
-        Public Overrides Sub Post(ByVal d As SendOrPostCallback, ByVal state As Object)
-            m_q.Enqueue(Sub() d(state))
-        End Sub
-
-        Public Overrides Function CreateCopy() As SynchronizationContext
-            Return Me
-        End Function
-
-        Public Sub Executer()
-            Dim a As Action = Nothing
-            While m_q.TryDequeue(a)
-                a()
-            End While
-        End Sub
-    End Class
-
     <SetUp>
     Public Sub Preparer()
-        m_dir = Path.Combine(Path.GetTempPath(), "prisarex-i10-" & Guid.NewGuid().ToString("N"))
+        m_dir = DossierTemporaire("prisarex-i10-")
         Directory.CreateDirectory(Path.Combine(m_dir, "Prisarex"))
         m_ctx = SynchronizationContext.Current
-        WindowsFormsSynchronizationContext.AutoInstall = False
-        m_queue = New FileAttente()
-        SynchronizationContext.SetSynchronizationContext(m_queue)
+        m_queue = InstallerFileAttente()
         DblApp.SetCurrentTheme()
-        m_dbl = DirectCast(Activator.CreateInstance(GetType(DblApp), BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Object() {Path.Combine(m_dir, "Prisarex")}, Nothing), DblApp)
+        m_dbl = AppDansDossier(Path.Combine(m_dir, "Prisarex"))
         ' the message boxes (confirmation, end of job) are answered "yes"; their texts are kept
         m_dialogues = New List(Of String)
-        m_timer = New System.Windows.Forms.Timer()
-        m_timer.Interval = 100
-        AddHandler m_timer.Tick, Sub()
-                                     For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
-                                         m_dialogues.Add(String.Join(" | ", Textes(f)))
-                                         f.DialogResult = DialogResult.Yes
-                                     Next
-                                 End Sub
-        m_timer.Start()
+        m_timer = MinuterieDialogues(100, Sub(f)
+                                              m_dialogues.Add(String.Join(" | ", Textes(f)))
+                                              f.DialogResult = DialogResult.Yes
+                                          End Sub)
     End Sub
 
     <TearDown>
     Public Sub Terminer()
         If m_timer IsNot Nothing Then m_timer.Dispose()
-        If m_frm IsNot Nothing Then
-            m_frm.Close()
-            m_frm.Dispose()
-            m_frm = Nothing
-        End If
-        If m_dbl IsNot Nothing Then
-            If m_dbl.Projet IsNot Nothing Then m_dbl.Projet.Dispose()
-            m_dbl.Dispose()
-        End If
-        WindowsFormsSynchronizationContext.AutoInstall = True
-        SynchronizationContext.SetSynchronizationContext(m_ctx)
-        Try
-            Directory.Delete(m_dir, True)
-        Catch ex As IOException
-        End Try
+        FermerFenetre(m_frm)
+        m_frm = Nothing
+        LibererApp(m_dbl)
+        RetirerFileAttente(m_ctx)
+        SupprimerDossier(m_dir)
     End Sub
 
 #Region "Helpers"
-
-    Private Shared Function Textes(ByVal c As Control) As List(Of String)
-        Dim l As New List(Of String)
-        If Not String.IsNullOrEmpty(c.Text) Then l.Add(c.Text)
-        For Each e As Control In c.Controls
-            l.AddRange(Textes(e))
-        Next
-        Return l
-    End Function
-
-    Private Shared Function Tous(Of T As Control)(ByVal c As Control) As List(Of T)
-        Dim l As New List(Of T)
-        If TypeOf c Is T Then l.Add(DirectCast(c, T))
-        For Each e As Control In c.Controls
-            l.AddRange(Tous(Of T)(e))
-        Next
-        Return l
-    End Function
 
     ''' <summary>
     ''' Opens a new project in the main form as Main does, then imports the rows (tab-separated, the
@@ -124,24 +55,11 @@ Public Class Issue10CorrectionsTests
 
     Private Function OuvrirFichier(ByVal cols As String(), ByVal fids As DblFieldId(), ByVal lignes As String()) As DblDatafile
         Dim src As String = Path.Combine(m_dir, "clients.txt")
-        File.WriteAllText(src, String.Join(vbTab, cols) & vbCrLf & String.Join(vbCrLf, lignes) & vbCrLf, System.Text.Encoding.GetEncoding(1252))
+        EcrireFichierTexte(src, String.Join(vbTab, cols), lignes)
         Dim prjPath As String = Path.Combine(m_dir, "essai.dbl")
         m_dbl.CreateProject(DblDbConnectInfo.CreateFromFile(prjPath), False).Dispose()
-        m_frm = New DblMainForm()
-        Assert.That(m_frm.DblInitialiser(m_dbl, prjPath), [Is].True)
-        Application.DoEvents()
-        Assert.That(m_dbl.Projet.Path, [Is].EqualTo(prjPath))
-        Dim st As DblDatafileLoaderStruct = DblDatafileLoader.LireStructure(src).Single()
-        Dim par As New DblDatafileLoaderParameters()
-        par.file = src
-        par.datasource = st.Name
-        par.name = "clients"
-        par.struct = New List(Of DblFieldInfo)
-        For i As Integer = 0 To fids.Length - 1
-            Dim fi As New DblFieldInfo(st.Columns(i), st.Columns(i), fids(i))
-            fi.Ordinal = i
-            par.struct.Add(fi)
-        Next
+        m_frm = OuvrirFenetrePrincipale(m_dbl, prjPath)
+        Dim par As DblDatafileLoaderParameters = ParametresImport(src, "clients", fids)
         Dim wrk As New DblFileLoaderWorker(m_dbl.Projet, par)
         wrk.Execute(New DblWorkerHelper(wrk, New System.ComponentModel.BackgroundWorker()))
         Application.DoEvents()
@@ -176,16 +94,6 @@ Public Class Issue10CorrectionsTests
         Dim bt As Button = Tous(Of Button)(cmd).First(Function(b) b.Text = cmd.DblAcceptButtonText)
         Assert.That(bt.Enabled, [Is].True, "bouton d'acceptation désactivé")
         bt.PerformClick()
-    End Sub
-
-    Private Sub Attendre(ByVal cond As Func(Of Boolean))
-        Dim fin As Date = Date.Now.AddSeconds(30)
-        Do Until cond() OrElse Date.Now > fin
-            m_queue.Executer()
-            Application.DoEvents()
-            Thread.Sleep(5)
-        Loop
-        Assert.That(cond(), [Is].True, "délai dépassé")
     End Sub
 
     Private Shared Function Ligne(ByVal f As DblDatafile, ByVal id As DblFieldId, ByVal valeur As String) As DataRow
@@ -229,12 +137,12 @@ Public Class Issue10CorrectionsTests
 
     Private Sub CorrectionAuto(ByVal proteger As Boolean)
         Dim v As DblCorrectionAutoView = Ouvrir(Of DblCorrectionAutoView)()
-        DirectCast(v.Controls.Find("optCsPrenom1", True).Single(), RadioButton).Checked = True
-        DirectCast(v.Controls.Find("optCsAdr1", True).Single(), RadioButton).Checked = True
-        DirectCast(v.Controls.Find("chkProtectUserChanges", True).Single(), CheckBox).Checked = proteger
+        Trouver(Of RadioButton)(v, "optCsPrenom1").Checked = True
+        Trouver(Of RadioButton)(v, "optCsAdr1").Checked = True
+        Trouver(Of CheckBox)(v, "chkProtectUserChanges").Checked = proteger
         Accepter(v)
         ' the confirmation, then the end-of-job message
-        Attendre(Function() m_dialogues.Count >= 2 AndAlso Not v.DblTraitementEnCours)
+        m_queue.Attendre(Function() m_dialogues.Count >= 2 AndAlso Not v.DblTraitementEnCours, 30)
     End Sub
 
     ''' <summary>
@@ -411,10 +319,6 @@ Public Class Issue10CorrectionsTests
 
 #Region "Towns and postcodes"
 
-    Private Shared Function Champ(Of T)(ByVal o As Object, ByVal nom As String) As T
-        Return DirectCast(o.GetType().GetField(nom, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public).GetValue(o), T)
-    End Function
-
     ''' <summary>
     ''' The grid of town/postcode pairs filtered on "only the communes to correct" shows "PARIS 15"
     ''' (75015) alone; selecting it fills the side list with the reference towns of department 75
@@ -428,8 +332,8 @@ Public Class Issue10CorrectionsTests
             "M." & vbTab & "paul" & vbTab & "MARTIN" & vbTab & "2 rue Lecourbe" & vbTab & "75015" & vbTab & "PARIS 15",
             "MME" & vbTab & "marie" & vbTab & "DURAND" & vbTab & "3 rue Foch" & vbTab & "69002" & vbTab & "LYON")
         Dim v As DblCorrectionCommunesView = Ouvrir(Of DblCorrectionCommunesView)()
-        Dim dgvFile As DataGridView = DirectCast(v.Controls.Find("dgvFile", True).Single(), DataGridView)
-        Dim dgvRef As DataGridView = DirectCast(v.Controls.Find("dgvRef", True).Single(), DataGridView)
+        Dim dgvFile As DataGridView = Trouver(Of DataGridView)(v, "dgvFile")
+        Dim dgvRef As DataGridView = Trouver(Of DataGridView)(v, "dgvRef")
         Assert.That(dgvFile.Rows.Count, [Is].EqualTo(2))
 
         Dim chk As CheckBox = Champ(Of CheckBox)(v, "_chkFiltreInsee")
@@ -441,7 +345,7 @@ Public Class Issue10CorrectionsTests
         Assert.That(row.Cells("dgcFileCount").Value, [Is].EqualTo(2))
 
         dgvFile.CurrentCell = row.Cells("dgcFileVille")
-        Attendre(Function() dgvRef.Rows.Count > 0)
+        m_queue.Attendre(Function() dgvRef.Rows.Count > 0, 30)
         Dim noms As List(Of String) = dgvRef.Rows.Cast(Of DataGridViewRow)().Select(Function(x) CStr(x.Cells("dgcRefVille").Value)).ToList()
         Assert.That(noms(0), [Is].EqualTo("Paris"))
         GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(dgvRef, New Object() {EventArgs.Empty})
@@ -473,14 +377,14 @@ Public Class Issue10CorrectionsTests
             "M." & vbTab & "paul" & vbTab & "MARTIN" & vbTab & "2 rue Cler" & vbTab & "75007" & vbTab & "PRIS",
             "MME" & vbTab & "marie" & vbTab & "DURAND" & vbTab & "3 rue Foch" & vbTab & "6902" & vbTab & "LYON")
         Dim v As DblCorrectionCommunesView = Ouvrir(Of DblCorrectionCommunesView)()
-        Dim dgvFile As DataGridView = DirectCast(v.Controls.Find("dgvFile", True).Single(), DataGridView)
-        Dim dgvRef As DataGridView = DirectCast(v.Controls.Find("dgvRef", True).Single(), DataGridView)
+        Dim dgvFile As DataGridView = Trouver(Of DataGridView)(v, "dgvFile")
+        Dim dgvRef As DataGridView = Trouver(Of DataGridView)(v, "dgvRef")
         Dim ligneDe As Func(Of String, DataGridViewRow) = Function(ville) dgvFile.Rows.Cast(Of DataGridViewRow)().Single(Function(x) CStr(x.Cells("dgcFileVille").Value) = ville)
 
         dgvFile.CurrentCell = ligneDe("PARIS 15").Cells("dgcFileVille")
         Assert.That(dgvFile.IsCurrentCellInEditMode, [Is].True)
         dgvFile.EditingControl.Text = "par"
-        Attendre(Function() dgvRef.Rows.Count = 1)
+        m_queue.Attendre(Function() dgvRef.Rows.Count = 1, 30)
         Assert.That(dgvRef.Rows(0).Cells("dgcRefVille").Value, [Is].EqualTo("Paris"))
         dgvFile.EditingControl.Text = "PARIS"
         Assert.That(dgvFile.EndEdit(), [Is].True)

@@ -1,11 +1,3 @@
-Imports System.IO
-Imports System.Linq
-Imports System.Reflection
-Imports System.Threading
-Imports System.Windows.Forms
-Imports prisarex
-Imports prisarex.ui
-
 ''' <summary>
 ''' Duplicates inside one file (Dedou): the search view and its worker, the review grid and its
 ''' commands, and the score details of dev mode, driven through the main form as the user runs
@@ -27,64 +19,31 @@ Public Class Issue11DedouTests
     Private m_repondre As Func(Of Form, Boolean)
 
     ''' <summary>
-    ''' Mono's WindowsFormsSynchronizationContext posts to a control made by the first thread that
-    ''' used it (possibly another test's): the job's events are queued here and run on the test
-    ''' thread by Attendre, as the form's message loop runs them in the program.
-    ''' </summary>
-    Private Class FileAttente
-        Inherits SynchronizationContext
-
-        Private ReadOnly m_q As New Concurrent.ConcurrentQueue(Of Action)
-
-        Public Overrides Sub Post(ByVal d As SendOrPostCallback, ByVal state As Object)
-            m_q.Enqueue(Sub() d(state))
-        End Sub
-
-        Public Overrides Function CreateCopy() As SynchronizationContext
-            Return Me
-        End Function
-
-        Public Sub Executer()
-            Dim a As Action = Nothing
-            While m_q.TryDequeue(a)
-                a()
-            End While
-        End Sub
-    End Class
-
-    ''' <summary>
     ''' The main form as Main opens it, in dev mode (swe4wuw4.xml in the user folder), with a new
     ''' project; the file clients.txt (Dupont and Dupond, near-identical, and Arnaud) is imported
     ''' into it as the loader does.
     ''' </summary>
     <SetUp>
     Public Sub Ouvrir()
-        m_dir = Path.Combine(Path.GetTempPath(), "prisarex-i11-" & Guid.NewGuid().ToString("N"))
+        m_dir = DossierTemporaire("prisarex-i11-")
         Dim userDir As String = Path.Combine(m_dir, "Prisarex")
         Directory.CreateDirectory(userDir)
         File.WriteAllText(Path.Combine(userDir, "swe4wuw4.xml"), "<config/>")
         m_ctx = SynchronizationContext.Current
-        WindowsFormsSynchronizationContext.AutoInstall = False
-        m_queue = New FileAttente()
-        SynchronizationContext.SetSynchronizationContext(m_queue)
+        m_queue = InstallerFileAttente()
 
         ' a dialog would wait for a user: it is answered and its texts kept
         m_repondre = Nothing
         m_dialogues = New List(Of String)
-        m_timer = New System.Windows.Forms.Timer()
-        m_timer.Interval = 100
-        AddHandler m_timer.Tick, Sub()
-                                     For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
-                                         If m_repondre IsNot Nothing AndAlso m_repondre(f) Then Continue For
-                                         m_dialogues.Add(String.Join(" | ", Textes(f)))
-                                         Dim ok As Button = Tous(Of Button)(f).FirstOrDefault(Function(b) b.DialogResult = DialogResult.OK OrElse b.DialogResult = DialogResult.Yes)
-                                         If ok IsNot Nothing Then ok.PerformClick() Else f.DialogResult = DialogResult.OK
-                                     Next
-                                 End Sub
-        m_timer.Start()
+        m_timer = MinuterieDialogues(100, Sub(f)
+                                              If m_repondre IsNot Nothing AndAlso m_repondre(f) Then Return
+                                              m_dialogues.Add(String.Join(" | ", Textes(f)))
+                                              Dim ok As Button = Tous(Of Button)(f).FirstOrDefault(Function(b) b.DialogResult = DialogResult.OK OrElse b.DialogResult = DialogResult.Yes)
+                                              If ok IsNot Nothing Then ok.PerformClick() Else f.DialogResult = DialogResult.OK
+                                          End Sub)
 
         DblApp.SetCurrentTheme()
-        m_dbl = DirectCast(Activator.CreateInstance(GetType(DblApp), BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Object() {userDir}, Nothing), DblApp)
+        m_dbl = AppDansDossier(userDir)
         Dim prjPath As String = Path.Combine(m_dir, "essai.dbl")
         m_dbl.CreateProject(DblDbConnectInfo.CreateFromFile(prjPath), False).Dispose()
         m_frm = New DblMainForm()
@@ -93,87 +52,29 @@ Public Class Issue11DedouTests
         m_vp = Trouver(Of DblMainViewVPanel)(m_frm)
 
         Dim src As String = Path.Combine(m_dir, "clients.txt")
-        File.WriteAllText(src, "Prenom" & vbTab & "Nom" & vbTab & "Adresse" & vbTab & "CP" & vbTab & "Ville" & vbCrLf &
-                               "Jean" & vbTab & "Dupont" & vbTab & "12 rue des Lilas" & vbTab & "75011" & vbTab & "Paris" & vbCrLf &
-                               "Paul" & vbTab & "Arnaud" & vbTab & "5 avenue Foch" & vbTab & "69002" & vbTab & "Lyon" & vbCrLf &
-                               "Jean" & vbTab & "Dupond" & vbTab & "12 r des Lilas" & vbTab & "75011" & vbTab & "PARIS" & vbCrLf, System.Text.Encoding.GetEncoding(1252))
-        Dim st As DblDatafileLoaderStruct = DblDatafileLoader.LireStructure(src).Single()
+        EcrireFichierTexte(src, "Prenom" & vbTab & "Nom" & vbTab & "Adresse" & vbTab & "CP" & vbTab & "Ville", {
+                               "Jean" & vbTab & "Dupont" & vbTab & "12 rue des Lilas" & vbTab & "75011" & vbTab & "Paris",
+                               "Paul" & vbTab & "Arnaud" & vbTab & "5 avenue Foch" & vbTab & "69002" & vbTab & "Lyon",
+                               "Jean" & vbTab & "Dupond" & vbTab & "12 r des Lilas" & vbTab & "75011" & vbTab & "PARIS"})
         Dim ids As DblFieldId() = {DblFieldId.Prénom, DblFieldId.Nom, DblFieldId.Adr1, DblFieldId.CodePostal, DblFieldId.Ville}
-        Dim par As New DblDatafileLoaderParameters()
-        par.file = src
-        par.datasource = st.Name
-        par.name = "clients"
-        par.struct = New List(Of DblFieldInfo)
-        For i As Integer = 0 To ids.Length - 1
-            Dim fi As New DblFieldInfo(st.Columns(i), st.Columns(i), ids(i))
-            fi.Ordinal = i
-            par.struct.Add(fi)
-        Next
-        m_f = m_dbl.Projet.ImporterFichier(par, Nothing)
-        Attendre(Function() True)
+        m_f = m_dbl.Projet.ImporterFichier(ParametresImport(src, "clients", ids), Nothing)
+        m_queue.Attendre(Function() True, 60, True)
         Assert.That(m_dialogues, [Is].Empty)
     End Sub
 
     <TearDown>
     Public Sub Fermer()
         Try
-            If m_frm IsNot Nothing Then
-                m_frm.Close()
-                m_frm.Dispose()
-            End If
+            FermerFenetre(m_frm)
             If m_timer IsNot Nothing Then m_timer.Dispose()
-            If m_dbl IsNot Nothing Then
-                If m_dbl.Projet IsNot Nothing Then m_dbl.Projet.Dispose()
-                m_dbl.Dispose()
-            End If
+            LibererApp(m_dbl)
         Finally
-            WindowsFormsSynchronizationContext.AutoInstall = True
-            SynchronizationContext.SetSynchronizationContext(m_ctx)
-            Try
-                Directory.Delete(m_dir, True)
-            Catch ex As IOException
-            End Try
+            RetirerFileAttente(m_ctx)
+            SupprimerDossier(m_dir)
         End Try
     End Sub
 
 #Region "Helpers"
-
-    Private Shared Function Textes(ByVal c As Control) As List(Of String)
-        Dim l As New List(Of String)
-        If Not String.IsNullOrEmpty(c.Text) Then l.Add(c.Text)
-        For Each e As Control In c.Controls
-            l.AddRange(Textes(e))
-        Next
-        Return l
-    End Function
-
-    Private Shared Function Tous(Of T As Control)(ByVal c As Control) As List(Of T)
-        Dim l As New List(Of T)
-        If TypeOf c Is T Then l.Add(DirectCast(c, T))
-        For Each e As Control In c.Controls
-            l.AddRange(Tous(Of T)(e))
-        Next
-        Return l
-    End Function
-
-    Private Shared Function Trouver(Of T As Control)(ByVal c As Control) As T
-        Return Tous(Of T)(c).FirstOrDefault()
-    End Function
-
-    Private Shared Function Nomme(Of T As Control)(ByVal c As Control, ByVal name As String) As T
-        Return DirectCast(c.Controls.Find(name, True).Single(), T)
-    End Function
-
-    Private Sub Attendre(ByVal cond As Func(Of Boolean))
-        Dim fin As Date = Date.Now.AddSeconds(60)
-        Do
-            m_queue.Executer()
-            Application.DoEvents()
-            If cond() Then Exit Do
-            Thread.Sleep(5)
-        Loop Until Date.Now > fin
-        Assert.That(cond(), [Is].True, "délai dépassé")
-    End Sub
 
     Private Function Nom() As String
         Return m_f(DblFieldId.Nom).ColumnName
@@ -187,14 +88,14 @@ Public Class Issue11DedouTests
         m_vp.DblOpenView(New DblDedouTraitementViewDescr(m_f), DblViewOpenMode.VrcClicked)
         Dim v As DblView = m_vp.DblCurrentView
         Assert.That(v, [Is].InstanceOf(Of DblDedouTraitementView))
-        Dim scc As DblScoreConfigCtl = Nomme(Of DblScoreConfigCtl)(v, "scc")
+        Dim scc As DblScoreConfigCtl = Trouver(Of DblScoreConfigCtl)(v, "scc")
         ' the minimum score is shown (setting ddblEnableScoreFilter)
         scc.DblValue1Visible = True
         scc.DblValue1 = sc1
         scc.DblValue2 = sc2
-        Dim cmd As DblCommandsCtl = Nomme(Of DblCommandsCtl)(v, "cmd")
+        Dim cmd As DblCommandsCtl = Trouver(Of DblCommandsCtl)(v, "cmd")
         Tous(Of Button)(cmd).Single(Function(b) b.Text = cmd.DblAcceptButtonText).PerformClick()
-        Attendre(Function() TypeOf m_vp.DblCurrentView Is DblDedouPointageView)
+        m_queue.Attendre(Function() TypeOf m_vp.DblCurrentView Is DblDedouPointageView, 60, True)
         Return m_vp.DblCurrentView
     End Function
 
@@ -205,7 +106,7 @@ Public Class Issue11DedouTests
     End Function
 
     Private Shared Function Grille(ByVal v As DblView) As DblDedouGrid
-        Return Nomme(Of DblDedouGrid)(v, "dctl")
+        Return Trouver(Of DblDedouGrid)(v, "dctl")
     End Function
 
     Private Shared Function Barre(ByVal g As DblDedouGrid) As ToolStrip
@@ -221,15 +122,15 @@ Public Class Issue11DedouTests
     Private Sub Filtrer(ByVal g As DblDedouGrid, ByVal ParamArray opts As String())
         Dim ctl As Control = Barre(g).Items.OfType(Of ToolStripDropDownButton)().Select(Function(b) b.DropDown.Items.OfType(Of ToolStripControlHost)().Select(Function(h) h.Control).FirstOrDefault()).Single(Function(c) TypeOf c Is DblDedupRecFilterCtl)
         For Each opt As String In opts
-            Nomme(Of RadioButton)(ctl, opt).Checked = True
-            Attendre(Function() True)
+            Trouver(Of RadioButton)(ctl, opt).Checked = True
+            m_queue.Attendre(Function() True, 60, True)
         Next
     End Sub
 
     Private Sub Trier(ByVal g As DblDedouGrid, ByVal so As DblDedupSortOrder)
         Dim cb As ToolStripComboBox = Barre(g).Items.OfType(Of ToolStripComboBox)().Single()
         cb.SelectedItem = cb.Items.Cast(Of trig.TNamedValue)().Single(Function(n) CInt(n.Value) = CInt(so))
-        Attendre(Function() True)
+        m_queue.Attendre(Function() True, 60, True)
     End Sub
 
     ''' <summary>Selects the rows of the named records, as the user does with Ctrl+click.</summary>
@@ -238,7 +139,7 @@ Public Class Issue11DedouTests
         For Each n As String In noms
             g.dgv.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(DirectCast(r.DataBoundItem, DataRowView)(Nom())) = n).Selected = True
         Next
-        Attendre(Function() True)
+        m_queue.Attendre(Function() True, 60, True)
     End Sub
 
     ''' <summary>A toolbar button of the grid, by its text.</summary>
@@ -258,10 +159,10 @@ Public Class Issue11DedouTests
 
     ''' <summary>Clicks the review view's apply button (or its cancel button).</summary>
     Private Sub Valider(ByVal v As DblView, ByVal accept As Boolean)
-        Dim cmd As DblCommandsCtl = Nomme(Of DblCommandsCtl)(v, "cmd")
+        Dim cmd As DblCommandsCtl = Trouver(Of DblCommandsCtl)(v, "cmd")
         Dim b As List(Of Button) = Tous(Of Button)(cmd).Where(Function(x) x.Visible).ToList()
         b(If(accept, 0, 1)).PerformClick()
-        Attendre(Function() True)
+        m_queue.Attendre(Function() True, 60, True)
     End Sub
 
     ''' <summary>
@@ -271,14 +172,14 @@ Public Class Issue11DedouTests
     Private Sub Faire(ByVal v As DblView, ByVal init As Dictionary(Of String, String), ByVal action As Action, ByVal ParamArray attendus As Dictionary(Of String, String)())
         Dim g As DblDedouGrid = Grille(v)
         action()
-        Attendre(Function() True)
+        m_queue.Attendre(Function() True, 60, True)
         Assert.That(v.DblState, [Is].EqualTo(DblViewState.Modified))
         Assert.That(Etat(), [Is].EquivalentTo(init), "rien n'est enregistré avant d'appliquer")
         Valider(v, True)
         Assert.That(attendus, Has.Some.EquivalentTo(Etat()))
         Assert.That(Defaire(g).Enabled, [Is].True)
         Defaire(g).PerformClick()
-        Attendre(Function() True)
+        m_queue.Attendre(Function() True, 60, True)
         Assert.That(Etat(), [Is].EquivalentTo(init))
     End Sub
 
@@ -313,8 +214,7 @@ Public Class Issue11DedouTests
         ' groups, one group found
         m_vp.DblOpenView(New DblFileViewDescr(m_f), DblViewOpenMode.VrcClicked)
         Dim stats As DataGridView = DirectCast(m_vp.DblCurrentView.Controls.Find("stddbl", True).Single().Controls("dgv"), DataGridView)
-        Dim res As New Resources.ResourceManager("prisarex.Resources", GetType(DblApp).Assembly)
-        Dim courant = Function(cle As String) stats.Rows.Cast(Of DataGridViewRow)().Where(Function(r) CStr(r.Cells(0).Value) = res.GetString(cle)).Select(Function(r) Convert.ToInt32(r.Cells(2).Value)).ToList()
+        Dim courant = Function(cle As String) stats.Rows.Cast(Of DataGridViewRow)().Where(Function(r) CStr(r.Cells(0).Value) = Ressource(cle)).Select(Function(r) Convert.ToInt32(r.Cells(2).Value)).ToList()
         Assert.That(courant("file_stat_found"), [Is].EqualTo({1, 1}))
         Assert.That(courant("file_stat_undet"), [Is].EqualTo({1, 0}))
         Assert.That(courant("file_stat_nf"), [Is].EqualTo({1}))
@@ -409,7 +309,7 @@ Public Class Issue11DedouTests
         Dim avant As List(Of String) = Lignes(g)
         Choisir(g, "Dupond")
         Commande(g, Menu(g, "mnuRemoveFromGroup").Text).PerformClick()
-        Attendre(Function() True)
+        m_queue.Attendre(Function() True, 60, True)
         Assert.That(Lignes(g), [Is].Not.EqualTo(avant))
 
         Valider(v, False)
@@ -440,7 +340,7 @@ Public Class Issue11DedouTests
                      End Function
         Choisir(g, "Dupond")
         Menu(g, "mnuEdit").PerformClick()
-        Attendre(Function() True)
+        m_queue.Attendre(Function() True, 60, True)
 
         Assert.That(vu, [Is].True)
         Assert.That(m_f.Cn.ExecuteScalar(String.Format("select {0} from {1} where {2} = 'Dupond'", ville.ColumnName, m_f.Table, Nom())), [Is].EqualTo("Paris"))
@@ -463,7 +363,7 @@ Public Class Issue11DedouTests
         Assert.That(details.Available, [Is].True)
 
         details.PerformClick()
-        Attendre(Function() m_dialogues.Count > 0)
+        m_queue.Attendre(Function() m_dialogues.Count > 0, 60, True)
 
         Dim score As Integer = m_f.Cn.ExecuteScalarInteger("select score_ref from " & m_f.TableDdbl & " where rtype = 2")
         Assert.That(m_dialogues.Single(), Does.Contain(String.Format("Score: {0}%", score)))

@@ -1,11 +1,3 @@
-Imports System.IO
-Imports System.Linq
-Imports System.Reflection
-Imports System.Threading
-Imports System.Windows.Forms
-Imports prisarex
-Imports prisarex.ui
-
 ''' <summary>
 ''' A file against a reference file (Dedup): the search from its view, and the review grid with
 ''' its commands, driven through the main form as the user runs them.
@@ -21,12 +13,9 @@ Public Class Issue12DedupTests
 
     <SetUp>
     Public Sub Preparer()
-        m_dir = Path.Combine(Path.GetTempPath(), "prisarex-i12-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(m_dir)
+        m_dir = DossierTemporaire("prisarex-i12-")
         m_ctx = SynchronizationContext.Current
-        WindowsFormsSynchronizationContext.AutoInstall = False
-        m_file = New FileAttente()
-        SynchronizationContext.SetSynchronizationContext(m_file)
+        m_file = InstallerFileAttente()
         DblApp.SetCurrentTheme()
     End Sub
 
@@ -36,55 +25,13 @@ Public Class Issue12DedupTests
             m_frm.Dispose()
             m_frm = Nothing
         End If
-        If m_dbl IsNot Nothing Then
-            If m_dbl.Projet IsNot Nothing Then m_dbl.Projet.Dispose()
-            m_dbl.Dispose()
-            m_dbl = Nothing
-        End If
-        WindowsFormsSynchronizationContext.AutoInstall = True
-        SynchronizationContext.SetSynchronizationContext(m_ctx)
-        Try
-            Directory.Delete(m_dir, True)
-        Catch ex As IOException
-        End Try
+        LibererApp(m_dbl)
+        m_dbl = Nothing
+        RetirerFileAttente(m_ctx)
+        SupprimerDossier(m_dir)
     End Sub
 
 #Region "Helpers"
-
-    ''' <summary>
-    ''' The background job's events are queued and run on the test thread by Attendre, as the
-    ''' form's message loop runs them in the program (see UiTests).
-    ''' </summary>
-    Private Class FileAttente
-        Inherits SynchronizationContext
-
-        Private ReadOnly m_q As New Concurrent.ConcurrentQueue(Of Action)
-
-        Public Overrides Sub Post(ByVal d As SendOrPostCallback, ByVal state As Object)
-            m_q.Enqueue(Sub() d(state))
-        End Sub
-
-        Public Overrides Function CreateCopy() As SynchronizationContext
-            Return Me
-        End Function
-
-        Public Sub Executer()
-            Dim a As Action = Nothing
-            While m_q.TryDequeue(a)
-                a()
-            End While
-        End Sub
-    End Class
-
-    Private Sub Attendre(ByVal cond As Func(Of Boolean))
-        Dim fin As Date = Date.Now.AddSeconds(60)
-        Do Until cond() OrElse Date.Now > fin
-            m_file.Executer()
-            Application.DoEvents()
-            Thread.Sleep(5)
-        Loop
-        Assert.That(cond(), [Is].True, "délai dépassé")
-    End Sub
 
     ''' <summary>
     ''' Answers the message boxes shown while the action runs, with the button whose text is the
@@ -92,18 +39,13 @@ Public Class Issue12DedupTests
     ''' </summary>
     Private Shared Function Repondre(ByVal action As Action, ByVal ParamArray reponses As String()) As List(Of String)
         Dim l As New List(Of String)
-        Dim t As New System.Windows.Forms.Timer()
-        t.Interval = 200
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
-                                   ' Mono's message box draws its text itself and keeps it in a field
-                                   Dim t2 As IEnumerable(Of String) = f.GetType().GetFields(BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.DeclaredOnly).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) CStr(x.GetValue(f)))
-                                   l.Add(String.Join(" ", Textes(f).Concat(t2)))
-                                   Dim b As Button = Boutons(f).FirstOrDefault(Function(x) reponses.Contains(x.Text.Replace("&", "")))
-                                   If b IsNot Nothing Then b.PerformClick() Else f.Close()
-                               Next
-                           End Sub
-        t.Start()
+        Dim t As System.Windows.Forms.Timer = MinuterieDialogues(200, Sub(f)
+                                                                          ' Mono's message box draws its text itself and keeps it in a field
+                                                                          Dim t2 As IEnumerable(Of String) = f.GetType().GetFields(BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.DeclaredOnly).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) CStr(x.GetValue(f)))
+                                                                          l.Add(String.Join(" ", Textes(f).Concat(t2)))
+                                                                          Dim b As Button = Tous(Of Button)(f).FirstOrDefault(Function(x) reponses.Contains(x.Text.Replace("&", "")))
+                                                                          If b IsNot Nothing Then b.PerformClick() Else f.Close()
+                                                                      End Sub)
         Try
             action()
         Finally
@@ -113,62 +55,14 @@ Public Class Issue12DedupTests
         Return l
     End Function
 
-    Private Shared Function Textes(ByVal c As Control) As List(Of String)
-        Dim l As New List(Of String)
-        If Not String.IsNullOrEmpty(c.Text) Then l.Add(c.Text)
-        For Each e As Control In c.Controls
-            l.AddRange(Textes(e))
-        Next
-        Return l
-    End Function
-
-    Private Shared Function Boutons(ByVal c As Control) As List(Of Button)
-        Dim l As New List(Of Button)
-        If TypeOf c Is Button Then l.Add(DirectCast(c, Button))
-        For Each e As Control In c.Controls
-            l.AddRange(Boutons(e))
-        Next
-        Return l
-    End Function
-
-    Private Shared Function Trouver(Of T As Control)(ByVal c As Control) As T
-        If TypeOf c Is T Then Return DirectCast(c, T)
-        For Each e As Control In c.Controls
-            Dim r As T = Trouver(Of T)(e)
-            If r IsNot Nothing Then Return r
-        Next
-        Return Nothing
-    End Function
-
-    Private Shared Function Champ(Of T)(ByVal o As Object, ByVal nom As String) As T
-        Dim ty As Type = o.GetType()
-        Do
-            Dim f As FieldInfo = ty.GetField(nom, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.DeclaredOnly)
-            If f IsNot Nothing Then Return DirectCast(f.GetValue(o), T)
-            ty = ty.BaseType
-        Loop While ty IsNot Nothing
-        Throw New MissingFieldException(o.GetType().Name, nom)
-    End Function
-
     Private Const Entete As String = "Nom" & vbTab & "Prenom" & vbTab & "Adresse" & vbTab & "CP" & vbTab & "Ville"
 
     ''' <summary>Imports a tab-separated file the way the loader view does.</summary>
     Private Function Importer(ByVal prj As DblProjet, ByVal nom As String, ByVal ParamArray lignes As String()) As DblDatafile
         Dim src As String = Path.Combine(m_dir, nom & ".txt")
-        File.WriteAllText(src, Entete & vbCrLf & String.Join(vbCrLf, lignes) & vbCrLf, System.Text.Encoding.GetEncoding(1252))
-        Dim st As DblDatafileLoaderStruct = DblDatafileLoader.LireStructure(src).Single()
+        EcrireFichierTexte(src, Entete, lignes)
         Dim ids As DblFieldId() = {DblFieldId.Nom, DblFieldId.Prénom, DblFieldId.Adr1, DblFieldId.CodePostal, DblFieldId.Ville}
-        Dim par As New DblDatafileLoaderParameters()
-        par.file = src
-        par.datasource = st.Name
-        par.name = nom
-        par.struct = New List(Of DblFieldInfo)
-        For i As Integer = 0 To ids.Length - 1
-            Dim fi As New DblFieldInfo(st.Columns(i), st.Columns(i), ids(i))
-            fi.Ordinal = i
-            par.struct.Add(fi)
-        Next
-        Return prj.ImporterFichier(par, Nothing)
+        Return prj.ImporterFichier(ParametresImport(src, nom, ids), Nothing)
     End Function
 
     Private Function Ligne(ByVal ParamArray v As String()) As String
@@ -182,7 +76,7 @@ Public Class Issue12DedupTests
     Private Function OuvrirProjet(ByVal deuxFichiers As Boolean) As DblMainViewVPanel
         Dim userDir As String = Path.Combine(m_dir, "Prisarex")
         Directory.CreateDirectory(userDir)
-        m_dbl = DirectCast(Activator.CreateInstance(GetType(DblApp), BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Object() {userDir}, Nothing), DblApp)
+        m_dbl = AppDansDossier(userDir)
         Dim prjPath As String = Path.Combine(m_dir, "essai.dbl")
         Using prj As DblProjet = m_dbl.CreateProject(DblDbConnectInfo.CreateFromFile(prjPath), False)
             Importer(prj, "clients",
@@ -201,10 +95,7 @@ Public Class Issue12DedupTests
             End If
         End Using
 
-        m_frm = New DblMainForm()
-        Assert.That(m_frm.DblInitialiser(m_dbl, prjPath), [Is].True)
-        Application.DoEvents()
-        Assert.That(m_dbl.Projet.Path, [Is].EqualTo(prjPath))
+        m_frm = OuvrirFenetrePrincipale(m_dbl, prjPath)
         Return Trouver(Of DblMainViewVPanel)(m_frm)
     End Function
 
@@ -231,11 +122,11 @@ Public Class Issue12DedupTests
         Assert.That(DirectCast(cb.SelectedItem, DblDatafile).Nom, [Is].EqualTo("reference"))
 
         Dim cmd As DblCommandsCtl = Trouver(Of DblCommandsCtl)(tv)
-        Dim bt As Button = Boutons(cmd).Single(Function(b) b.Text = cmd.DblAcceptButtonText)
+        Dim bt As Button = Tous(Of Button)(cmd).Single(Function(b) b.Text = cmd.DblAcceptButtonText)
         Dim msgs As List(Of String) = Repondre(Sub() bt.PerformClick(), "Yes", "Oui")
         Assert.That(msgs.Count, [Is].EqualTo(1), String.Join(" | ", msgs))
         Assert.That(msgs(0), Does.Contain("clients").And.Contain("reference"))
-        Attendre(Function() TypeOf vh.DblCurrentView Is DblDedupPointageView)
+        m_file.Attendre(Function() TypeOf vh.DblCurrentView Is DblDedupPointageView, 60)
         Return DirectCast(vh.DblCurrentView, DblDedupPointageView)
     End Function
 
@@ -266,7 +157,7 @@ Public Class Issue12DedupTests
     Private Sub Choisir(ByVal g As DblDedupGrid, ByVal id As Integer)
         g.dgv.ClearSelection()
         g.dgv.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(DirectCast(r.DataBoundItem, DataRowView)("id")) = id AndAlso CInt(DirectCast(r.DataBoundItem, DataRowView)("id_ref")) = 0).Selected = True
-        Attendre(Function() True)
+        m_file.Attendre(Function() True, 60)
     End Sub
 
     ''' <summary>An item of the grid's context menu.</summary>
@@ -282,9 +173,9 @@ Public Class Issue12DedupTests
     ''' <summary>Clicks the review view's apply button, or its cancel button.</summary>
     Private Sub Valider(ByVal pv As DblDedupPointageView, ByVal accept As Boolean)
         Dim cmd As DblCommandsCtl = pv.Controls.Find("cmd", True).OfType(Of DblCommandsCtl)().Single()
-        Dim b As Button = Boutons(cmd).Single(Function(x) x.Text = If(accept, cmd.DblAcceptButtonText, cmd.DblCancelButtonText))
+        Dim b As Button = Tous(Of Button)(cmd).Single(Function(x) x.Text = If(accept, cmd.DblAcceptButtonText, cmd.DblCancelButtonText))
         b.PerformClick()
-        Attendre(Function() True)
+        m_file.Attendre(Function() True, 60)
     End Sub
 
 #End Region
@@ -340,7 +231,7 @@ Public Class Issue12DedupTests
                         Choisir(g, id)
                         Dim mi As ToolStripMenuItem = Me.Menu(g, menu)
                         mi.PerformClick()
-                        Attendre(Function() True)
+                        m_file.Attendre(Function() True, 60)
                         Assert.That(pv.DblState, [Is].EqualTo(DblViewState.Changed))
                         Assert.That(Associations(clients), [Is].EquivalentTo(init), "nothing is stored before apply")
                         Valider(pv, True)
@@ -349,7 +240,7 @@ Public Class Issue12DedupTests
                         Assert.That(clients.Cn.ExecuteScalarInteger("select count(*) from " & clients.TableDedupC0), [Is].EqualTo(1))
                         Assert.That(Defaire(g).Enabled, [Is].True)
                         Defaire(g).PerformClick()
-                        Attendre(Function() True)
+                        m_file.Attendre(Function() True, 60)
                         Assert.That(Associations(clients), [Is].EquivalentTo(init))
                         Assert.That(clients.Cn.ExecuteScalarInteger("select count(*) from " & clients.TableDedupC0), [Is].EqualTo(0))
                         Assert.That(Defaire(g).Enabled, [Is].False)
@@ -380,7 +271,7 @@ Public Class Issue12DedupTests
                                t.Stop()
                                vu = True
                                dlg.Controls.Find("pfields", True).Single().Controls.OfType(Of trig.windows.TTextbox)().Single(Function(x) x.Text = ancien).Text = nouveau
-                               Boutons(dlg).Single(Function(b) b.Text = dlg.DblAcceptButtonText).PerformClick()
+                               Tous(Of Button)(dlg).Single(Function(b) b.Text = dlg.DblAcceptButtonText).PerformClick()
                            End Sub
         t.Start()
         Try
@@ -465,7 +356,7 @@ Public Class Issue12DedupTests
         Dim vh As DblMainViewVPanel = OuvrirProjet(False)
         Dim avant As DblView = vh.DblCurrentView
         Dim msgs As List(Of String) = Repondre(Sub() vh.DblOpenView(New DblDedupTraitementViewDescr(Fichier("clients")), DblViewOpenMode.SingleClick), "OK")
-        Dim attendu As String = New Resources.ResourceManager("prisarex.Resources", GetType(DblApp).Assembly).GetString("DedupTraitementUnSeulFichier")
+        Dim attendu As String = Ressource("DedupTraitementUnSeulFichier")
         Assert.That(msgs.Count, [Is].EqualTo(1))
         Assert.That(msgs(0), Does.Contain(attendu))
         Assert.That(vh.DblCurrentView, [Is].SameAs(avant))
@@ -509,7 +400,7 @@ Public Class Issue12DedupTests
 
         Choisir(g, martin)
         Menu(g, "mnuDelete").PerformClick()
-        Attendre(Function() True)
+        m_file.Attendre(Function() True, 60)
         Assert.That(etat(), [Is].EqualTo(CInt(DblDedupRecState.Delete)))
         Dim msgs As List(Of String) = Repondre(Sub() Valider(pv, False), "OK")
         Assert.That(msgs.Count, [Is].EqualTo(1))

@@ -1,11 +1,3 @@
-Imports System.IO
-Imports System.Linq
-Imports System.Reflection
-Imports System.Threading
-Imports System.Windows.Forms
-Imports prisarex
-Imports prisarex.ui
-
 ''' <summary>
 ''' Exports and reports (issue 13): the corrected file, the in-file duplicates and the matches
 ''' against a reference file, each written from its view as the user exports it.
@@ -25,28 +17,20 @@ Public Class Issue13ReportsTests
 
     <SetUp>
     Public Sub Preparer()
-        m_dir = Path.Combine(Path.GetTempPath(), "prisarex-i13-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(m_dir)
+        m_dir = DossierTemporaire("prisarex-i13-")
         m_ctx = SynchronizationContext.Current
-        WindowsFormsSynchronizationContext.AutoInstall = False
-        m_file = New FileAttente()
-        SynchronizationContext.SetSynchronizationContext(m_file)
+        m_file = InstallerFileAttente()
         DblApp.SetCurrentTheme()
         Dim userDir As String = Path.Combine(m_dir, "Prisarex")
         Directory.CreateDirectory(userDir)
-        m_dbl = DirectCast(Activator.CreateInstance(GetType(DblApp), BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Object() {userDir}, Nothing), DblApp)
+        m_dbl = AppDansDossier(userDir)
         m_prj = m_dbl.CreateProject(DblDbConnectInfo.CreateFromFile(Path.Combine(m_dir, "essai.dbl")), False)
         ' a dialog would wait for a user: each one is noted and closed
         m_dialogues = New List(Of String)
-        m_timer = New System.Windows.Forms.Timer()
-        m_timer.Interval = 200
-        AddHandler m_timer.Tick, Sub()
-                                     For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
-                                         m_dialogues.Add(f.Text & ": " & MessageDe(f))
-                                         f.Close()
-                                     Next
-                                 End Sub
-        m_timer.Start()
+        m_timer = MinuterieDialogues(200, Sub(f)
+                                              m_dialogues.Add(f.Text & ": " & MessageDe(f))
+                                              f.Close()
+                                          End Sub)
     End Sub
 
     <TearDown>
@@ -55,12 +39,8 @@ Public Class Issue13ReportsTests
         If m_frm IsNot Nothing Then m_frm.Dispose() : m_frm = Nothing
         If m_prj IsNot Nothing Then m_prj.Dispose()
         If m_dbl IsNot Nothing Then m_dbl.Dispose()
-        WindowsFormsSynchronizationContext.AutoInstall = True
-        SynchronizationContext.SetSynchronizationContext(m_ctx)
-        Try
-            Directory.Delete(m_dir, True)
-        Catch ex As IOException
-        End Try
+        RetirerFileAttente(m_ctx)
+        SupprimerDossier(m_dir)
     End Sub
 
     ''' <summary>The text of a dialog: Mono's message box draws it, kept in a field of its own.</summary>
@@ -70,62 +50,11 @@ Public Class Issue13ReportsTests
         Return String.Join(" | ", Textes(f))
     End Function
 
-    Private Shared Function Textes(ByVal c As Control) As List(Of String)
-        Dim l As New List(Of String)
-        If Not String.IsNullOrEmpty(c.Text) Then l.Add(c.Text)
-        For Each e As Control In c.Controls
-            l.AddRange(Textes(e))
-        Next
-        Return l
-    End Function
-
-    Private Class FileAttente
-        Inherits SynchronizationContext
-
-        Private ReadOnly m_q As New Concurrent.ConcurrentQueue(Of Action)
-
-        Public Overrides Sub Post(ByVal d As SendOrPostCallback, ByVal state As Object)
-            m_q.Enqueue(Sub() d(state))
-        End Sub
-
-        Public Overrides Function CreateCopy() As SynchronizationContext
-            Return Me
-        End Function
-
-        Public Sub Executer()
-            Dim a As Action = Nothing
-            While m_q.TryDequeue(a)
-                a()
-            End While
-        End Sub
-    End Class
-
-    Private Sub Attendre(ByVal cond As Func(Of Boolean))
-        Dim fin As Date = Date.Now.AddSeconds(60)
-        Do Until cond() OrElse Date.Now > fin
-            m_file.Executer()
-            Application.DoEvents()
-            Thread.Sleep(5)
-        Loop
-        Assert.That(cond(), [Is].True, "délai dépassé")
-    End Sub
-
     ''' <summary>A tab-separated file imported into the project, each column given its field.</summary>
     Private Function Importer(ByVal nom As String, ByVal lignes As String(), ByVal ids As DblFieldId()) As DblDatafile
         Dim src As String = Path.Combine(m_dir, nom & ".txt")
         File.WriteAllLines(src, lignes, System.Text.Encoding.GetEncoding(1252))
-        Dim st As DblDatafileLoaderStruct = DblDatafileLoader.LireStructure(src).Single()
-        Dim par As New DblDatafileLoaderParameters()
-        par.file = src
-        par.datasource = st.Name
-        par.name = nom
-        par.struct = New List(Of DblFieldInfo)
-        For i As Integer = 0 To ids.Length - 1
-            Dim fi As New DblFieldInfo(st.Columns(i), st.Columns(i), ids(i))
-            fi.Ordinal = i
-            par.struct.Add(fi)
-        Next
-        Return m_prj.ImporterFichier(par, Nothing)
+        Return m_prj.ImporterFichier(ParametresImport(src, nom, ids), Nothing)
     End Function
 
     ''' <summary>The main form's view host, on a form, opening the view as the left panel does.</summary>
@@ -150,9 +79,9 @@ Public Class Issue13ReportsTests
     Private Sub Exporter(ByVal v As DblView, ByVal cible As String)
         Fsel(v).FsCurrentFile = cible
         Dim cmd As DblCommandsCtl = v.Controls.Find("cmd", True).OfType(Of DblCommandsCtl)().Single()
-        Dim bt As Button = Boutons(cmd).Single(Function(b) b.Text = cmd.DblAcceptButtonText)
+        Dim bt As Button = Tous(Of Button)(cmd).Single(Function(b) b.Text = cmd.DblAcceptButtonText)
         bt.PerformClick()
-        Attendre(Function() v.DblState <> DblViewState.Busy AndAlso Not v.DblTraitementEnCours)
+        m_file.Attendre(Function() v.DblState <> DblViewState.Busy AndAlso Not v.DblTraitementEnCours, 60)
         Assert.That(m_dialogues, [Is].Empty)
         Assert.That(File.Exists(cible), [Is].True)
     End Sub
@@ -165,15 +94,7 @@ Public Class Issue13ReportsTests
         v.Controls.Find(nom, True).OfType(Of CheckBox)().Single().Checked = valeur
     End Sub
 
-    Private Shared Function TexteMenu(ByVal key As String) As String
-        Return New Resources.ResourceManager("prisarex.Resources", GetType(DblApp).Assembly).GetString(key)
-    End Function
-
     Private Shared ReadOnly ChampsComparés As DblFieldId() = {DblFieldId.Nom, DblFieldId.Prénom, DblFieldId.Adr1, DblFieldId.CodePostal, DblFieldId.Ville}
-
-    Private Shared Function Boutons(ByVal c As Control) As IEnumerable(Of Button)
-        Return c.Controls.OfType(Of Button)().Concat(c.Controls.Cast(Of Control)().SelectMany(Function(e) Boutons(e)))
-    End Function
 
     Private Function Clients() As DblDatafile
         Return Importer("clients", {
@@ -347,7 +268,7 @@ Public Class Issue13ReportsTests
         Dim f As DblDatafile = Doublons()
         Executer(New DblDedouTraitementWorker(f, ChampsComparés, m_prj.Param.Score1, m_prj.Param.Score2, m_prj.Param.PerfIndex, Nothing))
         Dim descr As New DblDedouReportsViewDescr(f)
-        Assert.That(descr.Text, [Is].EqualTo(TexteMenu("menu_DedouReports")))
+        Assert.That(descr.Text, [Is].EqualTo(Ressource("menu_DedouReports")))
         Dim v As DblView = OuvrirVue(descr)
         Dim recflt As DblDedupRecFilterCtl = v.Controls.Find("recflt", True).OfType(Of DblDedupRecFilterCtl)().Single()
 
@@ -464,8 +385,8 @@ Public Class Issue13ReportsTests
         Assert.That(recflt.DblValue, [Is].EqualTo(DblDedupRecFilter.FichierDdbl).Or.EqualTo(DblDedupRecFilter.FichierDoublons))
         Dim cible As String = Path.Combine(m_dir, "grand.xls")
         Fsel(v).FsCurrentFile = cible
-        Boutons(v).Single(Function(b) b.Text = "&Exporter les résultats").PerformClick()
-        Attendre(Function() m_dialogues.Count > 0)
+        Tous(Of Button)(v).Single(Function(b) b.Text = "&Exporter les résultats").PerformClick()
+        m_file.Attendre(Function() m_dialogues.Count > 0, 60)
         Assert.That(m_dialogues.Single(), Does.Contain("50001"))
         Assert.That(v.DblTraitementEnCours, [Is].False)
     End Sub

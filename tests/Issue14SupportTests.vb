@@ -1,11 +1,3 @@
-Imports System.IO
-Imports System.Linq
-Imports System.Reflection
-Imports System.Threading
-Imports System.Windows.Forms
-Imports prisarex
-Imports prisarex.ui
-
 ''' <summary>
 ''' Licence activation, EULA, About box, updates, support reports and the developer menu, driven
 ''' through the program's own dialogs and forms. The web services are the stand-in
@@ -20,8 +12,7 @@ Public Class Issue14SupportTests
 
     <SetUp>
     Public Sub Demarrer()
-        m_dir = Path.Combine(Path.GetTempPath(), "prisarex-i14-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(m_dir)
+        m_dir = DossierTemporaire("prisarex-i14-")
         DblApp.SetCurrentTheme()
         ' As Main does behind the licence check: the application and its user folder (FinalizeSetup).
         Directory.CreateDirectory(DblApp.Initialiser().UserDir)
@@ -46,24 +37,6 @@ Public Class Issue14SupportTests
     End Sub
 
 #Region "Helpers"
-
-    Private Shared Function Res(ByVal key As String) As String
-        Return New Resources.ResourceManager("prisarex.Resources", GetType(DblApp).Assembly).GetString(key)
-    End Function
-
-    Private Shared Function Ctl(Of T As Control)(ByVal f As Control, ByVal name As String) As T
-        Return DirectCast(f.Controls.Find(name, True).Single(), T)
-    End Function
-
-    Private Shared Function Champ(ByVal o As Object, ByVal name As String) As Object
-        Dim t As Type = o.GetType()
-        Do While t IsNot Nothing
-            Dim fi As FieldInfo = t.GetField(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance)
-            If fi IsNot Nothing Then Return fi.GetValue(o)
-            t = t.BaseType
-        Loop
-        Throw New MissingFieldException(o.GetType().Name, name)
-    End Function
 
     ''' <summary>
     ''' Drives the modal dialogs a call opens, as a user would: each tick, an open message box is
@@ -122,10 +95,6 @@ Public Class Issue14SupportTests
         End Sub
     End Class
 
-    Private Shared Function AppDansDossier(ByVal userDir As String) As DblApp
-        Return DirectCast(Activator.CreateInstance(GetType(DblApp), BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Object() {userDir}, Nothing), DblApp)
-    End Function
-
     Private Shared Function Ouverte(Of T As Form)() As T
         Return Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible)
     End Function
@@ -154,8 +123,8 @@ Public Class Issue14SupportTests
             End Function,
             Function()
                 Dim d As DblActivationDlg = Ouverte(Of DblActivationDlg)()
-                Ctl(Of TextBox)(d, "uid").Text = uid
-                Ctl(Of TextBox)(d, "key").Text = cle
+                Trouver(Of TextBox)(d, "uid").Text = uid
+                Trouver(Of TextBox)(d, "key").Text = cle
                 Accepter(d)
                 Return True
             End Function,
@@ -189,7 +158,7 @@ Public Class Issue14SupportTests
 
         Assert.That(p.Expire, [Is].False)
         Assert.That(ok, [Is].False)
-        Assert.That(p.Messages, [Is].EqualTo({Res("activationErr")}))
+        Assert.That(p.Messages, [Is].EqualTo({Ressource("activationErr")}))
         Assert.That(RefusJournalises(), [Is].EqualTo(avant + 1), "refus du service de licences (403) journalisé")
         Assert.That(DblLicense.Current.Status, [Is].EqualTo(statut))
     End Sub
@@ -205,7 +174,7 @@ Public Class Issue14SupportTests
         p.Fin()
 
         Assert.That(p.Expire, [Is].False)
-        Assert.That(p.Messages, [Is].EqualTo({Res("activationKeyFormatInv")}))
+        Assert.That(p.Messages, [Is].EqualTo({Ressource("activationKeyFormatInv")}))
         Assert.That(RefusJournalises(), [Is].EqualTo(avant))
     End Sub
 
@@ -240,7 +209,7 @@ Public Class Issue14SupportTests
             p = New Pilote(Function()
                                Dim d As DblEulaDlg = Ouverte(Of DblEulaDlg)()
                                If d Is Nothing Then Return False
-                               Ctl(Of RadioButton)(d, "optAccept").Checked = True
+                               Trouver(Of RadioButton)(d, "optAccept").Checked = True
                                d.Close()
                                Return True
                            End Function)
@@ -278,9 +247,9 @@ Public Class Issue14SupportTests
         Dim lire As Func(Of Boolean) = Function()
                                            Dim d As DblAboutDlg = Ouverte(Of DblAboutDlg)()
                                            If d Is Nothing Then Return False
-                                           apropos = Ctl(Of RichTextBox)(d, "about").Text
-                                           eula = Ctl(Of RichTextBox)(d, "eula").Text
-                                           onglet = Ctl(Of TabControl)(d, "tcAbout").SelectedTab.Name
+                                           apropos = Trouver(Of RichTextBox)(d, "about").Text
+                                           eula = Trouver(Of RichTextBox)(d, "eula").Text
+                                           onglet = Trouver(Of TabControl)(d, "tcAbout").SelectedTab.Name
                                            d.Close()
                                            Return True
                                        End Function
@@ -327,14 +296,14 @@ Public Class Issue14SupportTests
         Assert.That(cr.Errors.HasErrors, [Is].False)
         File.WriteAllText(Path.Combine(m_web.UpdatesDirectory, "version.xml"), "<update version=""99.1"" href=""prisarex-maj.exe""/>")
 
-        Dim dossier As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), DblApp.AppName, Res("updater_dldir"))
+        Dim dossier As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), DblApp.AppName, Ressource("updater_dldir"))
         Dim existait As Boolean = Directory.Exists(dossier)
         Dim vu As String = Nothing
         Dim p As New Pilote(
             Function()
                 Dim d As DblUpdaterDlg = Ouverte(Of DblUpdaterDlg)()
                 If d Is Nothing Then Return False
-                vu = Ctl(Of Label)(d, "lbMessage").Text
+                vu = Trouver(Of Label)(d, "lbMessage").Text
                 Accepter(d)
                 Return True
             End Function)
@@ -345,8 +314,8 @@ Public Class Issue14SupportTests
             p.Fin()
 
             Assert.That(p.Expire, [Is].False)
-            Assert.That(vu, [Is].EqualTo(Res("updater_updprompt")))
-            Assert.That(p.Messages, [Is].EqualTo({Res("updater_installprompt")}))
+            Assert.That(vu, [Is].EqualTo(Ressource("updater_updprompt")))
+            Assert.That(p.Messages, [Is].EqualTo({Ressource("updater_installprompt")}))
             Assert.That(File.ReadAllBytes(Path.Combine(dossier, "prisarex-maj.exe")), [Is].EqualTo(File.ReadAllBytes(maj)))
             Dim fin As DateTime = DateTime.Now.AddSeconds(20)
             Do While Not File.Exists(marque) AndAlso DateTime.Now < fin
@@ -386,7 +355,7 @@ Public Class Issue14SupportTests
             Function()
                 Dim d As DblUpdaterDlg = Ouverte(Of DblUpdaterDlg)()
                 If d Is Nothing Then Return False
-                vu = Ctl(Of Label)(d, "lbMessage").Text
+                vu = Trouver(Of Label)(d, "lbMessage").Text
                 Accepter(d)
                 Return True
             End Function)
@@ -395,8 +364,8 @@ Public Class Issue14SupportTests
         End Using
         p.Fin()
         Assert.That(p.Expire, [Is].False)
-        Assert.That(p.Messages, [Is].EqualTo({Res("updater_noupd")}))
-        Assert.That(vu, [Is].EqualTo(Res("updater_prompt")))
+        Assert.That(p.Messages, [Is].EqualTo({Ressource("updater_noupd")}))
+        Assert.That(vu, [Is].EqualTo(Ressource("updater_prompt")))
     End Sub
 
 #End Region
@@ -408,10 +377,10 @@ Public Class Issue14SupportTests
         etapes.Add(Function()
                        Dim d As DblExceptionDlg = Ouverte(Of DblExceptionDlg)()
                        If d Is Nothing Then Return False
-                       Ctl(Of TextBox)(d, "txtsnom").Text = nom
-                       Ctl(Of TextBox)(d, "txtscontact").Text = "jean@exemple.test"
-                       Ctl(Of TextBox)(d, "txtscomment").Text = "La correction des communes s'arrête."
-                       Ctl(Of Button)(d, "btssend").PerformClick()
+                       Trouver(Of TextBox)(d, "txtsnom").Text = nom
+                       Trouver(Of TextBox)(d, "txtscontact").Text = "jean@exemple.test"
+                       Trouver(Of TextBox)(d, "txtscomment").Text = "La correction des communes s'arrête."
+                       Trouver(Of Button)(d, "btssend").PerformClick()
                        Return True
                    End Function)
         etapes.AddRange(suite)
@@ -450,7 +419,7 @@ Public Class Issue14SupportTests
         Dim p As Pilote = SupportPilote("Jean Essai",
             Function()
                 Dim d As DblExceptionDlg = Ouverte(Of DblExceptionDlg)()
-                Ctl(Of Button)(d, "btscancel").PerformClick()
+                Trouver(Of Button)(d, "btscancel").PerformClick()
                 Return True
             End Function)
         DblExceptionDlg.DisplayException(Nothing)
@@ -488,14 +457,8 @@ Public Class Issue14SupportTests
             Application.DoEvents()
             action(dbl, frm)
         Finally
-            If frm IsNot Nothing Then
-                frm.Close()
-                frm.Dispose()
-            End If
-            If dbl IsNot Nothing Then
-                If dbl.Projet IsNot Nothing Then dbl.Projet.Dispose()
-                dbl.Dispose()
-            End If
+            FermerFenetre(frm)
+            LibererApp(dbl)
             If Not existait Then
                 Directory.Delete(userDir, True)
             Else
@@ -528,7 +491,7 @@ Public Class Issue14SupportTests
                     Thread.Sleep(50)
                 Loop
                 Assert.That(barre.Visible, [Is].True)
-                Assert.That(DirectCast(Champ(barre, "_prompt"), Label).Text, [Is].EqualTo(String.Format(Res("updaterNotification"), "99.1.0.0")))
+                Assert.That(DirectCast(Champ(barre, "_prompt"), Label).Text, [Is].EqualTo(String.Format(Ressource("updaterNotification"), "99.1.0.0")))
                 Assert.That(MenuDvpt(frm, Nothing).Visible, [Is].False)
             End Sub)
     End Sub
@@ -582,7 +545,7 @@ Public Class Issue14SupportTests
                     Function()
                         Dim d As DblDvptConfig = Ouverte(Of DblDvptConfig)()
                         If d Is Nothing Then Return False
-                        grille = Ctl(Of PropertyGrid)(d, "pg").SelectedObject
+                        grille = Trouver(Of PropertyGrid)(d, "pg").SelectedObject
                         d.Close()
                         Return True
                     End Function)
@@ -595,7 +558,7 @@ Public Class Issue14SupportTests
                     Function()
                         Dim d As trig.windows.TMessageWDetailsDlg = Ouverte(Of trig.windows.TMessageWDetailsDlg)()
                         If d Is Nothing Then Return False
-                        dump = Ctl(Of TextBox)(d, "txtDetails").Text
+                        dump = Trouver(Of TextBox)(d, "txtDetails").Text
                         d.Close()
                         Return True
                     End Function)

@@ -1,11 +1,3 @@
-Imports System.IO
-Imports System.Linq
-Imports System.Reflection
-Imports System.Threading
-Imports System.Windows.Forms
-Imports prisarex
-Imports prisarex.ui
-
 ''' <summary>
 ''' Projects, from the main window as the user runs them (behind the licence check): create, open
 ''' (recent list, command line, default project), rename, options, the project overview's delete
@@ -35,8 +27,7 @@ Public Class Issue8ProjetsTests
 
     <SetUp>
     Public Sub Preparer()
-        m_dir = Path.Combine(Path.GetTempPath(), "prisarex-i8-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(m_dir)
+        m_dir = DossierTemporaire("prisarex-i8-")
         ' the user's own folder (default project, history) is set aside during the test
         m_userDir = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), DblApp.AppName)
         m_aside = Nothing
@@ -72,11 +63,8 @@ Public Class Issue8ProjetsTests
     End Sub
 
     Private Sub FermerForm()
-        If m_frm IsNot Nothing Then
-            m_frm.Close()
-            m_frm.Dispose()
-            m_frm = Nothing
-        End If
+        FermerFenetre(m_frm)
+        m_frm = Nothing
     End Sub
 
 #Region "Helpers"
@@ -144,10 +132,6 @@ Public Class Issue8ProjetsTests
             t = t.BaseType
         Loop
         Throw New MissingMethodException(o.GetType().Name, name)
-    End Function
-
-    Private Shared Function Ressource(ByVal key As String) As String
-        Return New Resources.ResourceManager("prisarex.Resources", GetType(DblApp).Assembly).GetString(key)
     End Function
 
     ''' <summary>As Main does behind the licence check: Initialiser, FinalizeSetup, New DblMainForm, DblInitialiser.</summary>
@@ -457,21 +441,10 @@ Public Class Issue8ProjetsTests
     ''' <summary>Loads n small files (ids 1 to n) into the current project, as the loader does.</summary>
     Private Sub Charger(ByVal n As Integer)
         Dim src As String = Path.Combine(m_dir, "clients.txt")
-        File.WriteAllText(src, "Prenom" & vbTab & "Ville" & vbCrLf & "jean" & vbTab & "Lyon" & vbCrLf & "marie" & vbTab & "Paris" & vbCrLf, System.Text.Encoding.GetEncoding(1252))
-        Dim st As DblDatafileLoaderStruct = DblDatafileLoader.LireStructure(src).Single()
+        EcrireFichierTexte(src, "Prenom" & vbTab & "Ville", {"jean" & vbTab & "Lyon", "marie" & vbTab & "Paris"})
         For i As Integer = 1 To n
-            Dim par As New DblDatafileLoaderParameters()
-            par.file = src
-            par.datasource = st.Name
-            par.name = "clients" & i
-            par.struct = New List(Of DblFieldInfo)
             Dim ids As DblFieldId() = {DblFieldId.Prénom, DblFieldId.Ville}
-            For c As Integer = 0 To ids.Length - 1
-                Dim fi As New DblFieldInfo(st.Columns(c), st.Columns(c), ids(c))
-                fi.Ordinal = c
-                par.struct.Add(fi)
-            Next
-            m_dbl.Projet.ImporterFichier(par, Nothing)
+            m_dbl.Projet.ImporterFichier(ParametresImport(src, "clients" & i, ids), Nothing)
         Next
     End Sub
 
@@ -570,7 +543,7 @@ Public Class Issue8ProjetsTests
         Appeler(m_frm, "DblCheckForRefUpdates", New Object() {Nothing})
         Dim bar As DblAppUpdateNotifCtl = DirectCast(Membre(m_frm, "refUpdateNotif"), DblAppUpdateNotifCtl)
         Assert.That(bar.Visible, [Is].True)
-        Assert.That(Textes(bar), Has.Member(String.Format(Ressource("updaterRefNotification"), 1)))
+        Assert.That(Textes(bar, True), Has.Member(String.Format(Ressource("updaterRefNotification"), 1)))
 
         Appeler(m_frm, "refUpdateNotif_DblUpdateRequested", Nothing, EventArgs.Empty)
         Assert.That(m_erreurs, [Is].Empty)
@@ -582,14 +555,6 @@ Public Class Issue8ProjetsTests
         ' up to date: nothing more is offered
         Assert.That(DblVilleRef.CheckForUpdate(m_dbl.Projet, False, 0), [Is].False)
     End Sub
-
-    Private Shared Function Textes(ByVal c As Control) As List(Of String)
-        Dim l As New List(Of String) From {c.Text}
-        For Each e As Control In c.Controls
-            l.AddRange(Textes(e))
-        Next
-        Return l
-    End Function
 
 #End Region
 

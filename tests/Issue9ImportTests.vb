@@ -1,12 +1,3 @@
-Imports System.Globalization
-Imports System.IO
-Imports System.Linq
-Imports System.Reflection
-Imports System.Threading
-Imports System.Windows.Forms
-Imports prisarex
-Imports prisarex.ui
-
 ''' <summary>
 ''' Issue 9: importing a data file (menu Projet › Charger un nouveau fichier → DblFileLoaderView →
 ''' DblFileLoaderWorker → DblProjet.ImporterFichier) and the file's page (DblFileView, DblFileCtl
@@ -24,21 +15,15 @@ Public Class Issue9ImportTests
 
     <SetUp>
     Public Sub Preparer()
-        m_dir = Path.Combine(Path.GetTempPath(), "prisarex-issue9-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(m_dir)
+        m_dir = DossierTemporaire("prisarex-issue9-")
         m_ctx = SynchronizationContext.Current
         m_culture = Thread.CurrentThread.CurrentCulture
         ' Mono's WindowsFormsSynchronizationContext may post to another test's thread: the
-        ' worker's events are queued here and run on the test thread (see UiTests).
-        WindowsFormsSynchronizationContext.AutoInstall = False
-        m_file = New FileAttente()
-        SynchronizationContext.SetSynchronizationContext(m_file)
+        ' worker's events are queued here and run on the test thread (see FileAttente).
+        m_file = InstallerFileAttente()
         ' Message boxes are closed as they come and their texts kept.
         m_dialogues = New List(Of String)
-        m_timer = New System.Windows.Forms.Timer()
-        m_timer.Interval = 200
-        AddHandler m_timer.Tick, AddressOf FermerDialogues
-        m_timer.Start()
+        m_timer = MinuterieDialogues(200, AddressOf FermerDialogue)
     End Sub
 
     <TearDown>
@@ -46,67 +31,26 @@ Public Class Issue9ImportTests
         m_timer.Stop()
         m_timer.Dispose()
         Thread.CurrentThread.CurrentCulture = m_culture
-        WindowsFormsSynchronizationContext.AutoInstall = True
-        SynchronizationContext.SetSynchronizationContext(m_ctx)
-        Try
-            Directory.Delete(m_dir, True)
-        Catch ex As IOException
-        End Try
+        RetirerFileAttente(m_ctx)
+        SupprimerDossier(m_dir)
     End Sub
 
 #Region "Helpers"
 
-    Private Class FileAttente
-        Inherits SynchronizationContext
-
-        Private ReadOnly m_q As New Concurrent.ConcurrentQueue(Of Action)
-
-        Public Overrides Sub Post(ByVal d As SendOrPostCallback, ByVal state As Object)
-            m_q.Enqueue(Sub() d(state))
-        End Sub
-
-        Public Overrides Function CreateCopy() As SynchronizationContext
-            Return Me
-        End Function
-
-        Public Sub Executer()
-            Dim a As Action = Nothing
-            While m_q.TryDequeue(a)
-                a()
-            End While
-        End Sub
-    End Class
-
-    Private Sub FermerDialogues(ByVal sender As Object, ByVal e As EventArgs)
-        For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
-            ' Mono's message box draws its text: it is read from the form's string fields.
-            Dim t As String = String.Join("|", {f.Text}.Concat(Tous(f).Select(Function(c) c.Text)))
-            For Each fi As FieldInfo In f.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
-                If fi.FieldType Is GetType(String) Then t &= "|" & CStr(fi.GetValue(f))
-            Next
-            m_dialogues.Add(t)
-            f.Close()
+    Private Sub FermerDialogue(ByVal f As Form)
+        ' Mono's message box draws its text: it is read from the form's string fields.
+        Dim t As String = String.Join("|", Tous(Of Control)(f).Select(Function(c) c.Text))
+        For Each fi As FieldInfo In f.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+            If fi.FieldType Is GetType(String) Then t &= "|" & CStr(fi.GetValue(f))
         Next
+        m_dialogues.Add(t)
+        f.Close()
     End Sub
-
-    Private Sub Attendre(ByVal cond As Func(Of Boolean))
-        Dim fin As Date = Date.Now.AddSeconds(60)
-        Do Until cond() OrElse Date.Now > fin
-            m_file.Executer()
-            Application.DoEvents()
-            Thread.Sleep(5)
-        Loop
-        Assert.That(cond(), [Is].True, "délai dépassé")
-    End Sub
-
-    Private Shared Function Trouver(Of T As Control)(ByVal c As Control, ByVal nom As String) As T
-        Return DirectCast(c.Controls.Find(nom, True).Single(), T)
-    End Function
 
     Private Function AppDansDossier() As DblApp
         Dim userDir As String = Path.Combine(m_dir, "Prisarex")
         Directory.CreateDirectory(userDir)
-        Return DirectCast(Activator.CreateInstance(GetType(DblApp), BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Object() {userDir}, Nothing), DblApp)
+        Return TestSupport.AppDansDossier(userDir)
     End Function
 
     ''' <summary>A workbook (NPOI) with a sheet of clients, an empty sheet and a sheet of one address.</summary>
@@ -144,10 +88,6 @@ Public Class Issue9ImportTests
         Return f
     End Function
 
-    Private Shared Function Ressource(ByVal key As String) As String
-        Return New Resources.ResourceManager("prisarex.Resources", GetType(DblApp).Assembly).GetString(key)
-    End Function
-
     Private Shared Function Echantillon() As String
         Return Path.Combine(Path.GetDirectoryName(GetType(DblApp).Assembly.Location), DblApp.SamplesDirName, "clients.txt")
     End Function
@@ -183,18 +123,14 @@ Public Class Issue9ImportTests
 
     ''' <summary>Clicks the accept button of the view's command bar.</summary>
     Private Shared Sub Accepter(ByVal v As DblView)
-        Dim cmd As DblCommandsCtl = Tous(v).OfType(Of DblCommandsCtl)().First()
-        Dim bt As Button = Tous(cmd).OfType(Of Button)() _
+        Dim cmd As DblCommandsCtl = Tous(Of DblCommandsCtl)(v).First()
+        Dim bt As Button = Tous(Of Button)(cmd) _
             .First(Function(b) b.Text = cmd.DblAcceptButtonText)
         bt.PerformClick()
     End Sub
 
-    Private Shared Function Tous(ByVal c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control)().SelectMany(Function(e) {e}.Concat(Tous(e)))
-    End Function
-
     Private Shared Function Hote(ByVal frm As DblMainForm) As DblViewHost
-        Return Tous(frm).OfType(Of DblViewHost)().First()
+        Return Tous(Of DblViewHost)(frm).First()
     End Function
 
 #End Region
@@ -252,7 +188,7 @@ Public Class Issue9ImportTests
                     End If
 
                     Accepter(v)
-                    Attendre(Function() TypeOf vh.DblCurrentView Is DblFileView)
+                    m_file.Attendre(Function() TypeOf vh.DblCurrentView Is DblFileView, 60)
                 Next
                 Assert.That(m_dialogues.Count, [Is].EqualTo(2))
                 Assert.That(m_dialogues, Has.All.Contains(Ressource("prj_load_conf")))
@@ -278,7 +214,7 @@ Public Class Issue9ImportTests
                 Assert.That(Trouver(Of Control)(page, "f_source").Text, [Is].EqualTo(xlsx))
 
                 ' both files in the left panel; a click on the first opens its page
-                Dim items As List(Of Control) = Tous(vh).Where(Function(c) c.GetType().Name = "PanelItem").ToList()
+                Dim items As List(Of Control) = Tous(Of Control)(vh).Where(Function(c) c.GetType().Name = "PanelItem").ToList()
                 Assert.That(items.Select(Function(c) c.Text), Has.Member("clients").And.Member("ventes - Clients"))
                 Dim item As Control = items.First(Function(c) c.Text = "clients")
                 item.GetType().GetMethod("DoClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(item, New Object() {False})

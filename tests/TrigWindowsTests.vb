@@ -1,9 +1,3 @@
-Imports System.Drawing
-Imports System.Globalization
-Imports System.Threading
-Imports System.Windows.Forms
-Imports trig.windows
-
 <TestFixture>
 Public Class TrigWindowsTests
 

@@ -1,11 +1,3 @@
-Imports System.Drawing
-Imports System.IO
-Imports System.Linq
-Imports System.Threading
-Imports System.Windows.Forms
-Imports prisarex
-Imports prisarex.ui
-
 ''' <summary>
 ''' The user interface library (005) and the themes (004): the default theme, a theme from a folder,
 ''' the style fallback, and a view running a background job with its progress bar.
@@ -18,16 +10,14 @@ Public Class UiTests
 
     <SetUp>
     Public Sub CreateDir()
-        m_dir = Path.Combine(Path.GetTempPath(), "prisarex-ui-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(m_dir)
+        m_dir = DossierTemporaire("prisarex-ui-")
         m_ctx = SynchronizationContext.Current
     End Sub
 
     <TearDown>
     Public Sub DeleteDir()
         Directory.Delete(m_dir, True)
-        WindowsFormsSynchronizationContext.AutoInstall = True
-        SynchronizationContext.SetSynchronizationContext(m_ctx)
+        RetirerFileAttente(m_ctx)
     End Sub
 
 #Region "Themes"
@@ -168,50 +158,7 @@ Public Class UiTests
         End Sub
     End Class
 
-    ''' <summary>
-    ''' Mono's WindowsFormsSynchronizationContext posts to one control made by the first thread
-    ''' that used it, which under NUnit may be another test's thread. Here the job's events
-    ''' (progress, completion) are queued instead and run on the test thread by Attendre, as the
-    ''' form's message loop runs them in the program.
-    ''' </summary>
-    Private Class FileAttente
-        Inherits SynchronizationContext
-
-        Private ReadOnly m_q As New Concurrent.ConcurrentQueue(Of Action)
-
-        Public Overrides Sub Post(ByVal d As SendOrPostCallback, ByVal state As Object)
-            m_q.Enqueue(Sub() d(state))
-        End Sub
-
-        Public Overrides Function CreateCopy() As SynchronizationContext
-            Return Me
-        End Function
-
-        Public Sub Executer()
-            Dim a As Action = Nothing
-            While m_q.TryDequeue(a)
-                a()
-            End While
-        End Sub
-    End Class
-
     Private m_file As FileAttente
-
-    Private Sub InstallerFile()
-        WindowsFormsSynchronizationContext.AutoInstall = False
-        m_file = New FileAttente()
-        SynchronizationContext.SetSynchronizationContext(m_file)
-    End Sub
-
-    Private Sub Attendre(ByVal cond As Func(Of Boolean))
-        Dim fin As Date = Date.Now.AddSeconds(20)
-        Do Until cond() OrElse Date.Now > fin
-            m_file.Executer()
-            Application.DoEvents()
-            Thread.Sleep(5)
-        Loop
-        Assert.That(cond(), [Is].True, "délai dépassé")
-    End Sub
 
     Private Shared Function Progression(ByVal v As DblView) As DblProgressCtl
         Return v.Controls.OfType(Of DblProgressCtl)().SingleOrDefault()
@@ -219,7 +166,7 @@ Public Class UiTests
 
     <Test>
     Public Sub ViewRunsAJobToTheEndWithItsProgressBar()
-        InstallerFile()
+        m_file = InstallerFileAttente()
         Using f As New Form()
             Dim v As New DblEssaiView()
             Dim tb As New TextBox()
@@ -238,7 +185,7 @@ Public Class UiTests
             Assert.That(tb.Enabled, [Is].False)
             Assert.That(v.DblState, [Is].EqualTo(DblViewState.Busy))
 
-            Attendre(Function() v.Termine)
+            m_file.Attendre(Function() v.Termine, 20)
 
             Assert.That(v.Annule, [Is].False)
             Assert.That(w.Compte, [Is].EqualTo(5))
@@ -255,7 +202,7 @@ Public Class UiTests
 
     <Test>
     Public Sub CancelButtonOfTheProgressBarStopsTheJob()
-        InstallerFile()
+        m_file = InstallerFileAttente()
         Using f As New Form()
             Dim v As New DblEssaiView()
             v.Dock = DockStyle.Fill
@@ -270,9 +217,9 @@ Public Class UiTests
             Assert.That(pc.Controls.OfType(Of Label)().Single().Text, [Is].EqualTo(
                 New Resources.ResourceManager("prisarex.ui.Resources", GetType(DblView).Assembly).GetString("WorkerInitMessage")))
 
-            Attendre(Function() w.Compte > 0)
+            m_file.Attendre(Function() w.Compte > 0, 20)
             bt.PerformClick()
-            Attendre(Function() v.Termine)
+            m_file.Attendre(Function() v.Termine, 20)
 
             Assert.That(v.Annule, [Is].True)
             Assert.That(w.Compte, [Is].LessThan(100000))
