@@ -6,9 +6,6 @@
 '   Data Source=<file>[;Mode=Share Exclusive|Read]       a project database: one SQLite file
 '   Data Source=<dir>;Extended Properties='text;...'     the text files of dir (schema.ini)
 '   Data Source=<file>;Extended Properties='Excel ...'   the worksheets of a workbook ([Sheet$])
-Imports System.Data.Common
-Imports System.IO
-Imports Mono.Data.Sqlite
 
 Public NotInheritable Class JetSqliteFactory
     Inherits DbProviderFactory

@@ -1,9 +1,6 @@
 ' Stand-in for the Jet/ACE OLE DB engine, part 4: where Jet would start from an empty .mdb, a new
 ' empty SQLite file, filled by running Jet SQL text through the stand-in (the build makes the
 ' template database dbldb this way).
-Imports System.Data.Common
-Imports System.IO
-Imports System.Text
 
 Public Class JetSqliteMakeDb
 

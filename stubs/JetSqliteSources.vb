@@ -1,11 +1,6 @@
 ' Stand-in for the Jet/ACE OLE DB engine, part 3: its text driver (delimited files described by the
 ' schema.ini beside them) and its Excel driver (worksheets, read here with ExcelDataReader). A file
 ' or worksheet is read into a SQLite table, which the SQL then reads.
-Imports System.Globalization
-Imports System.IO
-Imports System.Text
-Imports ExcelDataReader
-Imports Mono.Data.Sqlite
 
 Friend Class JetSqliteSources
 

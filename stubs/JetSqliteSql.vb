@@ -1,9 +1,6 @@
 ' Stand-in for the Jet/ACE OLE DB engine (Microsoft.Jet.OLEDB.4.0, Microsoft.ACE.OLEDB.12.0), part 2:
 ' the Jet SQL the program sends, rewritten where SQLite would not take it as Jet means it
 ' (../shared/gaps/5-jet-on-sqlite.md). Everything else goes to SQLite as it is.
-Imports System.Globalization
-Imports System.Text
-Imports Mono.Data.Sqlite
 
 Friend Enum JetTokKind
     Space

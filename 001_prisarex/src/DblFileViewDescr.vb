@@ -1,7 +1,3 @@
-Imports trig
-Imports trig.trig_lib
-Imports System.Windows.Forms
-
 ''' <summary>Descripteur de vue de fichier (pour le panneau MDI)</summary>
 Public Class DblFileViewDescr : Inherits ui.DblViewDescr
 	' propriétés

@@ -1,7 +1,3 @@
-Imports System.Text.RegularExpressions
-Imports trig
-
-
 Partial Public Class DblNormePostaleWorker
 
     ''' <summary>

@@ -1,5 +1,3 @@
-Imports trig.windows
-
 ''' <summary> Paramètres de connexion d'un projet SQL Server (création de projet). </summary>
 Public Class DblProjectSqlParametersCtl
 

@@ -1,6 +1,3 @@
-Imports trig
-Imports trig.trig_lib
-
 ''' <summary> Modification d'un enregistrement d'un fichier, champ par champ. </summary>
 Public Class DblRecordEditDlg
 

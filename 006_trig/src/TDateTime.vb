@@ -1,6 +1,3 @@
-Imports System.Globalization
-Imports System.Text.RegularExpressions
-
 ''' <summary>
 ''' A date value that can be passed around as an object (Nothing meaning "no date"), with the
 ''' shared date helpers of the library: the NullDate sentinel, ISO 8601 text and the preparation

@@ -1,6 +1,3 @@
-Imports System.Data.Common
-Imports trig.sql
-
 ''' <summary>
 ''' The transaction a TDbConnection currently owns. Commands created through it, or through the
 ''' connection while it is current, are enlisted in it; Commit and Rollback end it for the

@@ -1,7 +1,3 @@
-Imports System.Configuration
-Imports System.Data.Common
-Imports trig.sql
-
 Namespace Global.trig
 ''' <summary>
 ''' A TDbConnection over an OLE DB provider. The connection, its commands, parameters, adapters and

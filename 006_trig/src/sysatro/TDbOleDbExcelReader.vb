@@ -1,6 +1,3 @@
-Imports System.IO
-Imports trig.sql
-
 Namespace Global.trig
 ''' <summary>
 ''' Reads the worksheets of an Excel workbook through the OLE DB Excel driver: Jet's "Excel 8.0"

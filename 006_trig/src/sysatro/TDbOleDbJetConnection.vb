@@ -1,6 +1,3 @@
-Imports System.Data.Common
-Imports trig.sql
-
 Namespace Global.trig
 ''' <summary>
 ''' A Jet 4.0 (.mdb) or ACE 12.0 (.accdb) database file, with the Jet SQL formatter.

@@ -1,7 +1,3 @@
-Imports System.Data.Common
-Imports System.Data.SqlClient
-Imports trig.sql
-
 Namespace Global.trig
 ''' <summary>
 ''' A Microsoft SQL Server database through SqlClient, with the SQL Server formatter.

@@ -1,9 +1,7 @@
 Option Explicit On
 Option Strict On
 
-Imports System.ComponentModel
 
-Imports System.Windows.Forms
 
 Namespace trig.windows
 
