@@ -1,6 +1,7 @@
 ' Stand-in for the Jet/ACE OLE DB engine (Microsoft.Jet.OLEDB.4.0, Microsoft.ACE.OLEDB.12.0), part 2:
 ' the Jet SQL the program sends, rewritten where SQLite would not take it as Jet means it
-' (../shared/gaps/5-jet-on-sqlite.md). Everything else goes to SQLite as it is.
+' (dates, top, @@IDENTITY, operators, functions, select into, identity, column types, text compared
+' without case, external sources). Everything else goes to SQLite as it is.
 
 Friend Enum JetTokKind
     Space
