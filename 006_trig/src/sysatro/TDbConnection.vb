@@ -602,6 +602,16 @@ Partial Public MustInherit Class TDbConnection
     ''' Called by the reader so the connection knows which reader is active.
     ''' </summary>
     Private m_CurrentReader As TDataReader
+    ''' <summary>
+    ''' Disposing closes the provider's connection (and so releases a database opened exclusively).
+    ''' </summary>
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso m_Cn IsNot Nothing Then
+            m_Cn.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
 
     Friend Sub SetCurrentReader(ByVal reader As TDataReader)
         m_CurrentReader = reader

@@ -64,15 +64,5 @@ Public Class TDbOleDbConnection
         Return m_factory.CreateParameter()
     End Function
 
-    ''' <summary>
-    ''' Disposing closes the provider's connection (and so releases a database opened exclusively).
-    ''' </summary>
-    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-        If disposing AndAlso m_Cn IsNot Nothing Then
-            m_Cn.Dispose()
-        End If
-        MyBase.Dispose(disposing)
-    End Sub
-
 End Class
 End Namespace

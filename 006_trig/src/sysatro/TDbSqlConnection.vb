@@ -40,12 +40,5 @@ Public Class TDbSqlConnection
         Return New SqlParameter()
     End Function
 
-    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-        If disposing AndAlso m_Cn IsNot Nothing Then
-            m_Cn.Dispose()
-        End If
-        MyBase.Dispose(disposing)
-    End Sub
-
 End Class
 End Namespace
