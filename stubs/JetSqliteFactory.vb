@@ -465,7 +465,7 @@ Public Class JetSqliteCommand
         End Try
         m_running = Nothing
         m_conn.Track(cmd, rd)
-        Return New JetSqliteDataReader(rd)
+        Return New JetSqliteDataReader(cmd, rd)
     End Function
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
@@ -482,19 +482,49 @@ End Class
 Public Class JetSqliteDataReader
     Inherits DbDataReader
 
+    Private ReadOnly m_cmd As SqliteCommand
     Private ReadOnly m_rd As SqliteDataReader
+    Private m_types() As Type
 
-    Friend Sub New(ByVal rd As SqliteDataReader)
+    Friend Sub New(ByVal cmd As SqliteCommand, ByVal rd As SqliteDataReader)
+        m_cmd = cmd
         m_rd = rd
     End Sub
 
+    ''' <summary>
+    ''' The columns' types, read once. SQLite types a computed column by the value of the row it
+    ''' stands on; where that is null, the first value that is not gives the type (the statement
+    ''' runs again to find it), so that, as in Jet, the type does not depend on the rows' order.
+    ''' </summary>
+    Private Function SqliteType(ByVal i As Integer) As Type
+        If m_types Is Nothing Then
+            m_types = New Type(m_rd.FieldCount - 1) {}
+            Dim untyped As New List(Of Integer)
+            For c As Integer = 0 To m_types.Length - 1
+                m_types(c) = m_rd.GetFieldType(c)
+                If m_types(c) Is GetType(Object) Then untyped.Add(c)
+            Next
+            If untyped.Count > 0 Then
+                Using cmd As SqliteCommand = CType(m_cmd.Clone(), SqliteCommand), rd As SqliteDataReader = cmd.ExecuteReader()
+                    While untyped.Count > 0 AndAlso rd.Read()
+                        For Each c As Integer In untyped.Where(Function(x) Not rd.IsDBNull(x)).ToList()
+                            m_types(c) = rd.GetFieldType(c)
+                            untyped.Remove(c)
+                        Next
+                    End While
+                End Using
+            End If
+        End If
+        Return m_types(i)
+    End Function
+
     Private Function IsCounter(ByVal i As Integer) As Boolean
-        Return m_rd.GetFieldType(i) Is GetType(Long)
+        Return SqliteType(i) Is GetType(Long)
     End Function
 
     Public Overrides Function GetFieldType(ByVal i As Integer) As Type
         If IsCounter(i) Then Return GetType(Integer)
-        Return m_rd.GetFieldType(i)
+        Return SqliteType(i)
     End Function
 
     Public Overrides Function GetValue(ByVal i As Integer) As Object
@@ -514,7 +544,7 @@ Public Class JetSqliteDataReader
     Public Overrides Function GetSchemaTable() As DataTable
         Dim t As DataTable = m_rd.GetSchemaTable()
         For Each r As DataRow In t.Rows
-            If IsCounter(CInt(r("ColumnOrdinal"))) Then r("DataType") = GetType(Integer)
+            r("DataType") = GetFieldType(CInt(r("ColumnOrdinal")))
         Next
         Return t
     End Function

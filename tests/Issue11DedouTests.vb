@@ -222,6 +222,38 @@ Public Class Issue11DedouTests
     End Sub
 
     ''' <summary>
+    ''' Two records of one man, "M." on both (one letter once normalised), are found as one group:
+    ''' the equal letter neither counts nor rejects the pair, and setting the other record as the
+    ''' reference scores the group again with the same score.
+    ''' </summary>
+    <Test>
+    Public Sub SearchFindsAPairWhoseCivilityIsOneLetter()
+        Dim src As String = Path.Combine(m_dir, "civilites.txt")
+        EcrireFichierTexte(src, "Civilite" & vbTab & "Prenom" & vbTab & "Nom" & vbTab & "Adresse" & vbTab & "CP" & vbTab & "Ville", {
+                               "M." & vbTab & "Jean" & vbTab & "Dupont" & vbTab & "12 rue des Lilas" & vbTab & "75011" & vbTab & "Paris",
+                               "M." & vbTab & "Paul" & vbTab & "Arnaud" & vbTab & "5 avenue Foch" & vbTab & "69002" & vbTab & "Lyon",
+                               "M." & vbTab & "Jean" & vbTab & "Dupond" & vbTab & "12 r des Lilas" & vbTab & "75011" & vbTab & "PARIS"})
+        Dim ids As DblFieldId() = {DblFieldId.Civilité, DblFieldId.Prénom, DblFieldId.Nom, DblFieldId.Adr1, DblFieldId.CodePostal, DblFieldId.Ville}
+        m_f = m_dbl.Projet.ImporterFichier(ParametresImport(src, "civilites", ids), Nothing)
+        m_queue.Attendre(Function() True, 60, True)
+
+        Dim v As DblView = Rechercher(60, 80)
+        Assert.That(m_f.DdblFields, Has.Member(DblFieldId.Civilité))
+        Assert.That(Etat(), [Is].EquivalentTo(D("Dupont", "1/0/Dupont", "Dupond", "2/2/Dupont")))
+        Dim score = Function() m_f.Cn.ExecuteScalarInteger("select score_ref from " & m_f.TableDdbl & " where rtype = 2")
+        Dim trouve As Integer = score()
+        Assert.That(trouve, [Is].InRange(80, 99))
+
+        Dim g As DblDedouGrid = Grille(v)
+        Choisir(g, "Dupond")
+        Commande(g, Menu(g, "mnuSetRef").Text).PerformClick()
+        Valider(v, True)
+        Assert.That(Etat()("Dupont"), [Is].EqualTo("2/2/Dupond"))
+        Assert.That(score(), [Is].EqualTo(trouve))
+        Assert.That(m_dialogues, [Is].Empty)
+    End Sub
+
+    ''' <summary>
     ''' The review grid shows the group, its reference first; the filters found, marked and all,
     ''' and the file views (deduplicated file, duplicates) choose the rows; the sort orders put
     ''' the single record Arnaud first by name and last by best score or number of duplicates.

@@ -57,12 +57,16 @@ Public Class Issue12DedupTests
 
     Private Const Entete As String = "Nom" & vbTab & "Prenom" & vbTab & "Adresse" & vbTab & "CP" & vbTab & "Ville"
 
-    ''' <summary>Imports a tab-separated file the way the loader view does.</summary>
+    ''' <summary>
+    ''' Imports a tab-separated file the way the loader view does; lines of six values have a
+    ''' civility last.
+    ''' </summary>
     Private Function Importer(ByVal prj As DblProjet, ByVal nom As String, ByVal ParamArray lignes As String()) As DblDatafile
         Dim src As String = Path.Combine(m_dir, nom & ".txt")
-        EcrireFichierTexte(src, Entete, lignes)
-        Dim ids As DblFieldId() = {DblFieldId.Nom, DblFieldId.Prénom, DblFieldId.Adr1, DblFieldId.CodePostal, DblFieldId.Ville}
-        Return prj.ImporterFichier(ParametresImport(src, nom, ids), Nothing)
+        Dim ids As New List(Of DblFieldId) From {DblFieldId.Nom, DblFieldId.Prénom, DblFieldId.Adr1, DblFieldId.CodePostal, DblFieldId.Ville}
+        If lignes(0).Split(CChar(vbTab)).Length > ids.Count Then ids.Add(DblFieldId.Civilité)
+        EcrireFichierTexte(src, Entete & If(ids.Count > 5, vbTab & "Civilite", ""), lignes)
+        Return prj.ImporterFichier(ParametresImport(src, nom, ids.ToArray()), Nothing)
     End Function
 
     Private Function Ligne(ByVal ParamArray v As String()) As String
@@ -71,27 +75,28 @@ Public Class Issue12DedupTests
 
     ''' <summary>
     ''' Makes a project with the given files (the first one is searched against the second), then
-    ''' opens it in the main form as Main does.
+    ''' opens it in the main form as Main does. The lines of clients and reference default to five
+    ''' records each, of which two stand slightly changed in the other file.
     ''' </summary>
-    Private Function OuvrirProjet(ByVal deuxFichiers As Boolean) As DblMainViewVPanel
+    Private Function OuvrirProjet(ByVal deuxFichiers As Boolean, Optional ByVal clients As String() = Nothing, Optional ByVal reference As String() = Nothing) As DblMainViewVPanel
         Dim userDir As String = Path.Combine(m_dir, "Prisarex")
         Directory.CreateDirectory(userDir)
         m_dbl = AppDansDossier(userDir)
         Dim prjPath As String = Path.Combine(m_dir, "essai.dbl")
         Using prj As DblProjet = m_dbl.CreateProject(DblDbConnectInfo.CreateFromFile(prjPath), False)
-            Importer(prj, "clients",
+            Importer(prj, "clients", If(clients, {
                      Ligne("DUPONT", "Jean", "12 rue de la Paix", "69002", "LYON"),
                      Ligne("MARTIN", "Sophie", "5 avenue Foch", "75016", "PARIS"),
                      Ligne("BERNARD", "Luc", "8 place Bellecour", "69002", "LYON"),
                      Ligne("PETIT", "Anne", "3 boulevard Victor Hugo", "06000", "NICE"),
-                     Ligne("ROBERT", "Paul", "21 rue Nationale", "59000", "LILLE"))
+                     Ligne("ROBERT", "Paul", "21 rue Nationale", "59000", "LILLE")}))
             If deuxFichiers Then
-                Importer(prj, "reference",
+                Importer(prj, "reference", If(reference, {
                          Ligne("DURAND", "Marc", "40 cours Mirabeau", "13100", "AIX EN PROVENCE"),
                          Ligne("DUPOND", "Jean", "12 r de la Paix", "69002", "LYON"),
                          Ligne("LEROY", "Claire", "7 quai des Chartrons", "33000", "BORDEAUX"),
                          Ligne("MARTIN", "Sofie", "5 av Foch", "75016", "PARIS"),
-                         Ligne("MOREAU", "Henri", "15 rue de Siam", "29200", "BREST"))
+                         Ligne("MOREAU", "Henri", "15 rue de Siam", "29200", "BREST")}))
             End If
         End Using
 
@@ -345,6 +350,59 @@ Public Class Issue12DedupTests
 
         Assert.That(Rapport(DblDedupRecFilter.FichierDoublons), [Is].EquivalentTo({"DUPONT", "MARTIN"}))
         Assert.That(Rapport(DblDedupRecFilter.FichierDdbl), [Is].EquivalentTo({"BERNARD", "PETIT", "ROBERT"}))
+    End Sub
+
+    ''' <summary>
+    ''' The pairs whose civility is "M." on both sides (one letter once normalised) are found as
+    ''' those with "Mme": the equal letter neither counts nor rejects the pair.
+    ''' </summary>
+    <Test>
+    Public Sub SearchFindsThePairsWhoseCivilityIsOneLetter()
+        Dim vh As DblMainViewVPanel = OuvrirProjet(True,
+            {Ligne("MARTIN", "Sophie", "5 avenue Foch", "75016", "PARIS", "Mme"),
+             Ligne("DUPONT", "Jean", "12 rue de la Paix", "69002", "LYON", "M."),
+             Ligne("ROBERT", "Paul", "21 rue Nationale", "59000", "LILLE", "M."),
+             Ligne("PETIT", "Anne", "3 boulevard Victor Hugo", "06000", "NICE", "Mme")},
+            {Ligne("DUPOND", "Jean", "12 r de la Paix", "69002", "LYON", "M."),
+             Ligne("MARTIN", "Sofie", "5 av Foch", "75016", "PARIS", "Mme"),
+             Ligne("ROBER", "Paul", "21 r Nationale", "59000", "LILLE", "M."),
+             Ligne("MOREAU", "Henri", "15 rue de Siam", "29200", "BREST", "M.")})
+        Rechercher(vh)
+        Dim clients As DblDatafile = Fichier("clients")
+        Assert.That(clients.DedupFields, Has.Member(DblFieldId.Civilité))
+        Dim paire = Function(c As String, r As String) Ids(clients, c)(0) & "-" & Ids(Fichier("reference"), r)(0)
+        Assert.That(Associations(clients).Keys, [Is].EquivalentTo({paire("MARTIN", "MARTIN"), paire("DUPONT", "DUPOND"), paire("ROBERT", "ROBER")}))
+    End Sub
+
+    ''' <summary>
+    ''' When the file's first record has no match in the reference, the review opens on the record
+    ''' found and the "Tout" report lists every record and the candidate.
+    ''' </summary>
+    <Test>
+    Public Sub ReviewAndReportOpenWhenTheFirstRecordHasNoMatch()
+        Dim vh As DblMainViewVPanel = OuvrirProjet(True,
+            {Ligne("ROBERT", "Paul", "21 rue Nationale", "59000", "LILLE"),
+             Ligne("DUPONT", "Jean", "12 rue de la Paix", "69002", "LYON"),
+             Ligne("PETIT", "Anne", "3 boulevard Victor Hugo", "06000", "NICE")})
+        ' an error would be shown in a dialog: it is closed and its text kept
+        Dim erreurs As New List(Of String)
+        Dim t As System.Windows.Forms.Timer = MinuterieDialogues(200, Sub(f)
+                                                                          If Not TypeOf f Is DblExceptionDlg Then Return
+                                                                          erreurs.Add(String.Join(" ", Textes(f)))
+                                                                          f.Close()
+                                                                      End Sub)
+        Dim g As DblDedupGrid
+        Try
+            g = Grille(Rechercher(vh))
+        Finally
+            t.Stop()
+            t.Dispose()
+        End Try
+        Assert.That(erreurs, [Is].Empty)
+        Dim c As Integer = Ids(Fichier("clients"), "DUPONT")(0)
+        Dim r As Integer = Ids(Fichier("reference"), "DUPOND")(0)
+        Assert.That(Lignes(g).Select(Function(l) l(1) & ":" & l(2)), [Is].EqualTo({c & ":0", c & ":" & r}))
+        Assert.That(Rapport(DblDedupRecFilter.Tout), [Is].EquivalentTo({"ROBERT", "DUPONT", "DUPOND", "PETIT"}))
     End Sub
 
     ''' <summary>

@@ -182,8 +182,10 @@ Public Class DblComparer
 
         If s1.norm.Length = 1 AndAlso s2.norm(0) = s1.norm(0) Then
             'pas de traitement pour une lettre isolée
+            res.weight = 0
         ElseIf s2.norm.Length = 1 AndAlso s2.norm(0) = s1.norm(0) Then
             'pas de traitement pour une lettre isolée
+            res.weight = 0
         Else
             res.distance = CalcDistance(s1.norm, s2.norm, fcfg.DistMax)
             ' Normalized values are equal. The score is 100 if the raw values also match
