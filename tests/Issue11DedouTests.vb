@@ -214,6 +214,7 @@ Public Class Issue11DedouTests
         ' groups, one group found
         m_vp.DblOpenView(New DblFileViewDescr(m_f), DblViewOpenMode.VrcClicked)
         Dim stats As DataGridView = DirectCast(m_vp.DblCurrentView.Controls.Find("stddbl", True).Single().Controls("dgv"), DataGridView)
+        Assert.That(stats.Columns.Cast(Of DataGridViewColumn)().Skip(1).Select(Function(c) c.HeaderText), [Is].EqualTo({"Initial", "Courant", "Différence"}))
         Dim courant = Function(cle As String) stats.Rows.Cast(Of DataGridViewRow)().Where(Function(r) CStr(r.Cells(0).Value) = Ressource(cle)).Select(Function(r) Convert.ToInt32(r.Cells(2).Value)).ToList()
         Assert.That(courant("file_stat_found"), [Is].EqualTo({1, 1}))
         Assert.That(courant("file_stat_undet"), [Is].EqualTo({1, 0}))

@@ -443,6 +443,23 @@ Public Class Issue12DedupTests
     End Sub
 
     ''' <summary>
+    ''' In the "Rapprochement" statistics, a record matched to the reference record that has the
+    ''' same id counts as a group found, as any other.
+    ''' </summary>
+    <Test>
+    Public Sub StatisticsCountAGroupWhoseReferenceRecordHasTheSameId()
+        Dim vh As DblMainViewVPanel = OuvrirProjet(True, Nothing,
+            {Ligne("DUPOND", "Jean", "12 r de la Paix", "69002", "LYON"),
+             Ligne("MOREAU", "Henri", "15 rue de Siam", "29200", "BREST")})
+        Rechercher(vh)
+        Assert.That(Associations(Fichier("clients")).Keys, [Is].EqualTo({"1-1"}))
+
+        Assert.That(vh.DblOpenView("DblFileStatsDedupView-" & Fichier("clients").Id, DblViewOpenMode.SingleClick), [Is].True)
+        Dim l As List(Of String) = Trouver(Of DataGridView)(vh.DblCurrentView).Rows.Cast(Of DataGridViewRow)().Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(If(c.FormattedValue, ""))))).ToList()
+        Assert.That(l.GetRange(4, 2), [Is].EqualTo({"Groupes de doublons|1|1|0", "Trouvés|1|1|0"}))
+    End Sub
+
+    ''' <summary>
     ''' "Annuler", once confirmed, drops the change made in the grid: the record shows its stored
     ''' state again and nothing is written.
     ''' </summary>

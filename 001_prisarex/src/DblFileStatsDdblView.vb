@@ -6,6 +6,9 @@ Partial Public Class DblFileStatsDdblView
 
         ''' <summary> Initialise la grille. </summary>
         Protected Overrides Sub DblInitStats()
+            dgcAuto.HeaderText = "Initial"
+            dgcUser.HeaderText = "Courant"
+            dgcTotal.HeaderText = "Différence"
             ' recherche de la table initiale
             Dim tc, tinit As String
             ' Without a DdblDate both names stay empty, and every row then shows zeros.

@@ -101,7 +101,7 @@ Partial Public Class DblFileStatsDedupView
             sql.AppendFormat(", sum({0}) as ind", sf.SqlIIf("(d.rstate = {0})", "1", "0", 0))
             sql.AppendFormat(" from {0} as d", tbl)
             If grp Then
-                sql.Append(" where (d.id_ref <> 0) and (d.id_ref is not null) and (d.id_ref <> d.id)")
+                sql.Append(" where (d.id_ref <> 0) and (d.id_ref is not null)")
                 sql.Append(" group by d.id_ref) as d")
             End If
             Return m_file.Cn.ExecuteRecord(sql.ToString)
