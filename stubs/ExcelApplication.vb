@@ -228,7 +228,8 @@ Friend Class ExcelHtmlImport
             Dim between As String = html.Substring(pos, m.Index - pos)
             pos = m.Index + m.Length
             If cell IsNot Nothing Then
-                cell.Append(between)
+                ' The page's own line feeds are white space: only <br> breaks a cell's line.
+                cell.Append(between.Replace(vbLf, " "))
             ElseIf tableDepth = 0 Then
                 outside.Append(between)
             End If

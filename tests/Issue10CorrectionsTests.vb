@@ -205,6 +205,17 @@ Public Class Issue10CorrectionsTests
         Assert.That(ValeurInitiale(f, r, DblFieldId.Prénom), [Is].EqualTo("jean"))
     End Sub
 
+    ''' <summary>"pl" and "pl." before a street name are expanded to "place".</summary>
+    <Test>
+    Public Sub AutoCorrectionExpandsPlace()
+        Dim f As DblDatafile = OuvrirFichier(
+            "M." & vbTab & "luc" & vbTab & "BERNARD" & vbTab & "8 pl bellecour" & vbTab & "69002" & vbTab & "LYON",
+            "MME" & vbTab & "anne" & vbTab & "PETIT" & vbTab & "3 pl. du capitole" & vbTab & "31000" & vbTab & "TOULOUSE")
+        CorrectionAuto(True)
+        Assert.That(Valeur(f, Ligne(f, DblFieldId.Nom, "BERNARD"), DblFieldId.Adr1), [Is].EqualTo("8 place Bellecour"))
+        Assert.That(Valeur(f, Ligne(f, DblFieldId.Nom, "PETIT"), DblFieldId.Adr1), [Is].EqualTo("3 place du Capitole"))
+    End Sub
+
 #End Region
 
 #Region "Manual edits"
@@ -407,6 +418,35 @@ Public Class Issue10CorrectionsTests
         Dim st As DblCorrectionStats = DirectCast(f.LireStatsTraitement(GetType(DblCorrectionStats), DblCorrectionStats.IdStatsCommunes), DblCorrectionStats)
         Assert.That(st(DblFieldId.Ville), [Is].EqualTo(2))
         Assert.That(st(DblFieldId.CodePostal), [Is].EqualTo(1))
+    End Sub
+
+    ''' <summary>
+    ''' A town typed in part, then chosen among the proposals with the keyboard (Ctrl+Enter), shows
+    ''' in the edited cell and is stored by "Appliquer" once the row is left.
+    ''' </summary>
+    <Test>
+    Public Sub TownChosenWithTheKeyboardIsApplied()
+        Dim f As DblDatafile = OuvrirFichier(
+            "M." & vbTab & "jean" & vbTab & "DUPONT" & vbTab & "1 rue Thiers" & vbTab & "38000" & vbTab & "GRENOBEL",
+            "MME" & vbTab & "marie" & vbTab & "DURAND" & vbTab & "3 rue Foch" & vbTab & "69002" & vbTab & "LYON")
+        Dim v As DblCorrectionCommunesView = Ouvrir(Of DblCorrectionCommunesView)()
+        Dim dgvFile As DataGridView = Trouver(Of DataGridView)(v, "dgvFile")
+        Dim dgvRef As DataGridView = Trouver(Of DataGridView)(v, "dgvRef")
+        Dim ligneDe As Func(Of String, DataGridViewRow) = Function(ville) dgvFile.Rows.Cast(Of DataGridViewRow)().Single(Function(x) CStr(x.Cells("dgcFileVille").Value) = ville)
+
+        Dim row As DataGridViewRow = ligneDe("GRENOBEL")
+        dgvFile.CurrentCell = row.Cells("dgcFileVille")
+        Assert.That(dgvFile.IsCurrentCellInEditMode, [Is].True)
+        dgvFile.EditingControl.Text = "GRENOB"
+        m_queue.Attendre(Function() dgvRef.Rows.Count = 1, 30)
+        Assert.That(dgvRef.Rows(0).Cells("dgcRefVille").Value, [Is].EqualTo("Grenoble"))
+        GetType(trig.windows.TDataGridViewCtl).GetMethod("ProcessCmdKey", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(dgvFile, New Object() {New Message(), Keys.Control Or Keys.Enter})
+        ' what the cell shows: its editor's text while it is edited
+        Assert.That(If(dgvFile.IsCurrentCellInEditMode, dgvFile.EditingControl.Text, row.Cells("dgcFileVille").FormattedValue), [Is].EqualTo("Grenoble"))
+        dgvFile.CurrentCell = ligneDe("LYON").Cells("dgcFileVille")
+        Accepter(v)
+        Assert.That(m_dialogues, [Is].Empty)
+        Assert.That(Valeur(f, Ligne(f, DblFieldId.Nom, "DUPONT"), DblFieldId.Ville), [Is].EqualTo("Grenoble"))
     End Sub
 
 #End Region

@@ -186,8 +186,8 @@ Public Class Issue13ReportsTests
     ''' The corrected file, after the automatic correction, exported from its view with the
     ''' "before correction" columns in each format the file box offers: one row for each record,
     ''' the corrected and the first values side by side, and the postcode 01000 kept as written
-    ''' (a text cell in the workbooks). The written file is then handed to the shell to open
-    ''' (nothing to open it here: no error).
+    ''' (a text cell in the workbooks), an empty cell left empty. The written file is then handed
+    ''' to the shell to open (nothing to open it here: no error).
     ''' </summary>
     <TestCase(".csv"), TestCase(".txt"), TestCase(".html"), TestCase(".xls"), TestCase(".xlsx")>
     Public Sub CorrectedFileExportsWithItsFirstValuesToEachFormat(ByVal ext As String)
@@ -205,6 +205,7 @@ Public Class Issue13ReportsTests
         Assert.That(Cellule(lignes, "3", init), [Is].EqualTo("Lyon Cedex 02"))
         Assert.That(Cellule(lignes, "1", "Prenom"), [Is].EqualTo("Jean"))
         Assert.That(Cellule(lignes, "1", "CP"), [Is].EqualTo("01000"))
+        Assert.That(Cellule(lignes, "1", "Cedex"), [Is].Empty)
     End Sub
 
     ''' <summary>

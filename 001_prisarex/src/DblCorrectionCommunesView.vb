@@ -618,7 +618,9 @@ Public Class DblCorrectionCommunesView
 
             If dgr IsNot Nothing Then
                 ddr = DblGetDataRow(dgr)
-                ' Only the city is replaced. The postal code stays as entered.
+                ' Only the city is replaced. The postal code stays as entered. A cell being edited
+                ' is ended first, or leaving the row would write the edited text back.
+                dgvFile.EndEdit()
                 ddr(VilleEditField) = r.Nom
             End If
 

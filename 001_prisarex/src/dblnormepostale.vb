@@ -109,8 +109,8 @@ Class DblNormePostale
   Private Shared ReadOnly AdrAbrevFauboug As New Regex(" (fg|fbg) ", RegexOptions.IgnoreCase)
   Private Shared ReadOnly AdrAbrevImpasse As New Regex(" imp\.? ", RegexOptions.IgnoreCase)
   Private Shared ReadOnly AdrAbrevLotissement As New Regex(" lot\.? ", RegexOptions.IgnoreCase)
-  Private Shared ReadOnly AdrAbrevPlace As New Regex("^pl.\? ", RegexOptions.IgnoreCase)
-  Private Shared ReadOnly AdrAbrevPlace2 As New Regex(" pl.\? ", RegexOptions.IgnoreCase)
+  Private Shared ReadOnly AdrAbrevPlace As New Regex("^pl\.? ", RegexOptions.IgnoreCase)
+  Private Shared ReadOnly AdrAbrevPlace2 As New Regex(" pl\.? ", RegexOptions.IgnoreCase)
   Private Shared ReadOnly AdrResidence As New Regex(" r[eé]sid\.? ", RegexOptions.IgnoreCase)
   ''' <summary>
   ''' Also matches a lone "r" or "r." between spaces.
