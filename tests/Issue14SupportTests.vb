@@ -178,6 +178,38 @@ Public Class Issue14SupportTests
         Assert.That(RefusJournalises(), [Is].EqualTo(avant))
     End Sub
 
+    ''' <summary>
+    ''' "Annuler" in the activation form goes back to the status view and the dialog stays open;
+    ''' "Fermer" there closes it.
+    ''' </summary>
+    <Test>
+    Public Sub CancelInTheActivationFormGoesBackToTheStatusView()
+        Dim annuler = Function(d As DblActivationDlg) DirectCast(Champ(Champ(d, "_cmdb"), "_btCancel"), Button)
+        Dim vue As String = Nothing
+        Dim p As New Pilote(
+            Function()
+                Dim d As DblActivationDlg = Ouverte(Of DblActivationDlg)()
+                If d Is Nothing Then Return False
+                DirectCast(Champ(d, "btActivate"), Button).PerformClick()
+                annuler(d).PerformClick()
+                Return True
+            End Function,
+            Function()
+                Dim d As DblActivationDlg = Ouverte(Of DblActivationDlg)()
+                If d Is Nothing Then vue = "fermée" : Return True
+                vue = String.Format("{0}/{1}/{2}", Trouver(Of Control)(d, "rtb").Visible, Trouver(Of Control)(d, "pact").Visible, annuler(d).Text)
+                annuler(d).PerformClick()
+                Return True
+            End Function)
+        Using dlg As New DblActivationDlg()
+            Assert.That(dlg.DblShowActivationDlg(Nothing), [Is].False)
+        End Using
+        p.Fin()
+
+        Assert.That(p.Expire, [Is].False)
+        Assert.That(vue, [Is].EqualTo("True/False/" & Ressource("cmdClose")))
+    End Sub
+
 #End Region
 
 #Region "EULA"
@@ -477,7 +509,7 @@ Public Class Issue14SupportTests
 
     ''' <summary>
     ''' At start-up the main form checks the update service in the background and, the service
-    ''' naming a newer version, shows the notification bar with that version.
+    ''' naming a newer version, shows the notification bar with that version, its message readable.
     ''' </summary>
     <Test>
     Public Sub StartUpCheckShowsTheUpdateBar()
@@ -493,6 +525,10 @@ Public Class Issue14SupportTests
                 Assert.That(barre.Visible, [Is].True)
                 Assert.That(DirectCast(Champ(barre, "_prompt"), Label).Text, [Is].EqualTo(String.Format(Ressource("updaterNotification"), "99.1.0.0")))
                 Assert.That(MenuDvpt(frm, Nothing).Visible, [Is].False)
+                ' the message has the room of its text inside the padding, centred in the bar
+                Dim pr As Label = DirectCast(Champ(barre, "_prompt"), Label)
+                Assert.That(pr.Height - pr.Padding.Vertical, [Is].GreaterThanOrEqualTo(pr.Font.Height))
+                Assert.That(pr.Padding.Top, [Is].EqualTo(pr.Padding.Bottom).And.GreaterThan(0))
             End Sub)
     End Sub
 

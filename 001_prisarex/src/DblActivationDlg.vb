@@ -97,6 +97,9 @@ Public Class DblActivationDlg
         ' Gives the read-only text box the form's background so the status text blends into the
         ' dialog.
         Me.rtb.BackColor = Me.BackColor
+        ' Cancel, the form's CancelButton, closes the dialog only where OnDblCancel says so: in the
+        ' activation view it goes back to the status view.
+        Me.CancelButton.DialogResult = System.Windows.Forms.DialogResult.None
     End Sub
 
     ''' <summary>

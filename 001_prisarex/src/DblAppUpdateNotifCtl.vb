@@ -45,8 +45,8 @@ Partial Public Class DblAppUpdateNotifCtl
         Try
             m_layout = True
             ' Centers the label vertically. For example, a 30 px container and a 16 px label give
-            ' 7 px top and bottom.
-            Dim m As Integer = (m_cnt.Height - prompt.Height) \ 2
+            ' 7 px top and bottom. The label's height is its text's, without the padding set before.
+            Dim m As Integer = (m_cnt.Height - (prompt.PreferredHeight - prompt.Padding.Vertical)) \ 2
             prompt.Padding = New Padding(6, m, 6, m)
         Catch ex As Exception
             ' Errors are logged rather than thrown, since this also runs from the constructor and
