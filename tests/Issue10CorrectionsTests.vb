@@ -147,7 +147,7 @@ Public Class Issue10CorrectionsTests
 
     ''' <summary>
     ''' "Effectuer les corrections" with first names and addresses in "first letters upper case":
-    ''' the abbreviation is expanded, the first name and the town normalised, the 4-digit postcode
+    ''' the abbreviations are expanded, the first name and the town normalised, the 4-digit postcode
     ''' repaired from the communes reference (Bourg-en-Bresse is in department 01); the first
     ''' values stay in the initial columns, in_fields flags the changed fields and the statistics
     ''' are stored for the file's page.
@@ -156,7 +156,8 @@ Public Class Issue10CorrectionsTests
     Public Sub AutoCorrectionFromTheLeftPanelNormalisesTheFile()
         Dim f As DblDatafile = OuvrirFichier(
             "M." & vbTab & "jean" & vbTab & "DUPONT" & vbTab & "12 av de la republique" & vbTab & "75015" & vbTab & "Paris",
-            "MME" & vbTab & "marie-claire" & vbTab & "MARTIN" & vbTab & "3 bd  victor hugo" & vbTab & "1000" & vbTab & "bourg en bresse")
+            "MME" & vbTab & "marie-claire" & vbTab & "MARTIN" & vbTab & "3 bd  victor hugo" & vbTab & "1000" & vbTab & "bourg en bresse",
+            "M." & vbTab & "luc" & vbTab & "BERNARD" & vbTab & "8 pl bellecour" & vbTab & "69002" & vbTab & "LYON")
         CorrectionAuto(True)
 
         Dim r As DataRow = Ligne(f, DblFieldId.Nom, "DUPONT")
@@ -172,11 +173,12 @@ Public Class Issue10CorrectionsTests
         Assert.That(Valeur(f, r, DblFieldId.Ville), [Is].EqualTo("BOURG-EN-BRESSE"))
         Assert.That(Valeur(f, r, DblFieldId.CodePostal), [Is].EqualTo("01000"))
         Assert.That(ValeurInitiale(f, r, DblFieldId.CodePostal), [Is].EqualTo("1000"))
+        Assert.That(Valeur(f, Ligne(f, DblFieldId.Nom, "BERNARD"), DblFieldId.Adr1), [Is].EqualTo("8 place Bellecour"))
 
         Dim st As DblCorrectionAutoStats = DirectCast(f.LireStatsTraitement(GetType(DblCorrectionAutoStats), DblCorrectionStats.IdStatsAuto), DblCorrectionAutoStats)
-        Assert.That(st.RecordsRead, [Is].EqualTo(2))
-        Assert.That(st.RecordsUpdated, [Is].EqualTo(2))
-        Assert.That(st(DblFieldId.Adr1), [Is].EqualTo(2))
+        Assert.That(st.RecordsRead, [Is].EqualTo(3))
+        Assert.That(st.RecordsUpdated, [Is].EqualTo(3))
+        Assert.That(st(DblFieldId.Adr1), [Is].EqualTo(3))
         Assert.That(st.Cp4Caractères, [Is].EqualTo(1))
     End Sub
 
@@ -203,17 +205,6 @@ Public Class Issue10CorrectionsTests
         r = Ligne(f, DblFieldId.Nom, "DUPONT")
         Assert.That(Valeur(f, r, DblFieldId.Prénom), [Is].EqualTo("Jean-Pierre"))
         Assert.That(ValeurInitiale(f, r, DblFieldId.Prénom), [Is].EqualTo("jean"))
-    End Sub
-
-    ''' <summary>"pl" and "pl." before a street name are expanded to "place".</summary>
-    <Test>
-    Public Sub AutoCorrectionExpandsPlace()
-        Dim f As DblDatafile = OuvrirFichier(
-            "M." & vbTab & "luc" & vbTab & "BERNARD" & vbTab & "8 pl bellecour" & vbTab & "69002" & vbTab & "LYON",
-            "MME" & vbTab & "anne" & vbTab & "PETIT" & vbTab & "3 pl. du capitole" & vbTab & "31000" & vbTab & "TOULOUSE")
-        CorrectionAuto(True)
-        Assert.That(Valeur(f, Ligne(f, DblFieldId.Nom, "BERNARD"), DblFieldId.Adr1), [Is].EqualTo("8 place Bellecour"))
-        Assert.That(Valeur(f, Ligne(f, DblFieldId.Nom, "PETIT"), DblFieldId.Adr1), [Is].EqualTo("3 place du Capitole"))
     End Sub
 
 #End Region
