@@ -20,9 +20,9 @@ Public Class DblCorrectionCommunesData
         Dim value As String = NStr(dr.Item(dc, DataRowVersion.Proposed))
         Dim val2 As String = NStr(dr.Item(dc, DataRowVersion.Current))
         ' If the proposed value equals the current one, the edit changes nothing and the init
-        ' column is cleared.
+        ' column is cleared only if it holds that value.
         If String.CompareOrdinal(value, val2) = 0 Then
-            dr.Item(dcInit) = DBNull.Value
+            If String.CompareOrdinal(value, NStr(dr.Item(dcInit))) = 0 Then dr.Item(dcInit) = DBNull.Value
             Return
         End If
         Dim vinit As String = NStr(dr.Item(dcInit))
@@ -201,6 +201,7 @@ Public Class DblCorrectionCommunesData
             ActualiserÉtatsValidité(dr)
         ElseIf e.Column Is m_dcCP Then
             UpdateInitialValue(dr, m_dcCP, m_dcCP_NEW)
+            dr("DEPARTEMENT") = DblNormePostale.DeptDepuisCP(dr.GetString("CP"))
             ActualiserÉtatsValidité(dr)
         End If
     End Sub
