@@ -189,7 +189,9 @@ Public Class DblCorrectionCommunesView
     Public Overrides Sub DblDispose(ByVal dispcb As System.EventHandler)
 
         ' Ends the worker loop, which also stops once the view is disposed.
+        m_reflt_dispcb = dispcb
         bgw.CancelAsync()
+        If Not bgw.IsBusy AndAlso dispcb IsNot Nothing Then dispcb.Invoke(Me, EventArgs.Empty)
 
     End Sub
 
@@ -439,9 +441,9 @@ Public Class DblCorrectionCommunesView
             End If
             Return chg
         Finally
-            ' Whatever the outcome, the view goes back to Init, which also disables the apply and
+            ' After a successful save, the view goes back to Init, which also disables the apply and
             ' cancel buttons (see DblChangeState).
-            DblChangeState(DblViewState.Init)
+            If chg Then DblChangeState(DblViewState.Init)
             DblSetDefaultCursor()
         End Try
 
@@ -581,11 +583,13 @@ Public Class DblCorrectionCommunesView
 
             ' A new request flags the running search as cancelled, and m_reflt_ns is overwritten.
             ' If several requests come in during one search, only the last one runs.
-            If m_reflt_cs IsNot Nothing Then
-                m_reflt_cs.Cancelled = True
-            End If
+            SyncLock m_data
+                If m_reflt_cs IsNot Nothing Then
+                    m_reflt_cs.Cancelled = True
+                End If
 
-            m_reflt_ns = c
+                m_reflt_ns = c
+            End SyncLock
 
             ' The worker is started only once. While it runs, it picks up m_reflt_ns by itself.
             If Not bgw.IsBusy Then
@@ -974,7 +978,8 @@ Public Class DblCorrectionCommunesView
 
     Private Sub mnuFileRefCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
     Handles mnuFileFix.Click
-        DblUpdateFromSelectedRef(m_cxr, False)
+        If m_cxr IsNot Nothing AndAlso m_cxr.DataGridView Is dgvFile Then dgvFile.CurrentCell = m_cxr.Cells(dgcFileVille.Index)
+        DblUpdateFromSelectedRef(Nothing, False)
     End Sub
 
     '-----------------------------------------------------------------------
