@@ -161,6 +161,7 @@ Public Class DblDedouGrid
     Dim rowrec As TDataRow
     Dim state As DblDedupRecState
     Dim nullablestate As New Nullable(Of DblDedupRecState)
+    Dim stateMixed As Boolean = False
     Dim rowRetained As New Dictionary(Of Integer, DBNull)
     Dim rtype As DblDedupRecType
     Dim id_ref As Integer
@@ -195,8 +196,11 @@ Public Class DblDedouGrid
       End If
 
       state = rowrec.GetInteger("rstate")
-      If Not nullablestate.HasValue Then nullablestate = state
-      If nullablestate.Value <> state Then nullablestate = Nothing
+      If Not stateMixed AndAlso Not nullablestate.HasValue Then nullablestate = state
+      If nullablestate.HasValue AndAlso nullablestate.Value <> state Then
+        nullablestate = Nothing
+        stateMixed = True
+      End If
     Next
 
     Dim cmdUngroup As Boolean = False 'dégrouper
