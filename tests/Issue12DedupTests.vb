@@ -251,9 +251,9 @@ Public Class Issue12DedupTests
                         Assert.That(Defaire(g).Enabled, [Is].False)
                     End Sub
 
-        ' keep the sure match: it is no longer a duplicate, left pending
+        ' keep the sure match: it is no longer a duplicate, kept
         Dim garde As New Dictionary(Of String, Integer)(init)
-        garde(dupont) = CInt(DblDedupRecState.Pending)
+        garde(dupont) = CInt(DblDedupRecState.Keep)
         faire(c(0), "mnuKeep", garde)
 
         ' delete the kept one: a duplicate of the reference

@@ -221,7 +221,7 @@ Public Class DblDedupGrid
         DblChangeSelectedRowsState(DblDedupRecState.Keep)
     End Sub
     Private Sub mnuKeep_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuKeep.Click
-        DblChangeSelectedRowsState(DblDedupRecState.Pending)
+        DblChangeSelectedRowsState(DblDedupRecState.Keep)
     End Sub
 
     Private Sub mnuDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuDelete.Click
