@@ -58,8 +58,10 @@ Public Class DblDedupGridBase
     End If
 
     'Setup pens
+    If Me.m_ridBottomBorderPen IsNot Nothing Then Me.m_ridBottomBorderPen.Dispose()
     Me.m_ridBottomBorderPen = m_stlGrid.Borders.Bottom.CreatePen()
 
+    If Me.m_ridRightBorderPen IsNot Nothing Then Me.m_ridRightBorderPen.Dispose()
     Me.m_ridRightBorderPen = m_stlGrid.Borders.Right.CreatePen()
 
     'Initialize grid view
