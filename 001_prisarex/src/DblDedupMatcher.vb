@@ -96,7 +96,10 @@ Public Class DblDedupMatcher
         End If
 
         'ajouter l'id pour avoir un ordre fixe
-        If (sb.Length > 0) Then sb.Append(",id")
+        If (sb.Length > 0) Then
+            If (cpt > 0) Then sb.Append(","c)
+            sb.Append("id")
+        End If
 
         Return sb.ToString
     End Function
