@@ -84,9 +84,9 @@ Public Class DblDedupPointageWorker
         sql.Length = 0
         sql.AppendFormat("select {0} as rtype, a.*", CInt(DblDedupRecType.DeDup))
         sql.AppendFormat(", (select {1} from {0} as c where c.id = a.id) as ord_s0", m_file.Table, m_idcn)
-        sql.AppendFormat(", (select count(*) from {0} as c where c.id = a.id) as mcount", m_file.TableDedup)
-        sql.AppendFormat(", (select max(score_ref) from {0} as c where c.id = a.id) as score_ref_max", m_file.TableDedup)
-        sql.AppendFormat(", (select min(score_ref) from {0} as c where c.id = a.id) as score_ref_min", m_file.TableDedup)
+        sql.AppendFormat(", (select count(*) from {0} as c where c.id = a.id and c.id_ref <> 0) as mcount", m_file.TableDedup)
+        sql.AppendFormat(", (select max(score_ref) from {0} as c where c.id = a.id and c.id_ref <> 0) as score_ref_max", m_file.TableDedup)
+        sql.AppendFormat(", (select min(score_ref) from {0} as c where c.id = a.id and c.id_ref <> 0) as score_ref_min", m_file.TableDedup)
 
         ' Reference columns take the name of the data file column with the same FieldId, so both
         ' share a grid column. Unmatched ones get RefColumnSfx so they cannot clash.
@@ -612,6 +612,10 @@ Public Class DblDedupPointageWorker
                 If tx IsNot Nothing Then
                     tx.Rollback()
                     m_dblt.RejectChanges()
+
+                    For Each dr0 In rows
+                        dr0("change_nr") = -1
+                    Next
                 End If
             End Try
         End If
