@@ -10,5 +10,6 @@ Public Class DblDvptConfig
         frm.pg.SelectedObject = My.Settings
 
         frm.ShowDialog(owner)
+        frm.Dispose()
     End Sub
 End Class
