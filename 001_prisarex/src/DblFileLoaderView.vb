@@ -309,9 +309,9 @@ Public Class DblFileLoaderView
     End Sub
 
     Protected Overrides Function ProcessCmdKey(ByRef msg As System.Windows.Forms.Message, ByVal keyData As System.Windows.Forms.Keys) As Boolean
-        ' Either Ctrl or Shift held with A is enough to pass this test, and the key is consumed so
+        ' Ctrl and Shift must both be held with A to pass this test, and the key is consumed so
         ' the grid never receives it. The only way to reveal the "import as text" option is here.
-        If (keyData And (Keys.Control Or Keys.Shift)) <> 0 Then
+        If (keyData And (Keys.Control Or Keys.Shift)) = (Keys.Control Or Keys.Shift) Then
             If (keyData And Keys.KeyCode) = Keys.A Then
                 Me.chkImex.Visible = True
                 Return True
