@@ -233,8 +233,11 @@ Public Class DblMainForm : Inherits DblForm
       ' with AutoLogin set, which opens directly.
       If db.RequiresLogin AndAlso (appinit = False OrElse Not db.AutoLogin) Then
         sqlLogin = New DblProjectSqlLogin
-        p = sqlLogin.DblOpenProject(Me, Me.m_app, db)
-        sqlLogin.Dispose()
+        Try
+          p = sqlLogin.DblOpenProject(Me, Me.m_app, db)
+        Finally
+          sqlLogin.Dispose()
+        End Try
       Else
         p = Me.m_app.OpenProject(db)
       End If
@@ -572,6 +575,7 @@ Public Class DblMainForm : Inherits DblForm
       ' setting is flipped.
       curprj = m_prj.Path
       m_prj.Dispose()
+      m_prj = Nothing
     End If
 
     DblApp.SetCurrentTheme()
@@ -588,7 +592,7 @@ Public Class DblMainForm : Inherits DblForm
 
       DblOpenProject(curprj, False)
       My.MySettings.Default.Save()
-    Else
+    ElseIf Me.m_prj Is Nothing = False Then
       ' Without a toggle, the same project is re-initialised so the title and view follow the new
       ' theme.
       DblInitCurrentProject(Me.m_prj, False)
@@ -646,19 +650,24 @@ Public Class DblMainForm : Inherits DblForm
   End Sub
 
   Private Sub DblCheckForAppUpdates(ByVal state As Object)
-    Dim du As New DblUpdater(Me.m_app)
+    Try
+      Dim du As New DblUpdater(Me.m_app)
 
-    Me.m_AppUpdateAvailable = Not du.VérifierVersionCourante
+      Me.m_AppUpdateAvailable = Not du.VérifierVersionCourante
 
-    If Not Me.m_AppUpdateAvailable Then Exit Sub
+      If Not Me.m_AppUpdateAvailable Then Exit Sub
 
-    Dim utext = String.Format(My.Resources.updaterNotification, du.VersionRef.ToString)
+      Dim utext = String.Format(My.Resources.updaterNotification, du.VersionRef.ToString)
 
-    ' This runs on a thread-pool thread, so the notification control is reached through Invoke on
-    ' the UI thread.
-    Me.Invoke(New DblShowUpdateNotificationDelegate(AddressOf DblShowUpdateNotification), _
-              appUpdateNotif, _
-              utext)
+      ' This runs on a thread-pool thread, so the notification control is reached through Invoke on
+      ' the UI thread.
+      Me.Invoke(New DblShowUpdateNotificationDelegate(AddressOf DblShowUpdateNotification), _
+                appUpdateNotif, _
+                utext)
+
+    Catch ex As Exception
+      TLog.LogWrite(ex)
+    End Try
 
     Return
   End Sub
