@@ -97,7 +97,7 @@ Partial Public Class DblNormePostaleWorker
                 i += 1
 
                 ' Progress is reported every 2000 records, e.g. 4000 of 10000.
-                If (i Mod 2000 = 0) Then
+                If (i Mod 2000 = 0) AndAlso Not wh Is Nothing Then
                     ' totRecords sert à savoir ce qui reste à faire
                     wh.NotifierAvancement("Normalisation...", i, totRecords)
                 End If
@@ -109,7 +109,7 @@ Partial Public Class DblNormePostaleWorker
                 End If
             End If
 
-            wh.NotifierAvancement("Correction des codes postaux")
+            If Not wh Is Nothing Then wh.NotifierAvancement("Correction des codes postaux")
             ' Runs after every record has been normalised, inside the same transaction.
             m_np.CorrigerCodesPostaux(m_file, m_stats)
 
