@@ -57,8 +57,7 @@ Public Class DblProjetCreateCtl
             pth = System.Environment.GetFolderPath(Environment.SpecialFolder.Personal)
         End If
         fbdPath.SelectedPath = pth
-        fbdPath.ShowDialog()
-        If fbdPath.SelectedPath <> "" Then
+        If fbdPath.ShowDialog() = System.Windows.Forms.DialogResult.OK AndAlso fbdPath.SelectedPath <> "" Then
             txtPath.Text = fbdPath.SelectedPath
         End If
     End Sub
