@@ -27,6 +27,7 @@ Public Class DblProjetCreateFrm
                 pth = dlg.FileName
             End If
         Catch ex As Exception
+            pth = String.Empty
             DblExceptionDlg.DisplayException(ex)
         Finally
             dlg.Dispose()
