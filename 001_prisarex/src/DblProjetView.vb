@@ -84,7 +84,7 @@ Partial Public Class DblProjetView
         Using p As Pen = m_istl.Borders.Bottom.CreatePen
             For Each i In m_fclst
                 ' The line falls in the 1-pixel gap below each item.
-                y = i.Bottom + 1
+                y = i.Bottom
                 e.Graphics.DrawLine(p, rc.X, y, rc.Right, y)
             Next
         End Using
