@@ -110,7 +110,7 @@ Public Class DblReportData : Implements IEnumerable(Of ITDataRecord), IEnumerato
 	Private Function MoveNext() As Boolean Implements IEnumerator.MoveNext
 		If (Not m_dvw Is Nothing) Then
 			' For an empty view m_rcnt is 0 and m_ep is -1, so this returns False at once. After a
-			' full pass m_ep stays at the last row, so a new pass yields nothing until Reset.
+			' full pass m_ep stays at the last row until Reset, which GetEnumerator calls.
 			If (m_ep = (m_rcnt - 1)) Then Return False
 			m_ep += 1
 			Return True
@@ -135,10 +135,12 @@ Public Class DblReportData : Implements IEnumerable(Of ITDataRecord), IEnumerato
 	''' The object is its own enumerator, so all enumerations share one position and reader.
 	''' </summary>
 	Public Function GetEnumerator() As System.Collections.Generic.IEnumerator(Of ITDataRecord) Implements System.Collections.Generic.IEnumerable(Of ITDataRecord).GetEnumerator
+		Reset()
 		Return Me
 	End Function
 
 	Public Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+		Reset()
 		Return Me
 	End Function
 
