@@ -154,8 +154,9 @@ Public Class DblUpdater
             docName = parts(parts.Length - 1)
             target = Path.Combine(targetDir, docName)
 
-            Dim wc As New WebClient()
-            wc.DownloadFile(m_uri, target)
+            Using wc As New WebClient()
+                wc.DownloadFile(m_uri, target)
+            End Using
         End If
 
         m_localupd = target
