@@ -17,6 +17,7 @@ Public Class DblUpdaterDlg
         dlg.m_app = app
         dlg.lbMessage.Text = My.Resources.updater_prompt
         If checkNow Then dlg.CheckForUpdates()
+        If dlg.IsDisposed Then Return
         dlg.DblShowDialog(owner)
         dlg.Dispose()
     End Sub
@@ -80,6 +81,8 @@ Public Class DblUpdaterDlg
             m_upd.InstallerMiseàJour()
 
         Catch ex As Exception
+            EnableUI(True)
+            TCurrentCursor.SetDefault()
             DblExceptionDlg.DisplayException(ex)
         End Try
 
