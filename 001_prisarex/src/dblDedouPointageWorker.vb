@@ -568,7 +568,7 @@ Public Class DblDedouPointageWorker
         rn("score_ref") = row("score_ref")
         rn("user_changes") = 1 + rn.GetInteger("user_changes")
         rn("change_nr") = -1
-        rn(StaticSortOrder2) = row(StaticSortOrder)
+        rn(StaticSortOrder2) = row(StaticSortOrder2)
 
         ' then the new reference
         row("rtype") = DblDedupRecType.Principal
@@ -902,8 +902,6 @@ Public Class DblDedouPointageWorker
                 changeNr = cn.ExecuteScalarInteger("select @@IDENTITY")
                 Dim res As New DblDedouChange(changeNr, changeType, changeDate, changeDescr)
 
-                m_change_nr = changeNr
-
                 ' 2) log the previous state of the changed records
                 cmd.Clear()
                 cmd.Target = m_file.TableDdblC1
@@ -967,6 +965,8 @@ Public Class DblDedouPointageWorker
                 ' left the transaction open.
                 t = Nothing
 
+                m_change_nr = changeNr
+
                 ' Accepting after the commit keeps the next GetChanges limited to rows written by
                 ' later changes.
                 m_dblt.AcceptChanges()
@@ -979,6 +979,9 @@ Public Class DblDedouPointageWorker
                     ' error
                     t.Rollback()
                     m_dblt.RejectChanges()
+                    For Each drv In changes
+                        drv("change_nr") = -1
+                    Next
                 End If
             End Try
         End If
