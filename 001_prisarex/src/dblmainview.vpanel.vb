@@ -581,7 +581,9 @@ Public Class DblMainViewVPanel
 		Dim wstl As DblTheme.Style = DblTheme.Current.GetStyle("/Menu")
 
 		Dim wp As PanelItem = DblAddMenuItem(New DblProjetViewDescr(m_prj), Nothing, PanelItemType.Heading1)
-		wp.DblImage = New Icon(DblTheme.DblIcon, 32, 32).ToBitmap
+		Using wico As New Icon(DblTheme.DblIcon, 32, 32)
+			wp.DblImage = wico.ToBitmap
+		End Using
 		wp.DblToggleOffImage = wstl.GetIconAsBitmap("chv_left", My.Resources.chv_left)
 		wp.DblToggleOnImage = wstl.GetIconAsBitmap("chv_right", My.Resources.chv_right)
 		m_defitem = wp
@@ -638,13 +640,17 @@ Public Class DblMainViewVPanel
 		Next
 
 		' Items recorded as collapsed are toggled. This relies on rebuilt items starting
-		' expanded.
+		' expanded. The project item is only marked collapsed: the menu kept its narrow width.
 		For Each wid As String In expd.Keys
 			Dim wi As PanelItem = Nothing
 			If m_reg.TryGetValue(wid, wi) Then
 				Dim b As Boolean = expd.Item(wid)
 				If Not b Then
-					DblToggleItemStatus(wi)
+					If wi Is m_prjitem Then
+						wi.DblCollapsed = True
+					Else
+						DblToggleItemStatus(wi)
+					End If
 				End If
 			End If
 		Next
