@@ -174,7 +174,7 @@ Public Class DblComparerConfig
                 maxval = Math.Max(fid, maxval)
             Next
             ReDim m_fields(maxval)
-            For i As Integer = 0 To maxval - 1
+            For i As Integer = 0 To maxval
                 m_fields(i) = New SecField(0)
             Next
         End Sub
