@@ -211,7 +211,7 @@ Partial Public Class DblController
             If IO.File.Exists(ci.File) Then
                 gotbackup = True
                 backupfile = ci.File + "~temp"
-                backupfile = trig.TPath.MakeUniqueFileName(GetDirectoryName(backupfile), GetDirectoryName(backupfile), GetExtension(backupfile))
+                backupfile = trig.TPath.MakeUniqueFileName(backupfile)
 
                 ' backupdone is set only after the move succeeds, so Finally never restores a
                 ' backup that was not made.
