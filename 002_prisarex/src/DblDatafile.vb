@@ -794,6 +794,7 @@ DblFieldId.Prénom, DblFieldId.Email, DblFieldId.Civilité, DblFieldId.Adr1, Dbl
       Settings.Set(key, value)
     Next
     Settings.Save(True)
+    m_stats.Remove(stats.CommandId)
   End Sub
 
   Private Function LireStatsTraitement(ByVal stats As DblExecStats) As Boolean
