@@ -22,6 +22,7 @@ Public Class DblDatafileLoader
     Dim s As New List(Of DblDatafileLoaderStruct)
     Dim rd As New DblDatafileLoaderReader(file)
     Dim n As Integer
+    Try
     For Each src As String In rd.GetAvailableSources()
       Try
         rd.OpenSource(src)
@@ -41,6 +42,9 @@ Public Class DblDatafileLoader
         TLog.LogWrite(ex)
       End Try
     Next src
+    Finally
+      rd.Dispose()
+    End Try
     Return s
   End Function
 
@@ -224,7 +228,7 @@ Public Class DblDatafileLoader
         s = r.GetString(f.Ordinal)
         newtype = f.Type
         If newtype = DblFieldDatatype.Undefined Then
-          If s Is Nothing OrElse s Is DBNull.Value Then
+          If String.IsNullOrEmpty(s) Then
             newtype = DblFieldDatatype.Undefined
           ElseIf DateTime.TryParse(s, v) AndAlso Not TDateTime.Iso8601Regex.Match(s).Success Then
             newtype = DblFieldDatatype.DateTime
