@@ -271,13 +271,18 @@ Public Class DblDbSql
             End If
         Next
 
-        Dim rdh As ReaderHelper = New ReaderHelper(rd.OpenReader())
+        Dim rdh As ReaderHelper = Nothing
+        Try
+            rdh = New ReaderHelper(rd.OpenReader())
 
-        sbc.WriteToServer(rdh)
-        ' The count is the number of rows read through the wrapper, taken before it is
-        ' disposed.
-        Dim nrec As Integer = rdh.ReadCount
-        rdh.Dispose()
-        Return nrec
+            sbc.WriteToServer(rdh)
+            ' The count is the number of rows read through the wrapper, taken before it is
+            ' disposed.
+            Dim nrec As Integer = rdh.ReadCount
+            Return nrec
+        Finally
+            If rdh IsNot Nothing Then rdh.Dispose()
+            sbc.Close()
+        End Try
     End Function
 End Class
