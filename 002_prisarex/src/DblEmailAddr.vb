@@ -26,7 +26,7 @@ Public Structure DblEmailAddr
                 '--- Get the userName (after the last "<")
                 dea.userName = v.Substring(ia + 1)
                 '--- Get end of the displayName
-                If ia > 0 Then dea.displayName = v.Substring(0, ia - 1)
+                If ia > 0 Then dea.displayName = v.Substring(0, ia).TrimEnd()
             End If
         End If
         Return dea
