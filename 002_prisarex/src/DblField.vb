@@ -67,10 +67,9 @@ Public Class DblField
             s = e.GetAttribute("ordinal")
             If Not String.IsNullOrEmpty(s) Then i = Int32.Parse(s, NumberFormatInfo.InvariantInfo)
             rv.Add(New DblField(i, inf))
-            ' The counter moves on only after an explicit ordinal. A field without the
-            ' attribute takes the number after the last explicit one, and several such fields
-            ' in a row share it.
-            If Not String.IsNullOrEmpty(s) Then i += 1
+            ' The counter moves on after every field. A field without the attribute takes the
+            ' number after the previous field.
+            i += 1
         Next
         Return rv
     End Function
@@ -212,10 +211,9 @@ Public Class DblField
         Dim sss As String
 
         ' The flag is 2^FieldId, so FieldId 3 gives 8. A null column becomes 8, a column
-        ' without bit 3 gets 8 added, and a column with it stays as it is. The power is a
-        ' Double, so it prints as a plain integer only while it has at most 15 digits, that is
-        ' FieldId up to 49.
-        sss = String.Format("IIf({0} is null, {1}, IIf((({0} \ {1}) mod 2) = 0, {0} + {1}, {0}))", columnName, 2 ^ FieldId)
+        ' without bit 3 gets 8 added, and a column with it stays as it is. The power is
+        ' converted to a Long, so it prints as a plain integer.
+        sss = String.Format("IIf({0} is null, {1}, IIf((({0} \ {1}) mod 2) = 0, {0} + {1}, {0}))", columnName, CLng(2 ^ FieldId))
         Return New SqlLiteral(sss)
     End Function
 
@@ -231,7 +229,7 @@ Public Class DblField
         ' literal initv is used; otherwise the column InitColumnName is used. With FieldId 2
         ' and ordinal 0, in_fields 4 picks "c1i" and in_fields 3 picks initv.
         sss = "IIf(({0} is null) or ((({0} \ {1}) mod 2) = 0), {3}, {2})"
-        sss = String.Format(sss, "in_fields", 2 ^ m_inf.FieldId, InitColumnName, fmt.SqlObj(initv))
+        sss = String.Format(sss, "in_fields", CLng(2 ^ m_inf.FieldId), InitColumnName, fmt.SqlObj(initv))
         Return New SqlLiteral(sss)
     End Function
 End Class
