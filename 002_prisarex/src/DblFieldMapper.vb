@@ -38,7 +38,7 @@ Public Class DblFieldMapper
             .Add(New AssocRegex(DblFieldId.Nom, "nom|nm_paroi"))
             .Add(New AssocRegex(DblFieldId.Prénom, "pr[eé]nom|lb_paroi_pre"))
             .Add(New AssocRegex(DblFieldId.Civilité, "civilit[ée]|titre|lb_titre"))
-            .Add(New AssocRegex(DblFieldId.Email, "(adressse\s+)?(e|e-)?mail|email_paroi"))
+            .Add(New AssocRegex(DblFieldId.Email, "(adresse\s+)?(e|e-)?mail|email_paroi"))
             .Add(New AssocRegex(DblFieldId.CodePostal, "code\s+postal|c\.?p\.?|lb_paroi_cp"))
             .Add(New AssocRegex(DblFieldId.Ville, "ville|commune|lb_paroi_ville"))
             .Add(New AssocRegex(DblFieldId.Adr1, "adr(\.|esse)?(\s*1)?|lb_paroi_adr1"))
