@@ -102,7 +102,7 @@ Public MustInherit Class DblMatcherBase
         Return DirectCast( _
             Array.CreateInstance( _
                 GetType(DblComparerResults), _
-                fid - 1), DblComparerResults())
+                fid + 1), DblComparerResults())
     End Function
 
     Protected Sub New(ByVal p As DblMatcherParameters)
