@@ -70,7 +70,7 @@ Public Structure DblMatcherString
                 m_norm = String.Empty
             Else
                 m_norm = cmp.NormalizeText(m_raw)
-                cmp.Normalizer.Tokenize(m_norm, m_tokens, m_excltk)
+                If tokenize Then cmp.Normalizer.Tokenize(m_norm, m_tokens, m_excltk)
             End If
         End If
     End Sub
