@@ -124,7 +124,9 @@ Public Class DblNormalizer
 				xd.Load(p)
 			Else
 				' When the user directory has no DblTokens.xml, the embedded default list is used.
-				xd.Load(Me.GetType().Assembly.GetManifestResourceStream("prisarex.DblNormalizerTokens.xml"))
+				Using rs As IO.Stream = Me.GetType().Assembly.GetManifestResourceStream("prisarex.DblNormalizerTokens.xml")
+					xd.Load(rs)
+				End Using
 			End If
 
 			Dim t As Token
@@ -219,8 +221,8 @@ Public Class DblNormalizer
 			ElseIf m_tkstop.ContainsKey(s) Then
 				f = True
 			ElseIf m_tkrepl.TryGetValue(s, tk) Then
-				' A known word is replaced by its abbreviation.
-				s = tk.Abrv
+				' A known word is replaced by its abbreviation, or by its text when it has none.
+				s = If(String.IsNullOrEmpty(tk.Abrv), tk.Text, tk.Abrv)
 				f = False
 			Else
 				f = False
