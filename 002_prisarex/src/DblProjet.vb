@@ -377,7 +377,7 @@ Public Class DblProjet
 	Friend Function DupliquerFichier(df As DblDatafile, nom As String) As DblDatafile
 
 		Dim sql As String
-		Dim n As Integer, t As String
+		Dim n As Integer, t As String, ok As Boolean
 
 		If String.IsNullOrEmpty(nom) Then nom = df.Nom
 		Dim sf As SqlFormatter = m_cn.SqlFormatter
@@ -406,13 +406,14 @@ Public Class DblProjet
 			sql = String.Format(sql, t)
 			m_cn.ExecuteNonQuery(sql)
 			df = DblDatafile.LireFichier(Me, n)
+			ok = True
 			Me.AjouterNouveauFichier(df)
 		Finally
 			If tx IsNot Nothing Then
 				tx.Rollback()
 				tx = Nothing
-				If n <> 0 Then Me.SupprimerFichier(n, Nothing)
 			End If
+			If Not ok AndAlso n <> 0 Then Me.SupprimerFichier(n, Nothing)
 		End Try
 
 		Return df
