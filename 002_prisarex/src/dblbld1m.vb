@@ -227,9 +227,9 @@ Public Class DblDbConnectInfo
            sw.WriteLine()
            sw.WriteLine("    <Connect")
            sw.WriteLine("        type=""sql""")
-           sw.WriteLine("        connect=""{0}""", GetConnectionString(False))
+           sw.WriteLine("        connect=""{0}""", System.Security.SecurityElement.Escape(GetConnectionString(False)))
            If HasUser Then
-               sw.WriteLine("        user=""{0}""", [User])
+               sw.WriteLine("        user=""{0}""", System.Security.SecurityElement.Escape([User]))
            End If
            sw.WriteLine("    />")
            sw.WriteLine()
