@@ -194,7 +194,7 @@ Public MustInherit Class DblDb
 
     Protected Sub SetVersion(v As integer)
         Dim sql As String
-        sql = "update [dbl] set [value] = {0} where file_id=0 and key='version'"
+        sql = "update [dbl] set [value] = {0} where file_id=0 and [key]='version'"
         sql = String.Format(sql, v)
         m_cn.ExecuteNonQuery(sql)
 	End Sub
@@ -312,7 +312,7 @@ Public MustInherit Class DblDb
 		For i = 0 To p.struct.Count - 1
 			Dim x As DblFieldInfo = p.struct(i)
 			If Not String.IsNullOrEmpty(x.Name) Then
-				If i > 0 Then 
+				If list.Count > 0 Then 
 					sins.Append(","c)
 					sprms.Append(","c)
 				End If
@@ -505,7 +505,7 @@ Public Class DblDbJet
     ''' </summary>
     Public Overrides Function LoadTable(p As DblDatafileLoaderParameters, rd As DblDatafileLoaderReader, table As String) As Integer
         Dim s As Text.StringBuilder, col As String
-        Dim i As Integer
+        Dim i, n As Integer
         Dim sf As SqlFormatter = m_cn.SqlFormatter
         Dim w As New SqlWhereStringBuilder(sf, " or ")
 
@@ -514,21 +514,24 @@ Public Class DblDbJet
         For i = 0 To p.struct.Count - 1
             Dim x As DblFieldInfo = p.struct(i)
             If Not String.IsNullOrEmpty(x.Name) Then
-                If i > 0 Then
+                If n > 0 Then
                     s.Append(",")
                 End If
                 s.AppendFormat("c{0}", i+1)
+                n += 1
             End If
         Next
         s.Append(") select ")
+        n = 0
         For i = 0 To p.struct.Count - 1
             Dim x As DblFieldInfo = p.struct(i)
             If Not String.IsNullOrEmpty(x.Name) Then
                 col = sf.MakeID(p.struct(i).Name)
-                If i > 0 Then
+                If n > 0 Then
                     s.Append(",")
                 End If
                 s.Append(col)
+                n += 1
 
                 ' The conditions are joined with " or ", so only source rows where every named
                 ' column is null are left out.
