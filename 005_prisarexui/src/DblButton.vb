@@ -221,7 +221,7 @@ Partial Public Class DblButton
     Private Sub m_tb_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles m_tb.MouseDown
         ' With the capture set, presses outside the textbox arrive here too; one outside the
         ' client rectangle cancels the edit.
-        If Not Me.ClientRectangle.Contains(e.Location) Then
+        If Not Me.ClientRectangle.Contains(Me.m_tb.Left + e.X, Me.m_tb.Top + e.Y) Then
             Me.DblEndEditMode(True)
         End If
     End Sub
@@ -239,6 +239,7 @@ Partial Public Class DblButton
             Me.DblEndEditMode(False)
             Return True
         End If
+        Return MyBase.ProcessDialogKey(keyData)
     End Function
 
 End Class
