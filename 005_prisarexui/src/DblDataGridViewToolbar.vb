@@ -65,6 +65,9 @@ Public Class DblDataGridViewToolbar
             m_dgv = value
             ' Emptying the items makes the next opening rebuild the column chooser for the new
             ' grid.
+            For i As Integer = tsSelectColumns.DropDown.Items.Count - 1 To 0 Step -1
+                tsSelectColumns.DropDown.Items(i).Dispose()
+            Next
             tsSelectColumns.DropDown.Items.Clear()
         End Set
     End Property
@@ -154,7 +157,9 @@ Public Class DblDataGridViewToolbar
             tt.Items.Add(th)
             ' This replaces the button's own drop-down. Later clears empty this one, which
             ' triggers the rebuild check above.
+            Dim oldtt As ToolStripDropDown = tsSelectColumns.DropDown
             tsSelectColumns.DropDown = tt
+            If oldtt IsNot Nothing AndAlso oldtt IsNot tt Then oldtt.Dispose()
         End If
     End Sub
 
