@@ -28,7 +28,12 @@ Public Class DblFieldsSelectorCtl
     Public Sub DblInitialiser(ByVal f As DblDatafile, ByVal fields As DblFieldId())
         m_file = f
         m_fchk.Clear()
+        Dim old(Me.Controls.Count - 1) As Control
+        Me.Controls.CopyTo(old, 0)
         Me.Controls.Clear()
+        For Each c As Control In old
+            c.Dispose()
+        Next
         DblAddFields(My.Resources.FieldsGroupName, FF_Num, FF_Code1, FF_Code2, FF_Row)
         DblAddFields(My.Resources.FieldsGroupAddr, FF_F1, FF_F2, FF_F3)
         DblAddFields(My.Resources.FieldsGroupCity, FF_Ville, FF_Postal, FF_Pays)
