@@ -23,7 +23,7 @@ Public Class DblHelpDocFormatter
                 baseName = Path.GetFileNameWithoutExtension(fragmentPath)
                 item = New Fragment()
                 item.fragment = File.ReadAllText(fragmentPath, Encoding.UTF8)
-                item.regex = New Regex(String.Format(TmplRegexTmpl, baseName), RegexOptions.Singleline)
+                item.regex = New Regex(String.Format(TmplRegexTmpl, Regex.Escape(baseName)), RegexOptions.Singleline)
                 m_fragments(baseName) = item
             Next
         End If
@@ -64,6 +64,6 @@ Public Class DblHelpDocFormatter
     ''' Doubled braces are String.Format escapes. For "note" the pattern matches {{{note}}} or
     ''' {{{note any text}}}, and the whole mark is replaced. Singleline lets the text span lines.
     ''' </summary>
-    Private Const TmplRegexTmpl As String = "\{{\{{{0}(?<content>\s+?.*?)?\}}\}}"
+    Private Const TmplRegexTmpl As String = "\{{\{{\{{{0}(?<content>\s+?.*?)?\}}\}}\}}"
     Private m_fragments As New Dictionary(Of String, Fragment)(StringComparer.InvariantCultureIgnoreCase)
 End Class
