@@ -56,7 +56,11 @@ Public Class DblIndigentTextParser
                 End If
                 ' Whitespace after the closing star stays with the bold run so it becomes that
                 ' run's line breaks.
-                AddItem(lst, m.Groups("t").Value & m.Groups("ws").Value, FontStyle.Bold)
+                If m.Groups("t").Success Then
+                    AddItem(lst, m.Groups("t").Value & m.Groups("ws").Value, FontStyle.Bold)
+                Else
+                    AddItem(lst, "*", FontStyle.Regular)
+                End If
                 lastIndex = m.Index + m.Length
                 m = m.NextMatch()
             End If
