@@ -96,7 +96,12 @@ Public Class DblInlineHelpCtl
         SuspendLayout()
         Try
             LayoutContainer()
+            Dim oldCtls(m_fp.Controls.Count - 1) As Control
+            m_fp.Controls.CopyTo(oldCtls, 0)
             m_fp.Controls.Clear()
+            For Each oldCtl As Control In oldCtls
+                oldCtl.Dispose()
+            Next
             If [String].IsNullOrEmpty(m_text) Then
                 ' An empty text leaves the panel empty. The Finally block still resumes layout.
                 Return
