@@ -55,8 +55,8 @@ Public Class DblPanel
                 Dim maxSz As Size = MaximumSize
                 If maxSz.Width <> 0 Then
                     maxSz.Width = maxSz.Width - (pbw.Horizontal + pm.Horizontal)
-                    ' The cap never exceeds the current inner width.
-                    If maxSz.Width > sz.Width Then
+                    ' Docked, the width comes from the parent: the cap never exceeds the current inner width.
+                    If maxSz.Width > sz.Width AndAlso (Dock = DockStyle.Top OrElse Dock = DockStyle.Bottom OrElse Dock = DockStyle.Fill) Then
                         maxSz.Width = sz.Width
                     End If
                 End If
@@ -167,7 +167,10 @@ Public Class DblPanel
     'end property
 
     Private Sub DblUpdateStyle()
-        If m_stl Is Nothing Then Return
+        If m_stl Is Nothing Then
+            LayoutContainer()
+            Return
+        End If
         Dim stl As DblTheme.Style = m_stl
         SuspendLayout()
         ' Blocks the LayoutContainer calls raised while style, size and margin change.
@@ -202,11 +205,11 @@ Public Class DblPanel
     'sub
 
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
-        MyBase.OnPaint(e)
         If Not m_stl Is Nothing Then
             ' The style background covers the whole client area whenever a style is set.
             DblThemePainter.PaintBackground(m_stl, e.Graphics, ClientRectangle)
         End If
+        MyBase.OnPaint(e)
     End Sub
 #End Region
 
