@@ -54,7 +54,7 @@ Partial Public Class DblScoreConfigCtl
     End Property
 
     Private m_sv1 As Boolean = True
-    <ComponentModel.DefaultValue(False)> _
+    <ComponentModel.DefaultValue(True)> _
     <ComponentModel.Category("Prisarex")> _
     Public Property DblValue1Visible() As Boolean
         Get
