@@ -222,7 +222,7 @@ Public Class DblTheme
 
         If p.StartsWith(PathSeparator) Then
             p = p.Substring(1)
-        ElseIf parent IsNot Nothing Then
+        ElseIf parent IsNot Nothing AndAlso parent.Path.Length > 0 Then
             p = parent.Path.Substring(1) & PathSeparator & p
         End If
 
@@ -580,7 +580,7 @@ Public Class DblTheme
             If Not TypeOf obj Is Border Then Return False
 
             Dim br As Border = CType(obj, Border)
-            If br.m_color <> m_color OrElse br.m_width <> m_width Then Return False
+            If br.m_color <> m_color OrElse br.m_width <> m_width OrElse br.m_style <> m_style Then Return False
 
             Return True
         End Function
@@ -1189,6 +1189,7 @@ Public Class DblTheme
             ' Collects font and colours from this style up through its ancestors to the root.
             ' The nearest non-empty value wins.
             Dim tmps As New Style(Me.m_th)
+            tmps.m_font = Nothing
             Dim dc As Style = Me
 
             While dc IsNot Nothing
@@ -1354,8 +1355,9 @@ Public Class DblTheme
             End If
 
             ' Picks the image in the icon closest to the requested size.
-            Dim tico As New Drawing.Icon(ico, size)
-            Return tico.ToBitmap()
+            Using tico As New Drawing.Icon(ico, size)
+                Return tico.ToBitmap()
+            End Using
         End Function
 
         Public Function GetIconAsBitmap(ByVal name As String, ByVal [default] As Drawing.Icon) As Bitmap
