@@ -42,6 +42,7 @@ Public Class DblThemePainter
 
             Dim b As DblTheme.Border = s.Borders.All
             If Not b.IsEmpty Then
+                If path Is Nothing Then path = trig.Windows.TRoundedRectangle.Create(bounds, s.RoundedRadius, s.RoundedCorners)
                 Dim p As Pen = s.Borders.All.CreatePen
                 Try
                     g.DrawPath(p, path)
