@@ -522,7 +522,7 @@ Public Partial Class DblView
         ' its descendants. The progress control is skipped so its cancel command stays usable.
         ' The list records what DblRéactiverUI must re-enable.
         For Each ctl As Control In Controls
-            If ctl IsNot m_progctl Then
+            If ctl IsNot m_progctl AndAlso ctl.Enabled Then
                 m_disclst.Add(ctl)
                 ctl.Enabled = False
             End If
@@ -618,7 +618,8 @@ Public Partial Class DblView
 
         ' Exécuter le traitement de fond 
         bgw.WorkerSupportsCancellation = cancancel
-        ' The task itself is the worker argument, and DoWork builds its helper on the worker
+        m_wrkhlp = New DblWorkerHelper(wrk, bgw)
+        ' The task itself is the worker argument, and its helper is built here on the UI
         ' thread. This must not be called while DblTraitementEnCours is True, because
         ' RunWorkerAsync throws InvalidOperationException on a busy worker.
         bgw.RunWorkerAsync(wrk)
@@ -656,7 +657,7 @@ Public Partial Class DblView
     ''' Cancel current asynchronous task
     ''' </summary>
     Protected Overridable Sub DblCancelAsync()
-        ' m_wrkhlp is assigned in DoWork, so cancelling is only meaningful while a task runs.
+        ' m_wrkhlp is assigned before the worker starts, so cancelling is only meaningful while a task runs.
         ' The progress control is the only caller shown.
         If DblCancelAsyncPrompt() = False Then Return
         m_wrkhlp.Cancel()
@@ -784,10 +785,9 @@ Public Partial Class DblView
     ''' Exécuter un traitement asynchrone
     ''' </summary>
     Private Sub bgw_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bgw.DoWork
-        ' Runs on the worker thread. Each task gets a new helper, so m_wrkhlp always refers to
-        ' the latest task.
+        ' Runs on the worker thread. Each task gets a new helper, created before the worker
+        ' starts, so m_wrkhlp always refers to the latest task.
         Dim wrk As DblWorker = DirectCast(e.Argument, DblWorker)
-        m_wrkhlp = New DblWorkerHelper(wrk, bgw)
         wrk.Execute(m_wrkhlp)
     End Sub
 
