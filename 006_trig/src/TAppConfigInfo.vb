@@ -190,11 +190,11 @@ Public Class TAppConfigInfo
                 Dim an As Reflection.AssemblyName = a.GetName()
                 m_name = an.Name
                 m_ver = an.Version
-                ' Location and date are read unless the assembly is an AssemblyBuilder with a
-                ' non-empty Location. With an empty Location, GetLastWriteTime throws and the
-                ' exception is logged, so Location stays "" and the date stays NullDate.
-                If TypeOf a IsNot System.Reflection.Emit.AssemblyBuilder OrElse _
-                    String.IsNullOrEmpty(a.Location) Then
+                ' Location and date are read only when the assembly is not an AssemblyBuilder and
+                ' has a non-empty Location. Otherwise Location stays Nothing and the date stays
+                ' NullDate.
+                If TypeOf a IsNot System.Reflection.Emit.AssemblyBuilder AndAlso _
+                    Not String.IsNullOrEmpty(a.Location) Then
                     m_location = a.Location
                     m_date = System.IO.File.GetLastWriteTime(a.Location)
                 End If
