@@ -40,7 +40,7 @@ Public Class TApplication
                 Dim ats() As Object = a.GetCustomAttributes(GetType(System.Reflection.AssemblyCompanyAttribute), True)
                 If Not ats Is Nothing AndAlso ats.Length > 0 Then
                     Dim companyName As String = CType(ats(0), System.Reflection.AssemblyCompanyAttribute).Company
-                    appName = String.Format("{0}\{1}", companyName, appName)
+                    If Len(companyName) <> 0 Then appName = String.Format("{0}\{1}", companyName, appName)
                 End If
                 Dim dirname As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), appName)
                 ' The folder is created if missing. If creation fails the value stays Nothing and
