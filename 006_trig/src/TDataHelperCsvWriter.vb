@@ -79,6 +79,10 @@ Public Class TCsvWriter: Implements IDisposable
 
 		If Len(decsep) Then
 			Me.m_DecimalSeparator = decsep
+			If decsep <> c.NumberFormat.NumberDecimalSeparator Then
+				Me.m_ci = CType(c.Clone(), CultureInfo)
+				Me.m_ci.NumberFormat.NumberDecimalSeparator = decsep
+			End If
 		Else
 			Me.m_DecimalSeparator = c.NumberFormat.NumberDecimalSeparator
 		End If
@@ -148,9 +152,15 @@ Public Class TCsvWriter: Implements IDisposable
 			Case TypeCode.UInt16, TypeCode.UInt32, TypeCode.UInt64
 				s = Convert.ToUInt64(value).ToString(Me.m_ci)
 
-			' Single and Double go through Decimal, so NaN, infinity or values beyond the Decimal
-			' range throw OverflowException.
-			Case TypeCode.Single, TypeCode.Double, TypeCode.Decimal
+			' Single and Double keep the significant digits that Decimal gave them (7 and 15), and
+			' NaN, infinity and values beyond the Decimal range are written too.
+			Case TypeCode.Single
+				s = Convert.ToSingle(value).ToString(Me.m_ci)
+
+			Case TypeCode.Double
+				s = Convert.ToDouble(value).ToString(Me.m_ci)
+
+			Case TypeCode.Decimal
 				s = CDec(value).ToString(Me.m_ci)
 
 			Case TypeCode.DateTime
@@ -167,10 +177,11 @@ Public Class TCsvWriter: Implements IDisposable
 
 		'Formatage
 		s = s.Replace("""", """""") 'Doublement des cotes
-		' Quotes are doubled in every value, but the value is wrapped in quotes only when it holds
-		' the list separator or a line feed.
+		' Quotes are doubled in every value, and the value is wrapped in quotes when it holds
+		' the list separator, a line feed or a quote.
 		If s.IndexOf(Me.m_ListSeparator) >= 0 OrElse _
-		   s.IndexOf(ControlChars.Lf) >= 0 Then
+		   s.IndexOf(ControlChars.Lf) >= 0 OrElse _
+		   s.IndexOf(""""c) >= 0 Then
 			s = """" + s + """"
 		End If
 
@@ -354,9 +365,16 @@ Public Class TDataHelper
 	''' <param name="sfx">Si true, on ajoute un générique</param>
 	''' <returns>Valeur SQL(Préfixe et suffixe génériques)</returns>
 	Public Shared Function PrepareViewFilterInClause(ByVal c As String, sfx As Boolean) As String
-		'Doublement des crochets
-		c = c.Replace("[", "[[")
-		c = c.Replace("]", "]]")
+		'Échappement des crochets
+		Dim sb As New StringBuilder(c.Length)
+		For Each ch As Char In c
+			If ch = "["c OrElse ch = "]"c Then
+				sb.Append("["c).Append(ch).Append("]"c)
+			Else
+				sb.Append(ch)
+			End If
+		Next
+		c = sb.ToString()
 
 		' Nothing throws here; an empty string gives "*", or "**" with sfx.
 		Dim l As Integer = c.Length
