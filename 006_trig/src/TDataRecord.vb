@@ -301,8 +301,10 @@ Partial Public Class TDataRecord
 
     Public Function GetFieldType(ByVal i As Integer) As System.Type Implements IDataRecord.GetFieldType
         ' The type comes from the value held now, not from the field metadata, so it can change
-        ' after a write.
-        Return m_Values(i).GetType
+        ' after a write. A field holding Nothing reports the type of its field.
+        Dim v As Object = m_Values(i)
+        If v Is Nothing Then Return m_Fields(i).FieldType
+        Return v.GetType
     End Function
 
     Public Function GetName(ByVal i As Integer) As String Implements IDataRecord.GetName
