@@ -206,7 +206,7 @@ Partial Public Class TDataRecordCollection
         Dim r As TDataRecord
         For Each r In rc
             i = Array.IndexOf(m_Records, r)
-            If i >= 0 Then
+            If r IsNot Nothing AndAlso i >= 0 Then
                 m_Records(i) = Nothing
                 n -= 1
             End If
@@ -634,7 +634,7 @@ Partial Public Class TDataRecordCollection
 
     Public ReadOnly Property IsReadOnly() As Boolean Implements IList.IsReadOnly
         Get
-            Return False
+            Return m_Readonly
         End Get
     End Property
     Public ReadOnly Property Count() As Integer Implements ICollection.Count
@@ -692,7 +692,10 @@ Partial Public Class TDataRecordCollection
             Return Me.Item(index)
         End Get
         Set(ByVal Value As Object)
-            m_Records(index) = CType(Value, TDataRecord)
+            If m_Readonly Then Throw New ReadOnlyException()
+            Dim rec As TDataRecord = CType(Value, TDataRecord)
+            If rec IsNot Nothing AndAlso rec.Fields IsNot m_Fields Then Throw New ArgumentException("value")
+            m_Records(index) = rec
         End Set
     End Property
 
