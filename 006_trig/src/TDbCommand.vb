@@ -73,7 +73,11 @@ Public Class TDbCommand
             ' Only a TDbConnection is accepted, and the wrapped command receives its
             ' InternalConnection. Any other type raises InvalidCastException.
             m_cn = CType(Value, TDbConnection)
-            m_cmd.Connection = m_cn.InternalConnection
+            If m_cn Is Nothing Then
+                m_cmd.Connection = Nothing
+            Else
+                m_cmd.Connection = m_cn.InternalConnection
+            End If
         End Set
     End Property
 
@@ -259,12 +263,15 @@ Public Class TDbCommand
 
         Try
             ticks = Environment.TickCount
-            rd = CType(New TDataReader(m_cn, Me, m_cmd.ExecuteReader(behavior), cnt), TDataReader)
-            cnt = 0
-            While rd.Read
-                cnt = cnt + 1
-            End While
-            rd.Close()
+            rd = CType(New TDataReader(m_cn, Me, m_cmd.ExecuteReader(behavior And Not CommandBehavior.CloseConnection), cnt), TDataReader)
+            Try
+                cnt = 0
+                While rd.Read
+                    cnt = cnt + 1
+                End While
+            Finally
+                rd.Close()
+            End Try
             ticks = Environment.TickCount - ticks
             TraceCommand("ExecuteReaderWithCount", ticks, cnt, m_cmd)
             ticks = Environment.TickCount
