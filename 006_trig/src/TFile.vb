@@ -33,9 +33,9 @@ Public Class TFile
                 outText = sr.ReadToEnd
             Else
                 Dim aRead(maxSize - 1) As Char
-                ' The string is built from the whole buffer, so its length is always maxSize.
-                sr.Read(aRead, 0, maxSize)
-                outText = New String(aRead)
+                ' The string is built from the characters actually read, so its length is at most maxSize.
+                Dim nRead As Integer = sr.Read(aRead, 0, maxSize)
+                outText = New String(aRead, 0, nRead)
             End If
             ' This is set only after a successful read. On failure, outText is left unchanged and
             ' False is returned.
