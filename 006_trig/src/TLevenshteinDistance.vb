@@ -23,15 +23,15 @@ Public Class TLevenshteinDistance
             t = TString.Whitespace.Replace(t, String.Empty)
         End If
 
+        If dmax > 0 AndAlso Math.Abs(Len(s) - Len(t)) > dmax Then
+            Return dmax + 1
+        End If
+
         If 0 = Len(s) Then
             Return Len(t)
         End If
         If 0 = Len(t) Then
             Return Len(s)
-        End If
-
-        If dmax > 0 AndAlso Math.Abs(Len(s) - Len(t)) > dmax Then
-            Return dmax + 1
         End If
 
         If m_ignoreCase Then
@@ -133,7 +133,7 @@ Public Class TLevenshteinDistance
         If m_mutk Is Nothing OrElse m_mutk.Length < tk1.Length Then
             ReDim m_mutk(tk1.Length)
         End If
-        jn = Integer.MaxValue
+        jn = If(tk2.Length = 0, 0, Integer.MaxValue)
         For I = 0 To tk2.Length - 1
             k = I
             For j = 0 To tk1.Length - 1
