@@ -90,15 +90,20 @@ Public Class TLog
                     linecount += 1
                     ' With count zero or less this never matches, and the whole file is
                     ' returned. Reading forward stops on the count-th entry start, which is
-                    ' included. With fromEnd, each further entry start drops the oldest line
-                    ' held.
-                    If linecount = count Then
-                        If fromEnd Then
-                            sc.RemoveAt(0)
+                    ' included. With fromEnd, each further entry start drops the oldest entry
+                    ' held, with all its lines.
+                    If fromEnd Then
+                        If count > 0 AndAlso linecount > count Then
+                            While Not LogFileBlockStartRegex.Match(sc(0)).Success
+                                sc.RemoveAt(0)
+                            End While
+                            Do
+                                sc.RemoveAt(0)
+                            Loop While Not LogFileBlockStartRegex.Match(sc(0)).Success
                             linecount = linecount - 1
-                        Else
-                            Exit While
                         End If
+                    ElseIf linecount = count Then
+                        Exit While
                     End If
                 End If
             End While
@@ -186,6 +191,8 @@ Public Class TLog
                     Return
                 End If
                 WriteRepeatMessage()
+                m_repeatLastMsg = message
+                m_repeatCount = 1
             End If
         End If
 
