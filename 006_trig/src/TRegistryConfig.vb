@@ -49,6 +49,7 @@ Public Class TRegistryConfig
       key = rootkey.OpenSubKey(FullPath, False)
       If Not key Is Nothing Then
         o = key.GetValue(name)
+        key.Close()
         If Not o Is Nothing Then
           ' Values of any registry type come back through ToString.
           Return o.ToString
@@ -94,6 +95,7 @@ Public Class TRegistryConfig
       ' and HKLM is never touched.
       key = rootkey.CreateSubKey(fullpath)
       key.SetValue(name, value)
+      key.Close()
     Catch e As Exception
       TLog.LogWrite(e)
       Return False
@@ -109,6 +111,7 @@ Public Class TRegistryConfig
         If o Is Nothing Then
           key.SetValue(name, value)
         End If
+        key.Close()
       End If
     Catch e As Exception
       TLog.LogWrite(e)
