@@ -23,6 +23,7 @@ Public Class TRegistryKey
       ' A missing value yields defaultValue. A missing subkey leaves subkey Nothing, and the
       ' resulting exception also returns defaultValue.
       o = subkey.GetValue(valueName, defaultValue)
+      If Not subkey Is key Then subkey.Close()
       If Not o Is Nothing Then
         Return o.ToString
       End If
@@ -53,7 +54,9 @@ Public Class TRegistryKey
       If subkey Is Nothing Then
         Return Nothing
       End If
-      Return subkey.GetSubKeyNames()
+      Dim names As String() = subkey.GetSubKeyNames()
+      If Not subkey Is key Then subkey.Close()
+      Return names
     Catch ex As Exception
       Return New String() {}
     End Try
@@ -95,6 +98,7 @@ Public Class TRegistryKey
       subkey.SetValue(valueName, value)
       Return True
     Catch
+    Finally
       subkey.Close()
     End Try
   End Function
@@ -110,7 +114,11 @@ Public Class TRegistryKey
   Public Shared Function ReadKeyValueNames(ByVal key As RegistryKey, ByVal subpath As String) As String()
     ' Return the list of value names in a registry subkey
     Dim subkey As RegistryKey = key.OpenSubKey(subpath)
-    If Not subkey Is Nothing Then Return subkey.GetValueNames
+    If Not subkey Is Nothing Then
+      Dim names As String() = subkey.GetValueNames
+      subkey.Close()
+      Return names
+    End If
     Return Nothing
   End Function
 
@@ -123,6 +131,7 @@ Public Class TRegistryKey
       For Each name As String In subkey.GetValueNames
         d(name) = NStr(subkey.GetValue(name))
       Next
+      subkey.Close()
     End If
     Return d
   End Function
@@ -213,16 +222,22 @@ Public Class TRegistryKey
     Dim dwd As RegistryKey = m_Key.OpenSubKey(MakePath(Nothing), True)
     If dwd Is Nothing Then Return
     ' DeleteSubKeyTree removes the subkey and all its descendants.
-    dwd.DeleteSubKeyTree(subkey)
-    dwd.Close()
+    Try
+      dwd.DeleteSubKeyTree(subkey)
+    Finally
+      dwd.Close()
+    End Try
   End Sub
 
   Public Sub DeleteValue(ByVal path As String, ByVal name As String)
     Dim dwd As RegistryKey = m_Key.OpenSubKey(MakePath(path), True)
     If dwd Is Nothing Then Return
     ' RegistryKey.DeleteValue(name) throws when the value does not exist.
-    dwd.DeleteValue(name)
-    dwd.Close()
+    Try
+      dwd.DeleteValue(name)
+    Finally
+      dwd.Close()
+    End Try
   End Sub
 
 
@@ -256,7 +271,7 @@ Public Class TRegistryKey
       If Not names Is Nothing Then
         For Each subname In names
           If Len(path) Then
-            subpath = path & "/" & subname
+            subpath = path & "\" & subname
           Else
             subpath = subname
           End If
