@@ -149,6 +149,8 @@ Public Class TStaticDataView
         Me.m_sortDir = ListSortDirection.Ascending
         Me.m_sortProp = Nothing
         Me.m_sortDesc = Nothing
+        Me.m_sortOrder = Nothing
+        Me.Refresh()
     End Sub
 
     Public Sub ApplySort(sorts As ListSortDescriptionCollection) Implements System.ComponentModel.IBindingListView.ApplySort
@@ -157,6 +159,7 @@ Public Class TStaticDataView
             Me.RemoveSortCore()
         Else
             ' apply sort
+            Me.m_sortDesc = sorts
             Dim strSort As New StringBuilder
             Dim lsd As ListSortDescription
             For Each lsd In sorts
@@ -169,8 +172,8 @@ Public Class TStaticDataView
                 Else
                     strSort.Append(","c)
                 End If
-                ' For example, Name ascending plus Date descending gives "Name,Date DESC".
-                strSort.Append(lsd.PropertyDescriptor.Name)
+                ' For example, Name ascending plus Date descending gives "[Name],[Date] DESC".
+                strSort.Append("["c).Append(lsd.PropertyDescriptor.Name).Append("]"c)
                 If lsd.SortDirection = ListSortDirection.Descending Then
                     strSort.Append(" DESC")
                 End If
@@ -230,7 +233,11 @@ Public Class TStaticDataView
         End Get
     End Property
 
-    Private Sub m_dt_RowChanged(sender As Object, e As System.Data.DataRowChangeEventArgs) Handles m_dt.RowChanged
+    Private Sub m_dt_RowChanged(sender As Object, e As System.Data.DataRowChangeEventArgs) Handles m_dt.RowChanged, m_dt.RowDeleted
+        If e.Action = DataRowAction.Delete Then
+            Me.Refresh()
+            Return
+        End If
         Dim index As Integer
         If Me.m_rows IsNot Nothing Then
             ' Gives -1 for a row that is not in the snapshot, such as a row added after the last
