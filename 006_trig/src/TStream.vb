@@ -18,9 +18,9 @@ Public Class TStream
                                             share As FileShare, _
                                             encoding As Text.Encoding) As StreamWriter
         If encoding Is Nothing Then encoding = System.Text.Encoding.Default
-        ' ReadWrite access is requested even for a writer. Closing the returned writer also closes
+        ' Write access is requested for a writer. Closing the returned writer also closes
         ' the FileStream.
-        Return New StreamWriter(New FileStream(path, mode, FileAccess.ReadWrite, share), encoding)
+        Return New StreamWriter(New FileStream(path, mode, FileAccess.Write, share), encoding)
     End Function
 
     ''' <summary>
@@ -62,7 +62,11 @@ Public Class TStream
         ' Create overwrites an existing file.
         Dim fs As FileStream = File.Open(targetFile, FileMode.Create)
         ' Passing True closes the file once the copy completes.
-        TStream.WriteStreamToStream(src, fs, True)
+        Try
+            TStream.WriteStreamToStream(src, fs, True)
+        Finally
+            fs.Close()
+        End Try
     End Sub
 
 End Class ' TStream
