@@ -476,7 +476,12 @@ Public Class TString
 			If iCodeStart > 0 Then
 				buf.Append(str.Substring(i, iCodeStart - i))
 			End If
-			If str.Chars(iCodeStart + 1) = "u"c Then
+			If iCodeStart + 3 > str.Length Then
+				buf.Append("%"c)
+				i = iCodeStart + 1
+				Continue While
+			End If
+			If str.Chars(iCodeStart + 1) = "u"c AndAlso iCodeStart + 6 <= str.Length Then
 				strCode = str.Substring(iCodeStart + 2, 4)
 				iCodeLen = 6
 			Else
@@ -611,6 +616,13 @@ Public Class TString
 	''' </summary>
 	Private Shared FormatStringRegex As New Regex("([^{]+|{[^}]*$|{(?<pre>[^\[}]*)\[(?<field>[^\]}]*)\](?<post>[^}]*)})|{(?<field>[^}]*)}")
 
+	Private Shared Function HasField(ByVal rec As IDataRecord, ByVal name As String) As Boolean
+		For j As Integer = 0 To rec.FieldCount - 1
+			If String.Compare(rec.GetName(j), name, True) = 0 Then Return True
+		Next
+		Return False
+	End Function
+
 	Private Shared Function FormatDataInternal(ByVal formatString As String, ByVal data As Object, ByVal formatProvider As IFormatProvider) As String
 
 		If data Is Nothing Then Return String.Empty
@@ -665,7 +677,7 @@ Public Class TString
 					' if a column is named "1".
 					If IsInteger(formatText) Then
 						o = rec(CInt(formatText))
-					ElseIf rec.GetOrdinal(formatText) >= 0 Then
+					ElseIf HasField(rec, formatText) Then
 						o = rec(formatText)
 					Else
 						o = Nothing
@@ -789,7 +801,7 @@ Public Class TString
 		End If
 
 		While cc > 0
-			buf.Append(chars.Chars(rnd.Next(0, chars.Length - 1)))
+			buf.Append(chars.Chars(rnd.Next(0, chars.Length)))
 			cc -= 1
 		End While
 
