@@ -134,7 +134,7 @@ Public Class TText
   ' --- regexp replacements 
   Private Shared Soundex3() As ReplacePattern = New ReplacePattern() {New ReplacePattern("E?(AU)", "O"), New ReplacePattern("([EA])?[UI]([NM])([^EAIOUY]|$)", "1$3"), New ReplacePattern("[AE]O?[NM]([^AEIOUY]|$)", "A$1"), New ReplacePattern("[EA][IY]([NM]?[^NM]|$)", "E$1"), New ReplacePattern("(^|[^OEUIA])(OEU|OE|EU)([^OEUIA]|$)", "$1E$3"), New ReplacePattern("OI", "O"), New ReplacePattern("(ILLE?|I)", "Y"), New ReplacePattern("O(U|W)", "U"), New ReplacePattern("O[NM]($|[^EAOUIY])", "O$1"), New ReplacePattern("(SC|S|C)H", "9"), _
    New ReplacePattern("([^AEIOUY1])[^AEIOUYLKTP]([UAO])([^AEIOUY])", "$1$2$3"), New ReplacePattern("([^AEIOUY]|^)([AUO])[^AEIOUYLKTP]([^AEIOUY1])", "$1$2$3"), New ReplacePattern("^KN", "N"), New ReplacePattern("^PF", "F"), New ReplacePattern("C([^AEIOUY]|$)", "K$1"), New ReplacePattern("C", "S"), New ReplacePattern("Z$", "SE"), New ReplacePattern("(?<!^)Z+", "S"), New ReplacePattern("ER$", "E"), New ReplacePattern("H", ""), _
-   New ReplacePattern("W", "V ")}
+   New ReplacePattern("W", "V")}
 
   ' CREATION : 08-DEC-2003
   ' DESC     : beta version of phonetic encoding for fr. language 
