@@ -227,7 +227,7 @@ Namespace sql
 		Public Function CompareTo(ByVal other As SqlSelectCommand) As Integer Implements IComparable(Of SqlSelectCommand).CompareTo
 			If other Is Nothing Then Return 1
 
-			If m_Distinct <> other.m_Distinct Then Return 1
+			If m_Distinct <> other.m_Distinct Then Return m_Distinct.CompareTo(other.m_Distinct)
 
 			Dim result As Integer = String.CompareOrdinal(m_Fields, other.m_Fields)
 			If result <> 0 Then Return result
