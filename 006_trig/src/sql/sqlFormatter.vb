@@ -381,9 +381,9 @@ Namespace sql
                 Case TypeCode.DateTime : Return SqlDate(CType(v, Date), True)
                 Case TypeCode.Single : Return SqlNum(CType(v, Single))
                 Case TypeCode.Double : Return SqlNum(CType(v, Double))
-                ' 64-bit and decimal values go through Decimal, which holds their full range.
-                Case TypeCode.Int64, TypeCode.UInt64, TypeCode.Decimal : Return SqlNum(CType(v, Decimal))
-                Case TypeCode.Int32, TypeCode.UInt32 _
+                ' 64-bit, unsigned 32-bit and decimal values go through Decimal, which holds their full range.
+                Case TypeCode.Int64, TypeCode.UInt64, TypeCode.UInt32, TypeCode.Decimal : Return SqlNum(CType(v, Decimal))
+                Case TypeCode.Int32 _
                    , TypeCode.Int16, TypeCode.UInt16 _
                    , TypeCode.Byte, TypeCode.SByte : Return SqlNum(CType(v, Integer))
 
