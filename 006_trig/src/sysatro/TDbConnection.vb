@@ -380,10 +380,13 @@ Partial Public MustInherit Class TDbConnection
     Public Function ExecuteRecord(ByVal commandText As String, ByVal commandType As CommandType) As TDataRecord
 
         Dim ret As TDataRecord
-        ' The reader is disposed only after ReadSingleRecord returns.
+        ' The reader is disposed after ReadSingleRecord, also when it throws.
         Dim rd As TDataReader = Me.ExecuteReader(commandText, commandType)
-        ret = rd.ReadSingleRecord(True)
-        rd.Dispose()
+        Try
+            ret = rd.ReadSingleRecord(True)
+        Finally
+            rd.Dispose()
+        End Try
         Return ret
     End Function
 
