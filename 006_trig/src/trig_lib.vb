@@ -51,7 +51,7 @@ Public Module trig_lib
                                ByRef sRet As String) As Boolean
 
       sRet = TPath.GetTempFileName(sDest, sPref, sExt)
-      Return Len(fileGetTempFileName) <> 0
+      Return Len(sRet) <> 0
    End Function
 
    ' Quote a variable for inclusion as string in a SQL statement
@@ -81,7 +81,7 @@ Public Module trig_lib
       On Error Resume Next
       ' The month comes first, inside # delimiters, for Jet date literals. A formatting error
       ' gives SQL null.
-      sqljetDate = "#" & Format(vDt, "MM/dd/yyyy HH:mm:ss") & "#"
+      sqljetDate = "#" & Format(vDt, "MM'/'dd'/'yyyy HH':'mm':'ss") & "#"
       If Err.Number Then
          sqljetDate = "null"
       End If
@@ -249,7 +249,7 @@ L0:
          xmlVarToString = TDateTime.ToISO8601String(NDate(vVal))
       ElseIf vType = vbBoolean Then
          ' convert boolean values to 1 or 0
-         xmlVarToString = CStr(CShort(vVal))
+         xmlVarToString = If(CBool(vVal), "1", "0")
 	Else
          xmlVarToString = NStr(vVal)
       End If
@@ -819,7 +819,7 @@ L0:
 
       ' look for file ext
       Dim iDum As Integer = InStrRev(sPath, ".")
-      If iDum < Len(sPath) Then
+      If iDum > 0 And iDum < Len(sPath) Then
          fileGetExtension = Mid(sPath, iDum + 1)
       Else
          fileGetExtension = ""
@@ -1407,6 +1407,7 @@ L0:
 
       sngWidth = img.Width
       sngHeight = img.Height
+      img.Dispose()
       Return True
    End Function
 
@@ -1576,21 +1577,22 @@ L0:
    ' convert hexa string to long
    '
    Public Function strHexToLong(ByRef sHex As String) As Integer
-      Dim i As Integer, lRet As Integer
+      Dim i As Integer, lRet As Integer, iStart As Integer
       Dim s As Short
 
       On Error GoTo L0
 
       lRet = 0
-      For i = 1 To Len(sHex)
+      iStart = 1
+      If StrComp(Left(sHex, 2), "0x", CompareMethod.Text) = 0 Then iStart = 3
+      For i = iStart To Len(sHex)
          ' Example: "2ea5" gives 2*4096 + 14*256 + 10*16 + 5 = 11941. Letters are matched without
          ' regard to case.
-         lRet = lRet * 16
          s = Asc(UCase(Mid(sHex, i, 1)))
          If s >= Asc("0") And s <= Asc("9") Then
-            lRet = lRet + (s - Asc("0"))
+            lRet = lRet * 16 + (s - Asc("0"))
          ElseIf s >= Asc("A") And s <= Asc("F") Then
-            lRet = lRet + (10 + s - Asc("A"))
+            lRet = lRet * 16 + (10 + s - Asc("A"))
          Else
             Exit For
          End If
@@ -2257,7 +2259,7 @@ L0:
       strToCollection = coStr
    End Function
 
-   ' Strip chars 13 (CR), 10 (LF), 9(tab), 0, and 20 from end of database strings.
+   ' Strip chars 13 (CR), 10 (LF), 9(tab), 0, and 32 (space) from end of database strings.
    '
    Public Function strStripWhitespace(ByRef sStr As String) As String
       Dim i As Integer
@@ -2267,7 +2269,7 @@ L0:
       l = Len(sStr)
       While l > 0
          s = Asc(Mid(sStr, l))
-         If (s <> 13) And (s <> 10) And (s <> 9) And (s <> 0) And (s <> 20) Then Exit While
+         If (s <> 13) And (s <> 10) And (s <> 9) And (s <> 0) And (s <> 32) Then Exit While
          l = l - 1
       End While
 
@@ -2378,7 +2380,7 @@ L0:
 
    ' Add a string to a target string
    '
-   Public Sub strAppend(ByVal sTo As String, ByVal sAppend As String,
+   Public Sub strAppend(ByRef sTo As String, ByVal sAppend As String,
             Optional ByVal sSep As String = vbCrLf)
 
       ' if string is null then quit
