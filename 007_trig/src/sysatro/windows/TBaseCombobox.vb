@@ -83,6 +83,7 @@ Public Class TBaseCombobox
         For idx As Integer = m_Columns.Count - 1 To 0 Step -1
             m_Columns.Item(idx).Dispose()
         Next
+        m_hlbrush.Dispose()
     End Sub
 
     <Category("SYSATRO"), DefaultValue(False)> _
@@ -230,7 +231,7 @@ Public Class TBaseCombobox
                     ' A key within AutoCompleteWaitTicks of the previous one extends the prefix. A
                     ' value of -1 means no search is running. Example: "a" at 1000 and "b" at 2500
                     ' search "ab"; "b" at 5000 searches "b" alone.
-                    If ((m_AutoCompleteTicks > 0) AndAlso ((currentTicks - m_AutoCompleteTicks) < AutoCompleteWaitTicks)) Then
+                    If ((m_AutoCompleteTicks <> -1) AndAlso ((CLng(currentTicks) - m_AutoCompleteTicks) < AutoCompleteWaitTicks)) Then
                         s = m_AutoCompleteText & e.KeyChar
                     Else
                         s = e.KeyChar
@@ -361,6 +362,13 @@ Public Class TBaseCombobox
         Else
             Dim totalFixed As Integer = 0, noWidth As Integer = 0
             Dim cw As Integer
+            Dim lastVisible As Integer = -1
+            For idx As Integer = m_Columns.Count - 1 To 0 Step -1
+                If m_Columns.Item(idx).Visible Then
+                    lastVisible = idx
+                    Exit For
+                End If
+            Next
 
             For Each col As TColumn In m_Columns
                 If col.Visible Then
@@ -386,7 +394,7 @@ Public Class TBaseCombobox
                     If .Visible Then
                         Dim colWidth As Integer = .Width
                         If colWidth <= 0 Then colWidth = cw
-                        If columnIndex = m_Columns.Count - 1 Then
+                        If columnIndex = lastVisible Then
                             ' The last column stretches to the item's right edge, but never below
                             ' its own width.
                             cellRect.Width = e.Bounds.Right - cellRect.X
@@ -398,7 +406,7 @@ Public Class TBaseCombobox
                         DrawColumnText(e, columnIndex, col, itemBrush, cellRect)
 
                         cellRect.X += colWidth
-                        If columnIndex < m_Columns.Count - 1 Then
+                        If columnIndex < lastVisible Then
                             ' A separator takes two pixels: a gap of one, then the line, then one
                             ' more.
                             cellRect.X += 1
