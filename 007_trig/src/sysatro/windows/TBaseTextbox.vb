@@ -10,11 +10,15 @@ Public Class TBaseTextbox
     Const WM_KEYDOWN As Integer = &H100
     Const WM_KEYUP As Integer = &H101
 
+    ' Set when Enter or Tab was already raised here and the message will still be dispatched.
+    Private skipKeyEvent As Boolean
+
     ' Pass enter and tab to owner
     Public Overloads Overrides Function PreProcessMessage(ByRef msg As Message) As Boolean
         Dim kea As KeyEventArgs
 
         If (msg.Msg = WM_KEYDOWN Or msg.Msg = WM_KEYUP) Then
+            skipKeyEvent = False
             ' The key code is the low word of WParam.
             kea = New KeyEventArgs(CType(msg.WParam.ToInt32() And &HFFFF, Keys))
             If kea.KeyCode = Keys.Enter Or kea.KeyCode = Keys.Tab Then
@@ -28,9 +32,30 @@ Public Class TBaseTextbox
                 If kea.Handled Then
                     Return True
                 End If
+                skipKeyEvent = True
             End If
         End If
-        Return MyBase.PreProcessMessage(msg)
+        Dim processed As Boolean = MyBase.PreProcessMessage(msg)
+        If processed Then
+            skipKeyEvent = False
+        End If
+        Return processed
     End Function
+
+    Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
+        If skipKeyEvent Then
+            skipKeyEvent = False
+            Return
+        End If
+        MyBase.OnKeyDown(e)
+    End Sub
+
+    Protected Overrides Sub OnKeyUp(ByVal e As KeyEventArgs)
+        If skipKeyEvent Then
+            skipKeyEvent = False
+            Return
+        End If
+        MyBase.OnKeyUp(e)
+    End Sub
 End Class
 End Namespace
