@@ -510,7 +510,7 @@ Public Class TControl
                 r.Height = labelsize - labelmargin
             Case TControlLabelLayout.Bottom
                 'libellé positionné en bas et le controle prend le reste
-                r.Y = r.Height - (labelsize + labelmargin)
+                r.Y = r.Height - labelsize + labelmargin
                 r.Height = labelsize - labelmargin
                 realr.Height -= labelsize
         End Select
