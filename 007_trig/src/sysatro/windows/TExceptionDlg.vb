@@ -166,8 +166,9 @@ Public Class TExceptionDlg
             usrd.Add("Description", txtscomment.Text)
             rptPath = GénérerRapportErreur(usrd)
             Dim uri As String = UrlEnvoiRapport
-            Dim c As WebClient = New WebClient
-            c.UploadFile(uri, "POST", rptPath)
+            Using c As WebClient = New WebClient
+                c.UploadFile(uri, "POST", rptPath)
+            End Using
             TCurrentCursor.SetDefault()
             MessageBox.Show(String.Format(ConfEnvoiRapport, rptPath), _
                 "Galrifen", MessageBoxButtons.OK, MessageBoxIcon.Information)
