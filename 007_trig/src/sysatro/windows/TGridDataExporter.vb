@@ -131,7 +131,7 @@ End Enum
             use_headers = (columnHeaders IsNot Nothing)
             If use_headers Then
                 hdr_rows = New ArrayList
-                hdr_cols = Array.CreateInstance(GetType(Object), columnHeaders.Count)
+                hdr_cols = Array.CreateInstance(GetType(Object), i_Columns)
                 hdr_rows.Add(hdr_cols)
                 j = 0
                 For Each col In grid.Columns
@@ -146,7 +146,7 @@ End Enum
                             arr = TString.SplitLines(str)
                             If arr.Length > hdr_rows.Count Then
                                 For icnt = hdr_rows.Count To arr.Length - 1
-                                    hdr_rows.Add(Array.CreateInstance(GetType(Object), columnHeaders.Count))
+                                    hdr_rows.Add(Array.CreateInstance(GetType(Object), i_Columns))
                                 Next
                             End If
                             For icnt = 0 To arr.Length - 1
