@@ -45,6 +45,7 @@ Namespace trig.windows
             ''' </summary>
             Private Sub Button_Disposed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
                 SetList(Nothing, True)
+                m_Button.Dispose()
             End Sub
             ''' <summary>
             ''' Moves this button to list l, or detaches it when l is Nothing. The list itself
@@ -267,7 +268,11 @@ Namespace trig.windows
                 End Get
                 Set(ByVal Value As Button)
                     CheckNewItem(Value)
+                    Dim old As Button = DirectCast(m_List.Item(index), Button)
                     m_List.Item(index) = Value
+                    If (Not old Is Nothing) AndAlso (Not m_List.Contains(old)) Then
+                        old.SetList(Nothing, False)
+                    End If
                     Value.SetList(Me, True)
                     Layout()
                 End Set
@@ -543,7 +548,7 @@ Namespace trig.windows
             ' rsp is the x of the next left-aligned button; w2 is the right edge for the next
             ' right-aligned one. Bit 1 of en marks a left-aligned button, bit 2 a right-aligned
             ' one.
-            lsp = HorizontalMargin
+            lsp = 0
             w2 = Width
             rsp = HorizontalMargin
             en = 0
@@ -568,6 +573,7 @@ Namespace trig.windows
                         w2 -= (bt.Width + HorizontalMargin)
                         bt.Inner.SetBounds(w2, TopMargin, 0, 0, BoundsSpecified.Location)
                         bt.Inner.Anchor = (AnchorStyles.Right Or AnchorStyles.Top)
+                        lsp += (bt.Width + HorizontalMargin)
                     End If
                 End If
             Next
