@@ -55,7 +55,8 @@ Public Class TDataGridRowSource
             Return RecordValueToCellValue(col, rowIndex, r, val)
 
         Catch ex As Exception
-
+            TLog.LogWrite(ex)
+            Return Nothing
         End Try
     End Function
 
@@ -352,7 +353,7 @@ Public Class TDataGridRowSource
         m_DeletedRecords.Clear()
 
         For Each r As TDataRecord In m_CreatedRecords
-            m_Records.AddRecord(r)
+            If m_Records.IndexOf(r) < 0 Then m_Records.AddRecord(r)
         Next
 
         m_CreatedRecords.Clear()
