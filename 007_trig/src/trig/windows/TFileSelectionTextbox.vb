@@ -162,6 +162,8 @@ Public Class TFileSelectionTextbox
             ' box then matches the file, leaving the box does not validate it either.
             m_fdFile = value
             Me.txt.Text = m_fdFile
+            lnkopen.Visible = m_shopen AndAlso Not m_savesAs AndAlso Not String.IsNullOrEmpty(m_fdFile)
+            TLayout()
         End Set
     End Property
 
@@ -182,20 +184,24 @@ Public Class TFileSelectionTextbox
             ofd.CheckFileExists = True
             fd = ofd
         End If
-        fd.Filter = m_fdFilter
-        fd.InitialDirectory = m_fdInitDir
-        ' The dialog starts from the text in the box, which may differ from the current file.
-        fd.FileName = txt.Text
-        fd.Title = m_fdTitle
-        fd.AddExtension = True
-        If fd.ShowDialog = DialogResult.OK Then
-            Dim f As String = fd.FileName
-            ' Even a file the dialog already checked goes through validation, so the host gets the
-            ' same say as for typed input.
-            Return TValidateFile(f, True)
-        Else
-            Return false
-        End If
+        Try
+            fd.Filter = m_fdFilter
+            fd.InitialDirectory = m_fdInitDir
+            ' The dialog starts from the text in the box, which may differ from the current file.
+            fd.FileName = txt.Text
+            fd.Title = m_fdTitle
+            fd.AddExtension = True
+            If fd.ShowDialog = DialogResult.OK Then
+                Dim f As String = fd.FileName
+                ' Even a file the dialog already checked goes through validation, so the host gets the
+                ' same say as for typed input.
+                Return TValidateFile(f, True)
+            Else
+                Return false
+            End If
+        Finally
+            fd.Dispose()
+        End Try
     End Function
 
     ''' <summary>
