@@ -102,6 +102,8 @@ Namespace trig.windows
 
             Me.m_Textbox.Dispose()
             Me.m_Textbox = Nothing
+            If Me.mbOwnBackBrush Then Me.m_CellBackBrush.Dispose()
+            If Me.mbOwnAltBackBrush Then Me.m_CellAltBackBrush.Dispose()
 
         End Sub
 
