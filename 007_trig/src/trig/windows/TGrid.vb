@@ -347,7 +347,10 @@ Public Property GridLinesColor() As Color
 
             m_RowSelMode = Value
 
-            If updateCols Then UpdateColumnList()
+            If updateCols Then
+                UpdateColumnList()
+                ResetGridLayout(False)
+            End If
         End Set
     End Property
 
@@ -816,6 +819,7 @@ Public Property GridLinesColor() As Color
             End If
 
             col = m_Columns.GetColumnAtIndex(col0)
+            If col Is Nothing Then Exit Sub
             ' Hidden or unselectable columns are passed over by taking the same step again. The
             ' loop ends when it comes back to the starting column.
             If col.Selectable AndAlso col.Visible Then
@@ -844,8 +848,8 @@ Public Property GridLinesColor() As Color
         r.Y += m_RowMargin : r.Height -= 2 * m_RowMargin
 
         If tb Then
-            If rb.X - r.X < rb.Right - r.Right Then
-                r.X = rb.X
+            If rb.X - r.X < r.Right - rb.Right Then
+                r.Width = r.Right - rb.Right : r.X = rb.Right
             Else
                 r.Width = rb.X - r.X
             End If
@@ -1248,6 +1252,7 @@ Public Property GridLinesColor() As Color
             destRect.X = 0 : destRect.Width = ColHeader.Width
             Dim topRect As RectangleF
             topRect.Y = destRect.Y : topRect.Height = destRect.Height
+            If sf IsNot Nothing Then sf.Dispose()
             sf = New StringFormat(StringFormat.GenericDefault)
             sf.Alignment = StringAlignment.Center : sf.LineAlignment = StringAlignment.Center
             Dim index As Integer = 0
@@ -1612,6 +1617,8 @@ Public Property GridLinesColor() As Color
 #Region " Row Selection "
     Private Sub HandleRowSelectionEvent(ByVal sender As Object, ByVal e As MouseEventArgs)
         Dim rowIndex As Integer, rowTop As Integer
+
+        If m_RowSource Is Nothing Then Return
 
         ' determine which row we clicked
         If Not m_RowSource.GetRowIndexAtPosition(e.Y + vsb.Value, rowIndex, rowTop) Then Return
@@ -2100,7 +2107,7 @@ Public Property GridHeaderVisible() As Boolean
             ' Check for the selection checkbox column.
             If Not m_RowSource.CanSelectRow(rowIndex) Then Return False
             SelectRow(rowIndex, Not m_RowSource.IsRowSelected(rowIndex))
-            InvalidateCell(col.Index, rowIndex, 0, False)
+            InvalidateCell(col.Index, rowIndex, -1, False)
             Return True
         End If
 
