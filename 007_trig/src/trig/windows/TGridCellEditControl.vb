@@ -751,8 +751,8 @@ Friend Class TGridPaintControl
                     Return True
                 End If
             End If
-            Return MyBase.PreProcessMessage(msg)
         End If
+        Return MyBase.PreProcessMessage(msg)
     End Function
 
     ''' <summary>
