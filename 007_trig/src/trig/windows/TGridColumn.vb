@@ -852,7 +852,7 @@ Namespace trig.windows
                 ' The new column is attached before the old one is detached, so it is first pulled
                 ' out of any other grid it belonged to.
                 value.SetGrid(m_Grid, True)
-                If Not Me.m_Columns.Item(index) Is Nothing Then Me(index).SetGrid(Nothing, True)
+                If Not Me.m_Columns.Item(index) Is Nothing Then Me(index).SetGrid(Nothing, False)
                 m_Columns.Item(index) = value
                 NotifyChange()
             End Set
