@@ -88,6 +88,7 @@ Public Class TGridConfigCtl
             Public Visible As Boolean
             Public Width As Integer
             Public CanReorder As Boolean
+            Public Column As TGridColumn
         End Class
 
         ''' <summary>
@@ -134,6 +135,7 @@ Public Class TGridConfigCtl
             For Each col In m_CfgGrid.Columns
                 cd = New ColumnData
                 cd.CurrentIndex = col.Index
+                cd.Column = col
                 cd.Text = col.GetFullText(" / ")
                 cd.Visible = col.Visible
                 cd.Width = col.Width
@@ -196,10 +198,10 @@ Public Class TGridConfigCtl
                 If col Is m_Col_Name Then
                     ' Len returns non-zero for a non-empty name. A MappingIndex of 0 shows no
                     ' suffix.
-                    If m_ShowMappings AndAlso Len(col.MappingName) Then
-                        Return .Text & " (" & col.MappingName & ")"
-                    ElseIf m_ShowMappings AndAlso col.MappingIndex Then
-                        Return .Text & " (" & col.MappingIndex & ")"
+                    If m_ShowMappings AndAlso Len(.Column.MappingName) Then
+                        Return .Text & " (" & .Column.MappingName & ")"
+                    ElseIf m_ShowMappings AndAlso .Column.MappingIndex Then
+                        Return .Text & " (" & .Column.MappingIndex & ")"
                     Else
                         Return .Text
                     End If
