@@ -258,7 +258,7 @@ Namespace trig.windows
                     ' A tall icon is shrunk to leave one pixel above and below.
                     irect.Y += 1
                     irect.Height -= 2
-                    irect.Width = CInt(icon.Width * irect.Height / icon.Width)
+                    irect.Width = CInt(icon.Width * irect.Height / icon.Height)
                 End If
 
                 m_pea.Graphics.DrawIcon(icon, irect)
@@ -371,8 +371,8 @@ drawFocusRect:
 
                 'next row
                 m_rowTop += m_rowHeight + m_grid.RowPadding - 1
-                m_rowIsAlternate = Not m_rowIsAlternate
             End If
+            m_rowIsAlternate = Not m_rowIsAlternate
         End Sub
 
         ''' <summary>
