@@ -720,6 +720,7 @@ Public MustInherit Class TGridRowSource
             ' delete row 2, then row 4.
             If DeleteRowInternal(row - nOffset) Then nOffset += 1
         Next row
+        If nOffset > 0 Then NotifyRowCountChange()
         DisableRowSelectionEvents(False)
         Return nOffset
     End Function
@@ -746,12 +747,12 @@ Public MustInherit Class TGridRowSource
         If delta > 0 Then Array.Reverse(d)
         ClearRowSelection()
         r = -1
-        nMax = Me.RowCount
+        nMax = Me.RowCount - 1
         For Each pos In d
             newpos = pos + delta
             done = False
             If newpos >= 0 AndAlso newpos <= nMax Then
-                ' r is the last destination, and a row moves only if it stays behind it, so moved
+                ' r is where the last row ended up, and a row moves only if it stays behind it, so moved
                 ' rows never pass each other. Example: rows 3 and 4 with delta -1 go to 2, then to
                 ' 3.
                 If r < 0 OrElse (delta < 0 AndAlso newpos > r) OrElse (delta > 0 AndAlso newpos < r) Then
@@ -762,7 +763,10 @@ Public MustInherit Class TGridRowSource
                     End If
                 End If
             End If
-            If Not done Then SelectRow(pos, True)
+            If Not done Then
+                SelectRow(pos, True)
+                r = pos
+            End If
         Next
         ' Refreshes before re-enabling events, and re-enabling raises a single selection
         ' notification.
