@@ -105,6 +105,7 @@ Public Class TIconButton
             m_SysIcon = value
             ' Going back to Undefined reapplies the stored resource name through IconResourceName.
             If m_SysIcon = TSystemIcon.Undefined Then
+                m_Img = Nothing
                 IconResourceName = m_IcoResName
             Else
                 ' System icons always come from the 16x16 list.
@@ -279,12 +280,14 @@ Public Class TIconButton
     End Sub
 
     Protected Overrides Sub OnGotFocus(ByVal e As System.EventArgs)
-        ' Focus changes only need a repaint to show or hide the focus rectangle.
+        ' Focus changes repaint to show or hide the focus rectangle.
         Invalidate()
+        MyBase.OnGotFocus(e)
     End Sub
 
     Protected Overrides Sub OnLostFocus(ByVal e As System.EventArgs)
         Invalidate()
+        MyBase.OnLostFocus(e)
     End Sub
 End Class
 End Namespace
