@@ -229,6 +229,7 @@ Namespace trig.windows
                 If bQueryTables Then wb.ConnectQueryTables(connectionString)
 
                 app.ShowApplication(True)
+                app = Nothing
             Finally
                 If app IsNot Nothing Then app.Quit()
                 TCurrentCursor.SetDefault()
@@ -603,12 +604,12 @@ CreateNewInstance:
                 TComInterop.InvokeMethodInternational(sht, "Activate")
             End Sub
             ''' <summary>
-            ''' An existing file is deleted first so SaveAs does not stop on an overwrite prompt. A
+            ''' With bDeleteExisting set, an existing file is deleted first so SaveAs does not stop on an overwrite prompt. A
             ''' failed delete is ignored and left to SaveAs.
             ''' </summary>
             Public Sub SaveAs(ByVal file As String, ByVal bDeleteExisting As Boolean)
                 Try
-                    If System.IO.File.Exists(file) Then System.IO.File.Delete(file)
+                    If bDeleteExisting AndAlso System.IO.File.Exists(file) Then System.IO.File.Delete(file)
                 Catch
                 End Try
                 ' Only a ".xlsx" extension, in any case, selects the first format code. Every
