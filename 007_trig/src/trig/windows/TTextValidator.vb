@@ -29,7 +29,7 @@ Public Class TTextValidator
                 t = t.Replace(" ", "")
                 Try
                     ' Values beyond the Int32 range fail through the caught overflow.
-                    outValue = CInt(t)
+                    outValue = Integer.Parse(t, System.Globalization.NumberStyles.Integer Or System.Globalization.NumberStyles.AllowThousands)
                     ok = True
                 Catch ex As Exception
                     ok = False
