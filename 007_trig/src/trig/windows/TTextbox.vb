@@ -229,12 +229,12 @@ Partial Public Class TTextbox
     <Category("TRIG")> <Browsable(True)> <DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> <Description("Valeur par défaut")> Overridable ReadOnly Property TDefaultValue() As Object
         Get
             ' Text, T_Integer and T_Decimal have no default, so applying it clears the field.
-            ' T_Time yields a TimeSpan, not a Date.
+            ' T_Time yields the current time on 1/1/0001, the Date that time validation gives.
             Select Case Me.TDatatype
                 Case Datatype.T_Date
                     Return Date.Today
                 Case Datatype.T_Time
-                    Return Date.Now.TimeOfDay
+                    Return Date.MinValue.Add(Date.Now.TimeOfDay)
                 Case Datatype.T_DateTime
                     Return Date.Now
             End Select
