@@ -20,7 +20,9 @@ Public Class TWindowsApp
             psi.Arguments = """" & file & """"
 
             proc = Process.Start(psi)
-            proc.WaitForExit()
+            Using proc
+                proc.WaitForExit()
+            End Using
         Finally
             Try
                 If deleteAfterClose AndAlso Len(file) <> 0 AndAlso System.IO.File.Exists(file) Then
