@@ -22,8 +22,12 @@ Public Class TWindowsShell
 		Dim cbFileInfo As Integer = SizeOf(fi.GetType)
 
 		' With SHGFI_USEFILEATTRIBUTES the path need not exist. The icon is chosen from the name
-		' and the given attributes, which are 0 here.
-		flags = SHGetFileInfoConstants.SHGFI_ICON Or SHGetFileInfoConstants.SHGFI_USEFILEATTRIBUTES
+		' and the given attributes, which are 0 here. Existing directories and drives are read
+		' from disk instead, so they get their own icons.
+		flags = SHGetFileInfoConstants.SHGFI_ICON
+		If Not Directory.Exists(path) Then
+			flags = flags Or SHGetFileInfoConstants.SHGFI_USEFILEATTRIBUTES
+		End If
 
 		If small Then
 			flags = flags Or SHGetFileInfoConstants.SHGFI_SMALLICON
