@@ -113,7 +113,7 @@ Public Module tgWindowsForms
 				Case tgKeypressValidation.vbKPPath        '"\","/",":","*","?",">","<"
 					' Each listed character code is turned into 0; every other key, including
 					' letters and digits, passes unchanged.
-					If ((KeyAscii = 47) Or (KeyAscii = 92) Or (KeyAscii = 58) Or (KeyAscii = 33) Or (KeyAscii = 63) Or (KeyAscii = 60) Or (KeyAscii = 62) Or (KeyAscii = 42) Or (KeyAscii = 124) Or (KeyAscii = 34)) Then KeyAscii = 0
+					If ((KeyAscii = 47) Or (KeyAscii = 92) Or (KeyAscii = 58) Or (KeyAscii = 63) Or (KeyAscii = 60) Or (KeyAscii = 62) Or (KeyAscii = 42) Or (KeyAscii = 124) Or (KeyAscii = 34)) Then KeyAscii = 0
 				Case tgKeypressValidation.vbKPIdentifier, tgKeypressValidation.vbKPIndetifierLC
 					'letter,number,_ are valid
 					If (((KeyAscii >= 48) And (KeyAscii <= 57)) Or ((KeyAscii >= 97) And (KeyAscii <= 122)) Or (KeyAscii = 95)) Then
@@ -493,12 +493,12 @@ DropDownTrapError:
 
 	Private Structure BROWSEINFO
 		Dim hwndOwner As IntPtr
-		Dim pIDLRoot As Integer
-		Dim pszDisplayName As Integer
+		Dim pIDLRoot As IntPtr
+		Dim pszDisplayName As IntPtr
 		Dim lpszTitle As String
 		Dim ulFlags As Integer
-		Dim lpfnCallback As Integer
-		Dim lParam As Integer
+		Dim lpfnCallback As IntPtr
+		Dim lParam As IntPtr
 		Dim iImage As Integer
 	End Structure
 
@@ -648,12 +648,14 @@ Public Class TIconLoader
 	Dim m_Mgr As System.Resources.ResourceManager
 
 	Public Shared Function LoadIconFromResourceID(ByVal resid As String) As Icon
-		Dim s As System.IO.Stream
+		Dim s As System.IO.Stream = Nothing
 		Try
 			s = TResourceReader.OpenResourceStream(resid)
 			Return New Icon(s)
 		Catch ex As Exception
 			Return Nothing
+		Finally
+			If s IsNot Nothing Then s.Close()
 		End Try
 	End Function
 
@@ -679,7 +681,7 @@ Public Class TIconLoader
 	End Sub
 
 	Public Sub New(ByVal asm As Reflection.Assembly, ByVal rscFileName As String)
-		Me.New(asm, "", rscFileName)
+		Me.New(If(asm, Reflection.Assembly.GetCallingAssembly()), "", rscFileName)
 	End Sub
 
 	Public Function AddIcon(ByVal nil As TImageList, ByVal rscName As String, ByVal localName As String) As Integer
