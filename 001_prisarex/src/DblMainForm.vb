@@ -614,6 +614,7 @@ Public Class DblMainForm : Inherits DblForm
 
     If dlg.DialogResult = System.Windows.Forms.DialogResult.OK Then
     End If
+    dlg.Dispose()
 
   End Sub
 
