@@ -616,6 +616,20 @@ Public Class Issue8ProjetsTests
         Assert.That(m_erreurs, [Is].Empty)
     End Sub
 
+    ''' <summary>F5 when the default project could not be opened: the window stays empty, with no error.</summary>
+    <Test>
+    Public Sub F5WithNoCurrentProjectKeepsTheWindowEmpty()
+        Directory.CreateDirectory(m_userDir)
+        File.WriteAllText(Path.Combine(m_userDir, "Prisarex.dbl"), "pas une base")
+        Demarrer()
+        Assert.That(m_vus, [Is].EqualTo({"DblExceptionDlg"}))
+        m_erreurs.Clear()
+        Appeler(m_frm, "OnKeyDown", New KeyEventArgs(Keys.F5))
+        Application.DoEvents()
+        Assert.That(DirectCast(Membre(m_frm, "vh"), DblViewHost).Visible, [Is].False)
+        Assert.That(m_erreurs, [Is].Empty)
+    End Sub
+
 #End Region
 
 End Class
