@@ -400,6 +400,22 @@ Public Class Issue14SupportTests
         Assert.That(vu, [Is].EqualTo(Ressource("updater_prompt")))
     End Sub
 
+    ''' <summary>
+    ''' The update bar's button (checking now) when the service's version is not newer after all:
+    ''' the user is told there is no update, and that is the end of it.
+    ''' </summary>
+    <Test>
+    Public Sub UpdateCheckAtOpenWithNoNewerVersionSaysSoAndEnds()
+        File.WriteAllText(Path.Combine(m_web.UpdatesDirectory, "version.xml"), "<update version=""0.0.0.0"" href=""prisarex-maj.exe""/>")
+        Dim p As New Pilote()
+        Using app As DblApp = AppDansDossier(Path.Combine(m_dir, "Prisarex"))
+            DblUpdaterDlg.DblInitierMiseàJour(app, Nothing, True)
+        End Using
+        p.Fin()
+        Assert.That(p.Expire, [Is].False)
+        Assert.That(p.Messages, [Is].EqualTo({Ressource("updater_noupd")}))
+    End Sub
+
 #End Region
 
 #Region "Support reports"
