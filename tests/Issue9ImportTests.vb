@@ -229,6 +229,38 @@ Public Class Issue9ImportTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A capital A (Shift+A) typed in the column grid reaches the cell like any letter; Ctrl+Shift+A
+    ''' shows the hidden "import all fields as text" option.
+    ''' </summary>
+    <Test>
+    Public Sub CapitalAReachesTheGridAndCtrlShiftAShowsImportAsText()
+        DblApp.SetCurrentTheme()
+        Using dbl As DblApp = AppDansDossier()
+            Dim frm As New DblMainForm()
+            Try
+                Assert.That(frm.DblInitialiser(dbl, Nothing), [Is].True)
+                Dim vh As DblViewHost = Hote(frm)
+                vh.DblOpenView(New DblViewDescr(GetType(DblFileLoaderView), Nothing), DblViewOpenMode.VrcClicked)
+                Dim v As DblView = vh.DblCurrentView
+                ChoisirFichier(v, Echantillon())
+                Dim dg As DataGridView = Trouver(Of DataGridView)(v, "dg")
+                dg.CurrentCell = dg.Rows(0).Cells("dgcText")
+                dg.BeginEdit(True)
+                Dim touche As MethodInfo = GetType(Control).GetMethod("ProcessCmdKey", BindingFlags.NonPublic Or BindingFlags.Instance)
+                Dim imex As CheckBox = Trouver(Of CheckBox)(v, "chkImex")
+                Assert.That(touche.Invoke(dg.EditingControl, New Object() {New Message(), Keys.Shift Or Keys.A}), [Is].False)
+                Assert.That(imex.Visible, [Is].False)
+                Assert.That(touche.Invoke(dg.EditingControl, New Object() {New Message(), Keys.Control Or Keys.Shift Or Keys.A}), [Is].True)
+                Assert.That(imex.Visible, [Is].True)
+            Finally
+                frm.Close()
+                frm.Dispose()
+                If dbl.Projet IsNot Nothing Then dbl.Projet.Dispose()
+            End Try
+        End Using
+    End Sub
+
 #End Region
 
 #Region "Import rules"
