@@ -230,6 +230,24 @@ Public Class Issue13ReportsTests
     End Sub
 
     ''' <summary>
+    ''' A name holding quotes, exported to csv, is read back whole when that file is imported.
+    ''' </summary>
+    <Test>
+    Public Sub CsvExportOfANameWithQuotesImportsBackWhole()
+        Dim nom As String = "DUPONT ""Jeannot"""
+        Dim f As DblDatafile = Importer("surnoms", {"Nom" & vbTab & "Ville", """" & nom.Replace("""", """""") & """" & vbTab & "PARIS"}, {DblFieldId.Nom, DblFieldId.Ville})
+        Dim fields As List(Of DblReportField) = DblReportField.GetReportFieldsFromFile(f, DblFieldsSelection.Tous)
+        Dim rd As New DblReportData(f, fields, False, 0, New DataView(f.LireEnregistrements(True, DblFieldsSelection.Tous)))
+        Dim cible As String = Path.Combine(m_dir, "surnoms.csv")
+        DblReportsWriter.WriteRecordsToFile(rd, cible, "prisarex.DblCorrectionReport1.xslt", DblReportsWriter.PrepareProjectArgList(m_prj))
+
+        Dim st As DblDatafileLoaderStruct = DblDatafileLoader.LireStructure(cible).Single()
+        Dim relu As DblDatafile = m_prj.ImporterFichier(ParametresImport(cible, "relu", st.Columns.Select(Function(c) m_prj.FieldMapper.GetAssociatedField(c)).ToArray()), Nothing)
+        Dim t As DataTable = relu.LireEnregistrements(False, DblFieldsSelection.Tous)
+        Assert.That(t.Rows(0)(relu(DblFieldId.Nom).ColumnName), [Is].EqualTo(nom))
+    End Sub
+
+    ''' <summary>
     ''' With the Commune+Cedex merge, the Cedex mention joins the town in one column and the
     ''' Cedex column is left out; the path of the export is remembered for the next time.
     ''' </summary>
