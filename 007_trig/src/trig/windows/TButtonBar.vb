@@ -583,7 +583,7 @@ Namespace trig.windows
                 ' Width changes only when all visible buttons sit on one side; a mix of sides, or
                 ' no visible button, keeps the current width.
                 If (en = 1 OrElse en = 2) Then
-                    If m_RightAlign Then
+                    If en = 2 Then
                         lsp += HorizontalMargin
                         Width = lsp
                     Else
