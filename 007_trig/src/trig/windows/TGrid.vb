@@ -168,6 +168,9 @@ Public Class TGrid
             col = m_Columns(ind)
             col.Dispose()
         Next
+        DisposeGridFonts()
+        If m_SortUpIcon IsNot Nothing Then m_SortUpIcon.Dispose()
+        If m_SortDownIcon IsNot Nothing Then m_SortDownIcon.Dispose()
     End Sub
     Private Sub UpdateColumnList()
         ' If rows accept selection, show the checkbox column.
