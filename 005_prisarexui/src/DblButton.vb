@@ -41,10 +41,6 @@ Partial Public Class DblButton
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         Dim g As System.Drawing.Graphics = e.Graphics
 
-        ' Base painting runs first, so background, image, toggle and text are drawn over it in
-        ' that order.
-        MyBase.OnPaint(e)
-
         Dim btRect As Rectangle
         Dim ddRect As Rectangle
         Dim textRect As Rectangle
@@ -110,6 +106,8 @@ Partial Public Class DblButton
         Finally
             brush.Dispose()
         End Try
+        ' Base painting runs last, so Paint handlers draw over background, image, toggle and text.
+        MyBase.OnPaint(e)
     End Sub
 
     ''' <summary>
