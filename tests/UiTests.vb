@@ -200,6 +200,25 @@ Public Class UiTests
         End Using
     End Sub
 
+    ' A control disabled before the job stays disabled after it.
+    <Test>
+    Public Sub JobLeavesAControlDisabledBeforeItDisabled()
+        m_file = InstallerFileAttente()
+        Using f As New Form()
+            Dim v As New DblEssaiView()
+            Dim tb As New TextBox()
+            tb.Enabled = False
+            v.Controls.Add(tb)
+            f.Controls.Add(v)
+            f.Show()
+
+            v.Lancer(New Compteur(1, 0, False))
+            m_file.Attendre(Function() v.Termine, 20)
+
+            Assert.That(tb.Enabled, [Is].False)
+        End Using
+    End Sub
+
     <Test>
     Public Sub CancelButtonOfTheProgressBarStopsTheJob()
         m_file = InstallerFileAttente()
