@@ -16,6 +16,15 @@ Public Class TrigTests
     End Sub
 
     <Test>
+    Public Sub FormatDataRecordDropsAFieldTheRowLacks()
+        Dim t As New TDataTable()
+        t.Columns.Add("nom")
+        Dim r As TDataRow = t.NewRow()
+        r("nom") = "Dupont"
+        Assert.That(TString.FormatDataRecord("{nom}{ [prenom]}", r), [Is].EqualTo("Dupont"))
+    End Sub
+
+    <Test>
     Public Sub RecordComparerPutsNullsFirst()
         Dim t As New DataTable()
         t.Columns.Add("n", GetType(Integer))
