@@ -25,6 +25,16 @@ Public Class TrigTests
     End Sub
 
     <Test>
+    Public Sub StaticDataViewDropsADeletedRow()
+        Dim t As New DataTable()
+        t.Columns.Add("VILLE")
+        t.Rows.Add("Lyon") : t.Rows.Add("Paris")
+        Dim v As New TStaticDataView(t, "", "VILLE")
+        t.Rows(0).Delete()
+        Assert.That(v(0)("VILLE"), [Is].EqualTo("Paris"))
+    End Sub
+
+    <Test>
     Public Sub RecordComparerPutsNullsFirst()
         Dim t As New DataTable()
         t.Columns.Add("n", GetType(Integer))
