@@ -17,8 +17,8 @@ Namespace trig.windows
             Inherits Textbox
             Public Overrides Function PreProcessMessage(ByRef msg As System.Windows.Forms.Message) As Boolean
                 Dim keyEventArgs As KeyEventArgs
-                ' &H100 and &H101 are WM_KEYDOWN and WM_KEYUP. Every other message returns False
-                ' here, so it is not preprocessed and goes through normal dispatch.
+                ' &H100 and &H101 are WM_KEYDOWN and WM_KEYUP. Every other message gets the base
+                ' preprocessing, so mnemonics and dialog keys still work.
                 If (msg.Msg = &H100 Or msg.Msg = &H101) Then
                     ' wParam has the virtual key in its low word
                     keyEventArgs = New KeyEventArgs(CType(msg.WParam.ToInt32() And 65535, Keys))
@@ -38,7 +38,7 @@ Namespace trig.windows
                     End If
                     Return MyBase.PreProcessMessage(msg)
                 Else
-                    Return False
+                    Return MyBase.PreProcessMessage(msg)
                 End If
             End Function
         End Class
