@@ -576,7 +576,9 @@ DropDownTrapError:
 		s = asm.GetManifestResourceStream(ns + "." + icon)
 
 		If (s Is Nothing = False) Then
-			Return New Icon(s)
+			Using s
+				Return New Icon(s)
+			End Using
 		End If
 
 	End Function
