@@ -289,6 +289,24 @@ Public Class Issue9ImportTests
     End Sub
 
     ''' <summary>
+    ''' A blank first cell leaves a numeric column numeric: the type comes from the values given.
+    ''' </summary>
+    <Test>
+    Public Sub BlankFirstCellKeepsANumericColumnNumeric()
+        Dim src As String = Path.Combine(m_dir, "ages.txt")
+        EcrireFichierTexte(src, "Nom" & vbTab & "Age", {"DURAND" & vbTab, "PETIT" & vbTab & "35", "ROUX" & vbTab & "57"})
+        Using dbl As DblApp = AppDansDossier()
+            Using prj As DblProjet = dbl.CreateProject(DblDbConnectInfo.CreateFromFile(Path.Combine(m_dir, "essai.dbl")), False)
+                Dim f As DblDatafile = Importer(prj, src, False)
+                Dim age As DblField = f.Champs.Single(Function(c) c.Name = "Age")
+                Assert.That(age.Type, [Is].EqualTo(DblFieldDatatype.Integer))
+                Dim t As DataTable = f.LireEnregistrements(False, DblFieldsSelection.Tous)
+                Assert.That(t.Rows.Cast(Of DataRow)().Select(Function(r) Convert.ToString(r(age.ColumnName))), [Is].EqualTo({"", "35", "57"}))
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' An .xls workbook: its empty sheet is not offered, and "import all fields as text" (IMEX)
     ''' makes the numeric column a text field.
     ''' </summary>
