@@ -289,6 +289,18 @@ Public Class Issue9ImportTests
     End Sub
 
     ''' <summary>
+    ''' Listing the columns of a text file leaves no temporary copy of it behind.
+    ''' </summary>
+    <Test>
+    Public Sub ListingATextFileLeavesNoTemporaryCopy()
+        Dim nom As String = "structure-" & Guid.NewGuid().ToString("N") & ".txt"
+        Dim src As String = Path.Combine(m_dir, nom)
+        EcrireFichierTexte(src, "Nom" & vbTab & "Ville", {"DURAND" & vbTab & "PARIS"})
+        Assert.That(DblDatafileLoader.LireStructure(src).Single().Columns, [Is].EqualTo({"Nom", "Ville"}))
+        Assert.That(Directory.GetDirectories(Path.GetTempPath(), "~tmp*").Where(Function(d) File.Exists(Path.Combine(d, nom))), [Is].Empty)
+    End Sub
+
+    ''' <summary>
     ''' A blank first cell leaves a numeric column numeric: the type comes from the values given.
     ''' </summary>
     <Test>
