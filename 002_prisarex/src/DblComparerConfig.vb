@@ -78,7 +78,9 @@ Public Class DblComparerConfig
             doc.Load(fn)
         Else
             fn = String.Format("prisarex.{0}", "DblComparerConfig.xml")
-            doc.Load(Me.GetType.Assembly.GetManifestResourceStream(fn))
+            Using rs As System.IO.Stream = Me.GetType.Assembly.GetManifestResourceStream(fn)
+                doc.Load(rs)
+            End Using
         End If
 
         m_cd = ReadConfigDoc(doc)
