@@ -257,18 +257,18 @@ Public Class DblCorrectionPrenomsView
 
     ''' <summary>
     ''' Reloads after applying so the grid shows the new groups. On error the dialog is shown and
-    ''' False is returned. The state is reset to clean either way.
+    ''' False is returned. The state is reset to clean after a successful apply.
     ''' </summary>
     Protected Overrides Function DblAcceptInternal() As Boolean
         Try
             DblSetWaitCursor()
             DblAppliquerCorrections()
             DblActualiserDonnées()
+            DblChangeState(0)
             Return True
         Catch ex As Exception
             DblExceptionDlg.DisplayException(ex)
         Finally
-            DblChangeState(0)
             DblSetDefaultCursor()
         End Try
     End Function
