@@ -368,6 +368,32 @@ Public Class Issue10CorrectionsTests
     End Sub
 
     ''' <summary>
+    ''' The file grid's menu, opened with a right click on a pair, applies the reference town
+    ''' selected in the side list to that pair.
+    ''' </summary>
+    <Test>
+    Public Sub TownCorrectedFromTheFileMenu()
+        OuvrirFichier(
+            "M." & vbTab & "jean" & vbTab & "DUPONT" & vbTab & "1 rue Lecourbe" & vbTab & "75015" & vbTab & "PARIS 15",
+            "MME" & vbTab & "marie" & vbTab & "DURAND" & vbTab & "3 rue Foch" & vbTab & "69002" & vbTab & "LYON")
+        Dim v As DblCorrectionCommunesView = Ouvrir(Of DblCorrectionCommunesView)()
+        Dim dgvFile As DataGridView = Trouver(Of DataGridView)(v, "dgvFile")
+        Dim dgvRef As DataGridView = Trouver(Of DataGridView)(v, "dgvRef")
+        Dim row As DataGridViewRow = dgvFile.Rows.Cast(Of DataGridViewRow)().Single(Function(x) CStr(x.Cells("dgcFileVille").Value) = "PARIS 15")
+        dgvFile.CurrentCell = row.Cells("dgcFileVille")
+        m_queue.Attendre(Function() dgvRef.Rows.Count > 0, 30)
+
+        Dim clic As New DataGridViewCellMouseEventArgs(row.Cells("dgcFileVille").ColumnIndex, row.Index, 0, 0, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))
+        GetType(DataGridView).GetMethod("OnCellMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(dgvFile, New Object() {clic})
+        Champ(Of ContextMenuStrip)(v, "_cxmFile").Close()
+        Champ(Of ToolStripMenuItem)(v, "_mnuFileFix").PerformClick()
+        Assert.That(row.Cells("dgcFileVille").Value, [Is].EqualTo("Paris"))
+        Assert.That(row.Cells("dgcFileVilleNew").Value, [Is].EqualTo("PARIS 15"))
+        Accepter(v)
+        Assert.That(m_dialogues, [Is].Empty)
+    End Sub
+
+    ''' <summary>
     ''' Typing a town lists the reference towns that start like it (the like search); the typed
     ''' correction, copied with the grid's menu and pasted on another pair, and a postcode typed
     ''' on a third pair, are applied to the records of each pair.
