@@ -438,6 +438,27 @@ Public Class Issue10CorrectionsTests
     End Sub
 
     ''' <summary>
+    ''' A postcode typed on a pair moves it to the department of that code, against which its town
+    ''' is checked again.
+    ''' </summary>
+    <Test>
+    Public Sub PostcodeTypedChecksTheTownInItsDepartment()
+        OuvrirFichier(
+            "MME" & vbTab & "marie" & vbTab & "DURAND" & vbTab & "3 rue Foch" & vbTab & "75002" & vbTab & "LYON")
+        Dim v As DblCorrectionCommunesView = Ouvrir(Of DblCorrectionCommunesView)()
+        Dim dgvFile As DataGridView = Trouver(Of DataGridView)(v, "dgvFile")
+        Dim r As DataRow = DirectCast(dgvFile.Rows(0).DataBoundItem, DataRow)
+        Assert.That(r("VREF_DEP"), [Is].False)
+        Saisir(dgvFile, 0, "CP", "69002")
+        Dim dep As Object = dgvFile.Rows(0).Cells("dgcFileDep").Value
+        Dim valide As Object = r("VREF_DEP")
+        Accepter(v)
+        Assert.That(m_dialogues, [Is].Empty)
+        Assert.That(dep, [Is].EqualTo("69"))
+        Assert.That(valide, [Is].True)
+    End Sub
+
+    ''' <summary>
     ''' A town typed in part, then chosen among the proposals with the keyboard (Ctrl+Enter), shows
     ''' in the edited cell and is stored by "Appliquer" once the row is left.
     ''' </summary>
