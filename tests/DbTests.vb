@@ -126,7 +126,7 @@ Public Class DbTests
         End Try
     End Sub
 
-    ''' <summary>The import of DblDbJet.LoadTable (dblbld2.vb:503-549) from a text file.</summary>
+    ''' <summary>The import of DblDbJet.LoadTable from a text file.</summary>
     <Test>
     Public Sub JetImport_InsertSelectFromTextFile()
         WriteCsv()
