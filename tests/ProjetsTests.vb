@@ -4,7 +4,7 @@
 ''' and reset of a file, the communes reference update, and quit/F5 with the layout saved.
 ''' </summary>
 <TestFixture, Apartment(ApartmentState.STA)>
-Public Class Issue8ProjetsTests
+Public Class ProjetsTests
 
     Private m_dir As String
     Private m_userDir As String
@@ -27,7 +27,7 @@ Public Class Issue8ProjetsTests
 
     <SetUp>
     Public Sub Preparer()
-        m_dir = DossierTemporaire("prisarex-i8-")
+        m_dir = DossierTemporaire("prisarex-projets-")
         ' the user's own folder (default project, history) is set aside during the test
         m_userDir = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), DblApp.AppName)
         m_aside = Nothing

@@ -4,7 +4,7 @@
 ''' (stubs/WebServices.vb), started here on the port the tests' config names (127.0.0.1:8765).
 ''' </summary>
 <TestFixture, Apartment(ApartmentState.STA)>
-Public Class Issue14SupportTests
+Public Class SupportTests
 
     Private Const Port As Integer = 8765
     Private m_dir As String
@@ -12,7 +12,7 @@ Public Class Issue14SupportTests
 
     <SetUp>
     Public Sub Demarrer()
-        m_dir = DossierTemporaire("prisarex-i14-")
+        m_dir = DossierTemporaire("prisarex-support-")
         DblApp.SetCurrentTheme()
         ' As Main does behind the licence check: the application and its user folder (FinalizeSetup).
         Directory.CreateDirectory(DblApp.Initialiser().UserDir)

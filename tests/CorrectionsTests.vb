@@ -1,10 +1,10 @@
 ''' <summary>
-''' The corrections of a loaded file (issue 10), each started from its left-panel item under the
+''' The corrections of a loaded file, each started from its left-panel item under the
 ''' file's "corrections" heading in the main form, on a file imported as the program imports one:
 ''' automatic normalisation, towns and postcodes, first names, civilities and manual edits.
 ''' </summary>
 <TestFixture, Apartment(ApartmentState.STA)>
-Public Class Issue10CorrectionsTests
+Public Class CorrectionsTests
 
     Private m_dir As String
     Private m_ctx As SynchronizationContext
@@ -19,7 +19,7 @@ Public Class Issue10CorrectionsTests
 
     <SetUp>
     Public Sub Preparer()
-        m_dir = DossierTemporaire("prisarex-i10-")
+        m_dir = DossierTemporaire("prisarex-corrections-")
         Directory.CreateDirectory(Path.Combine(m_dir, "Prisarex"))
         m_ctx = SynchronizationContext.Current
         m_queue = InstallerFileAttente()

@@ -3,7 +3,7 @@
 ''' its commands, driven through the main form as the user runs them.
 ''' </summary>
 <TestFixture, Apartment(ApartmentState.STA)>
-Public Class Issue12DedupTests
+Public Class DedupTests
 
     Private m_dir As String
     Private m_ctx As SynchronizationContext
@@ -13,7 +13,7 @@ Public Class Issue12DedupTests
 
     <SetUp>
     Public Sub Preparer()
-        m_dir = DossierTemporaire("prisarex-i12-")
+        m_dir = DossierTemporaire("prisarex-dedup-")
         m_ctx = SynchronizationContext.Current
         m_file = InstallerFileAttente()
         DblApp.SetCurrentTheme()

@@ -1,9 +1,9 @@
 ''' <summary>
-''' Exports and reports (issue 13): the corrected file, the in-file duplicates and the matches
+''' Exports and reports: the corrected file, the in-file duplicates and the matches
 ''' against a reference file, each written from its view as the user exports it.
 ''' </summary>
 <TestFixture, Apartment(ApartmentState.STA)>
-Public Class Issue13ReportsTests
+Public Class ReportsTests
 
     Private m_dir As String
     Private m_ctx As SynchronizationContext
@@ -17,7 +17,7 @@ Public Class Issue13ReportsTests
 
     <SetUp>
     Public Sub Preparer()
-        m_dir = DossierTemporaire("prisarex-i13-")
+        m_dir = DossierTemporaire("prisarex-reports-")
         m_ctx = SynchronizationContext.Current
         m_file = InstallerFileAttente()
         DblApp.SetCurrentTheme()

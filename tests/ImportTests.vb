@@ -1,10 +1,10 @@
 ''' <summary>
-''' Issue 9: importing a data file (menu Projet › Charger un nouveau fichier → DblFileLoaderView →
+''' Importing a data file (menu Projet › Charger un nouveau fichier → DblFileLoaderView →
 ''' DblFileLoaderWorker → DblProjet.ImporterFichier) and the file's page (DblFileView, DblFileCtl
 ''' and its statistics tabs).
 ''' </summary>
 <TestFixture, Apartment(ApartmentState.STA)>
-Public Class Issue9ImportTests
+Public Class ImportTests
 
     Private m_dir As String
     Private m_ctx As SynchronizationContext
@@ -15,7 +15,7 @@ Public Class Issue9ImportTests
 
     <SetUp>
     Public Sub Preparer()
-        m_dir = DossierTemporaire("prisarex-issue9-")
+        m_dir = DossierTemporaire("prisarex-import-")
         m_ctx = SynchronizationContext.Current
         m_culture = Thread.CurrentThread.CurrentCulture
         ' Mono's WindowsFormsSynchronizationContext may post to another test's thread: the

@@ -4,7 +4,7 @@
 ''' them, on a file imported by the test with two near-identical records and a distinct one.
 ''' </summary>
 <TestFixture, Apartment(ApartmentState.STA)>
-Public Class Issue11DedouTests
+Public Class DedouTests
 
     Private m_dir As String
     Private m_ctx As SynchronizationContext
@@ -25,7 +25,7 @@ Public Class Issue11DedouTests
     ''' </summary>
     <SetUp>
     Public Sub Ouvrir()
-        m_dir = DossierTemporaire("prisarex-i11-")
+        m_dir = DossierTemporaire("prisarex-dedou-")
         Dim userDir As String = Path.Combine(m_dir, "Prisarex")
         Directory.CreateDirectory(userDir)
         File.WriteAllText(Path.Combine(userDir, "swe4wuw4.xml"), "<config/>")
