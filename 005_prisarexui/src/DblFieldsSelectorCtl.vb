@@ -3,13 +3,13 @@ Public Class DblFieldsSelectorCtl
     Private Const DefaultIndentWidth As Integer = 20
 
     ' Champs des trois groupes : nom (avec la civilité, le prénom et l'e-mail), adresse, commune
-    Private Const FF_Num As DblFieldId = DblFieldId.Nom
-    Private Const FF_Code1 As DblFieldId = DblFieldId.Prénom
-    Private Const FF_Code2 As DblFieldId = DblFieldId.Civilité
-    Private Const FF_Row As DblFieldId = DblFieldId.Email
-    Private Const FF_F1 As DblFieldId = DblFieldId.Adr1
-    Private Const FF_F2 As DblFieldId = DblFieldId.Adr2
-    Private Const FF_F3 As DblFieldId = DblFieldId.Adr3
+    Private Const FF_Nom As DblFieldId = DblFieldId.Nom
+    Private Const FF_Prénom As DblFieldId = DblFieldId.Prénom
+    Private Const FF_Civilité As DblFieldId = DblFieldId.Civilité
+    Private Const FF_Email As DblFieldId = DblFieldId.Email
+    Private Const FF_Adr1 As DblFieldId = DblFieldId.Adr1
+    Private Const FF_Adr2 As DblFieldId = DblFieldId.Adr2
+    Private Const FF_Adr3 As DblFieldId = DblFieldId.Adr3
     Private Const FF_Ville As DblFieldId = DblFieldId.Ville
     Private Const FF_Postal As DblFieldId = DblFieldId.CodePostal
     Private Const FF_Pays As DblFieldId = DblFieldId.Pays
@@ -34,8 +34,8 @@ Public Class DblFieldsSelectorCtl
         For Each c As Control In old
             c.Dispose()
         Next
-        DblAddFields(My.Resources.FieldsGroupName, FF_Num, FF_Code1, FF_Code2, FF_Row)
-        DblAddFields(My.Resources.FieldsGroupAddr, FF_F1, FF_F2, FF_F3)
+        DblAddFields(My.Resources.FieldsGroupName, FF_Nom, FF_Prénom, FF_Civilité, FF_Email)
+        DblAddFields(My.Resources.FieldsGroupAddr, FF_Adr1, FF_Adr2, FF_Adr3)
         DblAddFields(My.Resources.FieldsGroupCity, FF_Ville, FF_Postal, FF_Pays)
         If fields IsNot Nothing AndAlso fields.Length > 0 Then
             DblSelectedFields = fields
