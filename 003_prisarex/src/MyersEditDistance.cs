@@ -57,10 +57,10 @@ namespace prisarex {
         HP = VN | ~(VP | D0);
 
         //shifted row
-        X = (UInt32)((HP << 1) | 1);
+        X = (HP << 1) | 1;
 
         VN = X & D0;
-        VP = (UInt32)((HN << 1) | ~(X | D0));
+        VP = (HN << 1) | ~(X | D0);
 
         // Check for the additional distance
         if ((HP & mask) != 0) currDist++;
