@@ -278,8 +278,7 @@ Public Class DblDbSql
             sbc.WriteToServer(rdh)
             ' The count is the number of rows read through the wrapper, taken before it is
             ' disposed.
-            Dim nrec As Integer = rdh.ReadCount
-            Return nrec
+            Return rdh.ReadCount
         Finally
             If rdh IsNot Nothing Then rdh.Dispose()
             sbc.Close()

@@ -251,8 +251,7 @@ Public Class DblNormalizer
 		If tokenize Then
 			Me.Tokenize(n, mtk, umtk)
 		End If
-		Dim ms As New DblMatcherString(s, n, mtk, umtk)
-		Return ms
+		Return New DblMatcherString(s, n, mtk, umtk)
 
 	End Function
 
