@@ -105,7 +105,7 @@ Public Class DblFieldMapper
         For Each name As String In m_fields.Keys
             writer.WriteStartElement(FieldElementName)
             writer.WriteAttributeString("id", name)
-            writer.WriteAttributeString("field", CType(m_fields.Item(name), DblFieldId).ToString)
+            writer.WriteAttributeString("field", m_fields.Item(name).ToString)
             writer.WriteEndElement()
         Next
 

@@ -364,7 +364,7 @@ Public Class DblMatcher
                 Dim rct As Int32 = (Me.m_steps + 1) * m_workers.Count
                 ' Each pass adds records divided by pass count. With 3 passes, 4 workers and a
                 ' 10000-record batch, 40000 / 12 adds about 3333, and three passes total 10000.
-                m_recp += CType(rc / rct, Double)
+                m_recp += rc / rct
 
                 m_tracep += rc
                 ' A trace line is written whenever m_tracep reaches a multiple of 2000 times rct.
