@@ -196,7 +196,7 @@ Public Class DblDbSql
             .Item("file_id") = 0
             .Item(Fld_updated_on) = Date.Now
             .Item("key") = "version"
-            .Item("value") = 16
+            .Item("value") = VersionBase
         End With
         m_cn.ExecuteInsertCommand(usi)
         usi.Item("key") = Table_dbl_ref_communes_insee

@@ -211,7 +211,7 @@ Public Class DblMatcher
                     ' only when duplicates are ignored and the file has a dedup date.
                     If (Me.m_param.IgnoreDuplicates AndAlso m_file2.DdblDate <> trig.TDateTime.NullDate) Then
                         Dim w As String = "not exists (select null from {0} where ({0}.id = {1}.id) and ({0}.rstate = {2}))"
-                        w = String.Format(w, m_file2.TableDdbl, m_file2.Table, 2)
+                        w = String.Format(w, m_file2.TableDdbl, m_file2.Table, CInt(DblDedupRecState.Supprimé))
                         .Where = w
                     End If
                 End With

@@ -49,7 +49,7 @@ Public MustInherit Class DblMatcherBase
         ' appears in the duplicate table with rstate 2 are skipped.
         If excludeDuplicates AndAlso (file.DdblDate <> TDateTime.NullDate) Then
             s = "not exists (select null from {0} where ({0}.id = {1}.id) and ({0}.rstate = {2}))"
-            s = String.Format(s, file.TableDdbl, file.Table, 2)
+            s = String.Format(s, file.TableDdbl, file.Table, CInt(DblDedupRecState.Supprimé))
             sw.Append(s)
         End If
 
