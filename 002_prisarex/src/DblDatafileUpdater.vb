@@ -29,7 +29,7 @@ Public Class DblDatafileUpdater
   Private Sub UpdateRowsInternal(ByVal rows As IEnumerable)
     Dim cmd As New SqlUpdateCommand()
     Dim cn as TDbconnection = m_file.Cn
-    Dim id As Integer
+    Dim inFlags As Integer
     Dim ucFlags As Integer
     Dim ck As Boolean
 
@@ -40,7 +40,7 @@ Public Class DblDatafileUpdater
       cmd.Target = m_file.Table
       ' Each row needs an Original version, so rows still in Added state cannot be passed.
       cmd.Where = String.Format("id = {0}", CInt(r("id")))
-      id = NInteger(r("in_fields"))
+      inFlags = NInteger(r("in_fields"))
       ck = False
       ucFlags = NInteger(r("uc_fields"))
 
@@ -59,7 +59,7 @@ Public Class DblDatafileUpdater
             ' The bit for FieldId n is 2^n, so id 3 sets 8. Ids from 31 up overflow Int32. Bits
             ' are OR-ed onto the stored masks.
             ucFlags = ucFlags Or CInt(2 ^ f.FieldId)
-            id = id Or CInt(2 ^ f.FieldId)
+            inFlags = inFlags Or CInt(2 ^ f.FieldId)
             If m_fcnt.ContainsKey(f.FieldId) Then
               m_fcnt(f.FieldId) += 1
             Else
@@ -72,7 +72,7 @@ Public Class DblDatafileUpdater
       ' Rows without a change issue no update.
       If ck Then
         cmd("updated_on") = m_execDate
-        cmd("in_fields") = id
+        cmd("in_fields") = inFlags
         cmd("uc_fields") = ucFlags
         cmd("uc_date") = m_execDate
         cn.ExecuteUpdateCommand(cmd)
