@@ -126,17 +126,17 @@ Public Class TDataTable
             records = Rows.Count
         Else
             ' fieldCount holds the last column index, FieldCount - 1, not the count.
-            fieldCount = CType(rd, TDbDataReader).FieldCount - 1
+            fieldCount = rd.FieldCount - 1
             For i = 0 To fieldCount
                 ' Columns are added without removing existing ones, so a table that already
                 ' has a column of the same name throws DuplicateNameException here.
-                Columns.Add(CType(rd, TDbDataReader).GetName(i), CType(rd, TDbDataReader).GetFieldType(i))
+                Columns.Add(rd.GetName(i), rd.GetFieldType(i))
             Next
             records = 0
             While (rd.Read(filterEmpty))
                 r = NewRow()
                 For i = 0 To fieldCount
-                    r.Item(i) = CType(rd, TDbDataReader).Item(i)
+                    r.Item(i) = rd.Item(i)
                 Next
                 Rows.Add(r)
                 records = records + 1

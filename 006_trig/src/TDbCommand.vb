@@ -263,7 +263,7 @@ Public Class TDbCommand
 
         Try
             ticks = Environment.TickCount
-            rd = CType(New TDataReader(m_cn, Me, m_cmd.ExecuteReader(behavior And Not CommandBehavior.CloseConnection), cnt), TDataReader)
+            rd = New TDataReader(m_cn, Me, m_cmd.ExecuteReader(behavior And Not CommandBehavior.CloseConnection), cnt)
             Try
                 cnt = 0
                 While rd.Read

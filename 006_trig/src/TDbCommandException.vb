@@ -26,7 +26,7 @@ Public Class TDbCommandException
         If cmd Is Nothing Then
             msg += "undefined command"
         Else
-            msg += "Type = " & CType(cmd.CommandType, [Enum]).ToString()
+            msg += "Type = " & cmd.CommandType.ToString()
             msg += ControlChars.CrLf & TString.PrefixLines(cmd.CommandText, vbTab)
         End If
         Throw New TDbCommandException(cmd, msg, ex)

@@ -368,7 +368,7 @@ Public Class TString
 
 
 	Public Shared Function JoinParamArrayItems(ByVal separator As String, ByVal prefix As String, ByVal ParamArray items() As Object) As String
-		Return JoinCollectionItems(DirectCast(items, Collections.IEnumerable), separator, prefix)
+		Return JoinCollectionItems(items, separator, prefix)
 	End Function
 
 
