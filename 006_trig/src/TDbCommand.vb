@@ -163,7 +163,6 @@ Public Class TDbCommand
     ''' need.
     ''' </summary>
     Public Function ExecuteFunction(ByVal dbtype As DbType, ByVal size As Integer) As Object
-        Dim rc As Object
         Dim rcExec As Integer
         Dim p As IDbDataParameter
         Dim ticks As Integer
@@ -179,8 +178,7 @@ Public Class TDbCommand
             rcExec = m_cmd.ExecuteNonQuery
             ticks = Environment.TickCount - ticks
             TraceCommand("ExecuteFunction", ticks, rcExec, m_cmd)
-            rc = p.Value
-            Return rc
+            Return p.Value
         Catch ex As System.Exception
             TDbCommandException.ThrowException(m_cmd, ex)
         End Try

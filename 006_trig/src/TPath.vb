@@ -140,9 +140,8 @@ Public Class TPath
             path = trig_lib.pathAddDirSep(System.IO.Path.GetPathRoot(path))
             Dim totalBytes As Long = 0
             Dim totalFree As Long = 0
-            Dim retcount As Integer = GetDiskFreeSpaceEx(path, freeBytesAvailable, totalBytes, totalFree)
             ' GetDiskFreeSpaceEx returns zero on failure.
-            If retcount = 0 Then
+            If GetDiskFreeSpaceEx(path, freeBytesAvailable, totalBytes, totalFree) = 0 Then
                 Return cERROR
             End If
             Return freeBytesAvailable

@@ -81,7 +81,6 @@ Public Class TRegistryConfig
     Dim checklm As Boolean
     Dim rootkey As RegistryKey
     Dim key As RegistryKey
-    Dim o As Object
     If root = ConfigRoot.Auto Or root = ConfigRoot.CurrentUser Then
       rootkey = Registry.CurrentUser
       checklm = (root = ConfigRoot.Auto)
@@ -107,8 +106,7 @@ Public Class TRegistryConfig
       rootkey = Registry.LocalMachine
       key = rootkey.CreateSubKey(fullpath)
       If Not key Is Nothing Then
-        o = key.GetValue(name, value)
-        If o Is Nothing Then
+        If key.GetValue(name, value) Is Nothing Then
           key.SetValue(name, value)
         End If
         key.Close()

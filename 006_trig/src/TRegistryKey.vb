@@ -250,7 +250,6 @@ Public Class TRegistryKey
                        ByVal recurse As Boolean) As Boolean
     ' Returns true if subkey "<basePath>/<path>" contains at least one value.
     Dim result As Boolean
-    Dim b As Boolean
     Dim subkey As RegistryKey
     subkey = m_Key.OpenSubKey(MakePath(path))
     If subkey Is Nothing Then
@@ -275,8 +274,7 @@ Public Class TRegistryKey
           Else
             subpath = subname
           End If
-          b = Me.ContainsValues(subpath, recurse)
-          If b Then Return True
+          If Me.ContainsValues(subpath, recurse) Then Return True
         Next
       End If
     End If
