@@ -268,7 +268,7 @@ Public Class TDataRow
     ''' Deleted, Detached and Unchanged rows always give False.
     ''' </summary>
     Public Function HasItemChanged(ByVal name As String) As Boolean
-        Dim fieldName As Integer
+        Dim ordinal As Integer
 
         If Not (RowState = DataRowState.Modified) Then
             Return False
@@ -280,9 +280,9 @@ Public Class TDataRow
         Dim currentValue As Object
         Dim originalValue As Object
 
-        fieldName = GetOrdinal(name)
-        currentValue = Me(fieldName)
-        originalValue = Me(fieldName, DataRowVersion.Original)
+        ordinal = GetOrdinal(name)
+        currentValue = Me(ordinal)
+        originalValue = Me(ordinal, DataRowVersion.Original)
 
         ' Object.Equals compares boxed values, so a value edited back to its original reads as
         ' unchanged even though RowState stays Modified.

@@ -23,7 +23,7 @@ Public Class TFile
         ' The reader is declared outside the Try so that it can be closed after a failure as well
         ' as after a successful read.
         Dim sr As StreamReader = Nothing
-        Dim ReadToEnd As Boolean
+        Dim read As Boolean
         Try
             ' Encoding.Default is the system ANSI code page. This StreamReader constructor still
             ' detects a byte order mark and uses it when one is present.
@@ -39,7 +39,7 @@ Public Class TFile
             End If
             ' This is set only after a successful read. On failure, outText is left unchanged and
             ' False is returned.
-            ReadToEnd = True
+            read = True
         Catch
             TLog.LogWriteLastError()
         End Try
@@ -47,7 +47,7 @@ Public Class TFile
         If sr IsNot Nothing Then
             sr.Close()
         End If
-        Return ReadToEnd
+        Return read
     End Function
 
     ''' <summary>
