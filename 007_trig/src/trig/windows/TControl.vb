@@ -687,7 +687,7 @@ Public Class TControl
         If m_ButtonEnabled = ButtonEnabled.Default Then
             ' In Default mode the button is enabled only when the control is neither read-only nor
             ' disabled.
-            bEnabled = CBool(Me.TReadOnly = False AndAlso Me.Enabled = True)
+            bEnabled = (Me.TReadOnly = False AndAlso Me.Enabled = True)
         Else
             bEnabled = m_ButtonEnabled = ButtonEnabled.Yes
         End If

@@ -395,7 +395,7 @@ Public Class TDataGridRowSource
 
     Protected Function IsRowMarkedAsDeleted(ByVal rowIndex As Integer) As Boolean
         If (m_Records Is Nothing) OrElse (rowIndex >= m_Records.Count) Then Return False
-        Return IsRecordMarkedAsDeleted(CType(m_Records(rowIndex), TDataRecord))
+        Return IsRecordMarkedAsDeleted(m_Records(rowIndex))
     End Function
 
     Public Function IsRecordMarkedAsDeleted(ByVal r As TDataRecord) As Boolean
@@ -409,7 +409,7 @@ Public Class TDataGridRowSource
 
     Public Function IsRowNew(ByVal rowIndex As Integer) As Boolean
         If (m_Records Is Nothing) OrElse (rowIndex >= m_Records.Count) Then Return False
-        Return IsRecordNew(CType(m_Records(rowIndex), TDataRecord))
+        Return IsRecordNew(m_Records(rowIndex))
     End Function
 
     Public Function IsRecordNew(ByVal r As TDataRecord) As Boolean

@@ -2120,7 +2120,7 @@ Public Property GridHeaderVisible() As Boolean
             ' Check if we have the new row cell.
 
             ' Don't add a new row if it's being set to null/DBNull/String.Empty.
-            If CBool(value Is Nothing Or value Is DBNull.Value Or value Is String.Empty) Then Return False
+            If value Is Nothing Or value Is DBNull.Value Or value Is String.Empty Then Return False
 
             ' Add the new row.
             If Not m_RowSource.AddNewRow(True) Then Return False
