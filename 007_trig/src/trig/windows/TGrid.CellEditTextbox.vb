@@ -17,18 +17,18 @@ Namespace trig.windows
             Inherits Textbox
             Public Overrides Function PreProcessMessage(ByRef msg As System.Windows.Forms.Message) As Boolean
                 Dim keyEventArgs As KeyEventArgs
-                ' &H100 and &H101 are WM_KEYDOWN and WM_KEYUP. Every other message gets the base
+                ' Every message other than WM_KEYDOWN and WM_KEYUP gets the base
                 ' preprocessing, so mnemonics and dialog keys still work.
-                If (msg.Msg = &H100 Or msg.Msg = &H101) Then
+                If (msg.Msg = WinMessages.WM_KEYDOWN Or msg.Msg = WinMessages.WM_KEYUP) Then
                     ' wParam has the virtual key in its low word
                     keyEventArgs = New KeyEventArgs(CType(msg.WParam.ToInt32() And 65535, Keys))
                     ' Return and Tab would otherwise be taken by dialog-key processing before
                     ' KeyDown fires. Raising the key events here lets the KeyDown handler see them
                     ' first.
                     If keyEventArgs.KeyCode = Keys.Return Or keyEventArgs.KeyCode = Keys.Tab Then
-                        If (msg.Msg = &H100) Then
+                        If (msg.Msg = WinMessages.WM_KEYDOWN) Then
                             MyBase.OnKeyDown(keyEventArgs)
-                        ElseIf (msg.Msg = &H101) Then
+                        ElseIf (msg.Msg = WinMessages.WM_KEYUP) Then
                             MyBase.OnKeyUp(keyEventArgs)
                         End If
                         ' A handler that set Handled stops the key here, so it goes no further.
