@@ -52,7 +52,7 @@ Public Class TGrid
     Private m_ShowColHeaders As Boolean = True
     Private m_ShowRowHeaders As Boolean = False
     Private m_ColHeaderStyle As ColumnHeaderStyles = ColumnHeaderStyles.Buttons
-    Private m_RowHeaderWidth As Integer = 14
+    Private m_RowHeaderWidth As Integer = DefaultRowHeaderWidth
     Private m_ColHeaderHeight As Integer = DefaultColHeaderHeight
     Private m_Columns As TGridColumnList
     Private m_UserColumns As TGridColumnList
@@ -526,7 +526,7 @@ Public Property GridLinesColor() As Color
     End Property
     <System.ComponentModel.Category("TRIG"), _
         System.ComponentModel.Browsable(True), _
-              System.ComponentModel.DefaultValue(14)> _
+              System.ComponentModel.DefaultValue(DefaultRowHeaderWidth)> _
     Public Property RowHeaderWidth() As Integer
         Get
             Return m_RowHeaderWidth

@@ -442,7 +442,7 @@ Namespace trig.windows
 
 
         ' larghezza della colonna
-        <DefaultValue(100)> _
+        <DefaultValue(DefaultWidth)> _
         Public Overrides Property Width() As Integer
             Get
                 Return m_Width
@@ -790,7 +790,7 @@ Namespace trig.windows
         End Sub
 
 
-        Public Function AddNewColumn(ByVal headerText As String, Optional ByVal mappingIndex As Integer = 0, Optional ByVal mappingName As String = Nothing, Optional ByVal type As TGridColumn.ColumnType = TGridColumn.ColumnType.Text, Optional ByVal width As Integer = 100) As TGridColumn
+        Public Function AddNewColumn(ByVal headerText As String, Optional ByVal mappingIndex As Integer = 0, Optional ByVal mappingName As String = Nothing, Optional ByVal type As TGridColumn.ColumnType = TGridColumn.ColumnType.Text, Optional ByVal width As Integer = TColumn.DefaultWidth) As TGridColumn
             Dim col As New TGridColumn(headerText, mappingIndex, mappingName, type, width)
             Add(col)
             AddNewColumn = col
