@@ -1046,7 +1046,7 @@ Namespace trig.windows
             Return m_Columns.IndexOf(value)
         End Function
 
-        Private Sub Insert_ing(ByVal index As Integer, ByVal value As Object) Implements IList.Insert
+        Private Sub Insert_I(ByVal index As Integer, ByVal value As Object) Implements IList.Insert
             Insert(index, CType(value, TGridColumn))
         End Sub
 

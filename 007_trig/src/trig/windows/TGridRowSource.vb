@@ -709,13 +709,13 @@ Public MustInherit Class TGridRowSource
     ''' </summary>
     Public Function DeleteSelectedRows() As Integer
         Dim row As Integer, nOffset As Integer
-        Dim diffic() As Integer
-        diffic = Me.GetSelectedRowsArray()
-        If diffic Is Nothing OrElse diffic.Length = 0 Then Return 0
+        Dim selectedRows() As Integer
+        selectedRows = Me.GetSelectedRowsArray()
+        If selectedRows Is Nothing OrElse selectedRows.Length = 0 Then Return 0
         DisableRowSelectionEvents(True)
-        Array.Sort(diffic)
+        Array.Sort(selectedRows)
         ClearRowSelection()
-        For Each row In diffic
+        For Each row In selectedRows
             ' Each earlier deletion shifts later indices down. Example: selected rows 2 and 5
             ' delete row 2, then row 4.
             If DeleteRowInternal(row - nOffset) Then nOffset += 1
