@@ -809,8 +809,7 @@ Namespace trig.windows
         Public Sub Insert(ByVal index As Integer, ByVal [column] As TGridColumn)
             ' A column that is already present is ignored silently, with no error and no
             ' notification.
-            Dim x As Integer = m_Columns.IndexOf([column])
-            If x >= 0 Then Exit Sub ' gia presente
+            If m_Columns.IndexOf([column]) >= 0 Then Exit Sub ' gia presente
             [column].SetGrid(m_Grid, True)
             m_Columns.Insert(index, [column])
             NotifyChange()
