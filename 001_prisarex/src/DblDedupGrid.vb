@@ -84,9 +84,9 @@ Public Class DblDedupGrid
 
             ' Rid
             Select Case rs
-                Case 1
+                Case DblDedupRecType.Header
                     fmtstr = m_ridHeaderFormatString
-                Case 2
+                Case DblDedupRecType.Item
                     fmtstr = m_ridItemFormatString
                 Case Else
                     fmtstr = m_ridHeaderFormatString
@@ -102,7 +102,7 @@ Public Class DblDedupGrid
             e.Value = TString.FormatDataRecord(fmtstr, row)
             e.FormattingApplied = True
 
-        ElseIf (e.ColumnIndex = m_gridStruct.IdColumn.Index AndAlso rs = 2) Then
+        ElseIf (e.ColumnIndex = m_gridStruct.IdColumn.Index AndAlso rs = DblDedupRecType.Item) Then
             ' Item rows show their id_ref value in the id column instead of their own id.
             e.Value = (DirectCast(row, TDataRow)).GetInteger("id_ref").ToString
             e.FormattingApplied = True

@@ -532,7 +532,7 @@ Public Class DblDedupPointageWorker
                 updated_on = DateTime.Now
 
                 log.Target = m_file.TableDedupC0
-                log("change_type") = 0
+                log("change_type") = CInt(DblDedouChangeType.Undefined)
                 log("date") = updated_on
                 m_file.Cn.ExecuteInsertCommand(log)
                 ' The change number is the identity just generated for the header row on this

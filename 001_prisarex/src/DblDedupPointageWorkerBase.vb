@@ -282,7 +282,7 @@ Public MustInherit Class DblDedupPointageWorkerBase
                 For Each r In rl
                     ' sauter les références de groupe
                     If Not allowGroupRefStateChange AndAlso _
-                        r.GetInteger("rtype") = 1 Then Continue For
+                        r.GetInteger("rtype") = DblDedupRecType.GroupRef Then Continue For
                     st = r.GetInteger("rstate")
 
                     r("rstate") = rs.Value

@@ -14,8 +14,8 @@ Public Class DblDedupReportsWorker
         m_target = target
         m_flt = flt
         m_sort = sort
-        ' Output is grouped unless the filter has bit 32 or bit 64 set (96 = 32 + 64).
-        m_grp = (0 = (CInt(flt) And 96))
+        ' Output is grouped unless the filter has the FichierDdbl or FichierDoublons bit set.
+        m_grp = (0 = (CInt(flt) And (DblDedupRecFilter.FichierDdbl Or DblDedupRecFilter.FichierDoublons)))
         m_mcedex = fusionnerCedex
     End Sub
 
@@ -105,7 +105,7 @@ Public Class DblDedupReportsWorker
             For Each f In m_refile.Champs
                 ' A FieldId of 0 counts as no match, so such a reference field is always added
                 ' with the _ref suffix.
-                If f.FieldId <> 0 Then
+                If f.FieldId <> DblFieldId.Undefined Then
                     rf = m_file.ChampId(f.FieldId)
                 Else
                     rf = Nothing

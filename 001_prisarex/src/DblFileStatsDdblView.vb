@@ -44,8 +44,8 @@ Partial Public Class DblFileStatsDdblView
             End If
             ' Same rstate counts as the base query, but records with rtype 3 are left out of both
             ' tr and ind.
-            sql.AppendFormat("  sum({0}) as tr", sf.SqlIIf("(d.rtype <> {0}) and (d.rstate = {1})", "1", "0", 3, 2))
-            sql.AppendFormat(", sum({0}) as ind", sf.SqlIIf("(d.rtype <> {0}) and (d.rstate = {1})", "1", "0", 3, 0))
+            sql.AppendFormat("  sum({0}) as tr", sf.SqlIIf("(d.rtype <> {0}) and (d.rstate = {1})", "1", "0", CInt(DblDedupRecType.Simple), CInt(DblDedupRecState.Supprimé)))
+            sql.AppendFormat(", sum({0}) as ind", sf.SqlIIf("(d.rtype <> {0}) and (d.rstate = {1})", "1", "0", CInt(DblDedupRecType.Simple), CInt(DblDedupRecState.Indéterminé)))
             sql.AppendFormat(" from {0} as d", tbl)
             If grp Then
                 ' Keeps only records that point to another record, leaving out unreferenced rows

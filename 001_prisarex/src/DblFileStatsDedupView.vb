@@ -97,8 +97,8 @@ Partial Public Class DblFileStatsDedupView
             If grp Then
                 sql.Append(" d.id_ref, ")
             End If
-            sql.AppendFormat("  sum({0}) as tr", sf.SqlIIf("(d.rstate = {0})", "1", "0", 2))
-            sql.AppendFormat(", sum({0}) as ind", sf.SqlIIf("(d.rstate = {0})", "1", "0", 0))
+            sql.AppendFormat("  sum({0}) as tr", sf.SqlIIf("(d.rstate = {0})", "1", "0", CInt(DblDedupRecState.Supprimé)))
+            sql.AppendFormat(", sum({0}) as ind", sf.SqlIIf("(d.rstate = {0})", "1", "0", CInt(DblDedupRecState.Indéterminé)))
             sql.AppendFormat(" from {0} as d", tbl)
             If grp Then
                 sql.Append(" where (d.id_ref <> 0) and (d.id_ref is not null)")
