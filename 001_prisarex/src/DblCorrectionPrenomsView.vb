@@ -97,7 +97,7 @@ Public Class DblCorrectionPrenomsView
         sidebar.Visible = True
 
         m_disabled = False
-        DblChangeState(0)
+        DblChangeState(DblViewState.Unchanged)
         Return True
     End Function
 
@@ -171,8 +171,8 @@ Public Class DblCorrectionPrenomsView
     End Sub
 
     Protected Overrides Sub DblChangeState(ByVal state As DblViewState)
-        ' Apply and cancel are enabled only while state is non-zero, i.e. once a row has changed.
-        cmd.Enabled = (state <> 0)
+        ' Apply and cancel are enabled only while state is not Unchanged, i.e. once a row has changed.
+        cmd.Enabled = (state <> DblViewState.Unchanged)
         MyBase.DblChangeState(state)
     End Sub
 
@@ -264,7 +264,7 @@ Public Class DblCorrectionPrenomsView
             DblSetWaitCursor()
             DblAppliquerCorrections()
             DblActualiserDonnées()
-            DblChangeState(0)
+            DblChangeState(DblViewState.Unchanged)
             Return True
         Catch ex As Exception
             DblExceptionDlg.DisplayException(ex)
