@@ -85,10 +85,7 @@ Public Class DblApp
             Dim t As Type = GetType(themes.DblThemes)
             Dim p As String = My.Settings.currentTheme
             If Not String.IsNullOrEmpty(p) Then
-                Dim th As ui.DblTheme =
-                    ui.DblTheme.LoadTheme(p, True)
-
-                If th IsNot Nothing Then Return
+                If ui.DblTheme.LoadTheme(p, True) IsNot Nothing Then Return
             End If
         Catch ex As Exception
             TLog.LogWrite(ex)
@@ -147,10 +144,7 @@ Public Class DblApp
             p.ThreadsRatio = Convert.ToDouble(My.Settings.ddblThreadsRatio)
         End If
 
-        Dim ret As DblMatcherBase
-        ret = New DblMatcher(p)
-
-        Return ret
+        Return New DblMatcher(p)
     End Function
 
 End Class

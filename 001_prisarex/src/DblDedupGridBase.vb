@@ -427,8 +427,7 @@ Public Class DblDedupGridBase
       If Not m_pwrk.CanChangeRowState(r) Then
         bc1 = Nothing
       Else
-        Dim rst As DblDedupRecState = CType(r.GetInteger("rstate"), DblDedupRecState)
-        If rst = DblDedupRecState.Retenu Then
+        If r.GetInteger("rstate") = DblDedupRecState.Retenu Then
           state = m_chkBmp.Checked
         Else
           state = m_chkBmp.Unchecked

@@ -644,8 +644,7 @@ Public Class DblMainViewVPanel
 		For Each wid As String In expd.Keys
 			Dim wi As PanelItem = Nothing
 			If m_reg.TryGetValue(wid, wi) Then
-				Dim b As Boolean = expd.Item(wid)
-				If Not b Then
+				If Not expd.Item(wid) Then
 					If wi Is m_prjitem Then
 						wi.DblCollapsed = True
 					Else
