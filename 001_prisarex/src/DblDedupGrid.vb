@@ -104,7 +104,7 @@ Public Class DblDedupGrid
 
         ElseIf (e.ColumnIndex = m_gridStruct.IdColumn.Index AndAlso rs = DblDedupRecType.Item) Then
             ' Item rows show their id_ref value in the id column instead of their own id.
-            e.Value = (DirectCast(row, TDataRow)).GetInteger("id_ref").ToString
+            e.Value = row.GetInteger("id_ref").ToString
             e.FormattingApplied = True
         End If
 
