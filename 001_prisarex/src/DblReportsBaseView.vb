@@ -26,8 +26,8 @@ Partial Public Class DblReportsBaseView
         fsel.FsFilter = My.Resources.rptTargetFileFilter
         fsel.FsInitialDirectory = m_file.Projet.Ctrl.UserDir
         fsel.FsTitle = My.Resources.rpt_selectTargetFile_title
-        Dim cpcode As DblField = m_file.ChampId(DblFieldId.c8_postal_code)
-        Dim ccommune As DblField = m_file.ChampId(DblFieldId.c10_city)
+        Dim cpcode As DblField = m_file.ChampId(DblFieldId.CodePostal)
+        Dim ccommune As DblField = m_file.ChampId(DblFieldId.Ville)
         If cpcode Is Nothing OrElse ccommune Is Nothing Then
             m_fcedex = False
         Else
