@@ -976,7 +976,7 @@ Public Class DblCorrectionCommunesView
 
     '-----------------------------------------------------------------------
 
-    Private Sub mnuFileRefCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
+    Private Sub mnuFileFix_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
     Handles mnuFileFix.Click
         If m_cxr IsNot Nothing AndAlso m_cxr.DataGridView Is dgvFile Then dgvFile.CurrentCell = m_cxr.Cells(dgcFileVille.Index)
         DblUpdateFromSelectedRef(Nothing, False)

@@ -245,7 +245,7 @@ Public Class DblDedupGrid
         DblEditCurrentRecord()
     End Sub
 
-    Private Sub m_ddbl_DataRowChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_ddp.DataChanged
+    Private Sub m_ddp_DataRowChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_ddp.DataChanged
         OnDataChanged(System.EventArgs.Empty)
     End Sub
 End Class
