@@ -283,9 +283,9 @@ Public Class DblCorrectionCommunesView
         Dim cmd As New sql.SqlUpdateCommand
         Dim swhere As New sql.SqlWhereStringBuilder(m_file.Cn.SqlFormatter)
 
-        ' okc holds the city column name and ofvl the postal code column name.
-        Dim okc As String = VilleEditField
-        Dim ofvl As String = CpEditField
+        ' cvl holds the city column name and ccp the postal code column name.
+        Dim cvl As String = VilleEditField
+        Dim ccp As String = CpEditField
 
         cor = New DblCorrectionStats()
 
@@ -302,11 +302,11 @@ Public Class DblCorrectionCommunesView
 
             ' Only a changed and non-empty value counts as a correction. A cell cleared by the
             ' user is never written.
-            If r.HasItemChanged(okc) AndAlso Not String.IsNullOrEmpty(r.GetString(okc)) Then
+            If r.HasItemChanged(cvl) AndAlso Not String.IsNullOrEmpty(r.GetString(cvl)) Then
                 corfvl = True
             End If
 
-            If r.HasItemChanged(ofvl) AndAlso Not String.IsNullOrEmpty(r.GetString(ofvl)) Then
+            If r.HasItemChanged(ccp) AndAlso Not String.IsNullOrEmpty(r.GetString(ccp)) Then
                 corfcp = True
             End If
 
@@ -317,11 +317,11 @@ Public Class DblCorrectionCommunesView
                 ' visible, but the empty check skips it.
                 If r.GetBoolean("VREF_DEP_INIT") Then
                     Dim msg As String = My.Resources.cor_ville_confModif
-                    If Not TMsgbox.QuestionYesNo1(msg, NStr(r.Item(okc, DataRowVersion.Original)), r.GetString(okc)) Then
+                    If Not TMsgbox.QuestionYesNo1(msg, NStr(r.Item(cvl, DataRowVersion.Original)), r.GetString(cvl)) Then
                         corfvl = False
                         ' Empêcher la validation des données afin de pouvoir
                         ' afficher les modifications à l'utilisateur
-                        r.Item(okc) = DBNull.Value
+                        r.Item(cvl) = DBNull.Value
                     End If
                 End If
 
@@ -359,19 +359,19 @@ Public Class DblCorrectionCommunesView
                 exst = False
                 args = String.Empty
 
-                If dr.HasItemChanged(okc) AndAlso Not String.IsNullOrEmpty(dr.GetString(okc)) Then
-                    cmd.Item(m_fvl.ColumnName) = dr.GetString(okc)
+                If dr.HasItemChanged(cvl) AndAlso Not String.IsNullOrEmpty(dr.GetString(cvl)) Then
+                    cmd.Item(m_fvl.ColumnName) = dr.GetString(cvl)
                     ' The Init column receives an expression built from the original value, so the
                     ' value before correction is kept next to the corrected one.
-                    cmd.Item(m_fvl.InitColumnName) = m_fvl.SqlUserChangeExpr(sb, dr.Item(okc, DataRowVersion.Original))
+                    cmd.Item(m_fvl.InitColumnName) = m_fvl.SqlUserChangeExpr(sb, dr.Item(cvl, DataRowVersion.Original))
                     args = m_fvl.SqlInitFlagsExpr("in_fields").ToString()
                     cor(DblFieldId.Ville) += 1
                     exst = True
                 End If
 
-                If dr.HasItemChanged(ofvl) AndAlso Not String.IsNullOrEmpty(dr.GetString(ofvl)) Then
-                    cmd.Item(m_fcp.ColumnName) = dr.GetString(ofvl)
-                    cmd.Item(m_fcp.InitColumnName) = m_fcp.SqlUserChangeExpr(sb, dr.Item(ofvl, DataRowVersion.Original))
+                If dr.HasItemChanged(ccp) AndAlso Not String.IsNullOrEmpty(dr.GetString(ccp)) Then
+                    cmd.Item(m_fcp.ColumnName) = dr.GetString(ccp)
+                    cmd.Item(m_fcp.InitColumnName) = m_fcp.SqlUserChangeExpr(sb, dr.Item(ccp, DataRowVersion.Original))
                     cor(DblFieldId.CodePostal) += 1
                     exst = True
                     ' The flag expressions are joined as SQL addition. With both fields changed,
@@ -387,8 +387,8 @@ Public Class DblCorrectionCommunesView
                     ' The WHERE clause matches the original city and postal code pair. One grid
                     ' row therefore updates every record of the file sharing that pair, which is
                     ' the count shown as Occurrences.
-                    swhere.AppendClause(m_fvl.ColumnName, NStr(dr.Item(okc, DataRowVersion.Original)))
-                    swhere.AppendClause(m_fcp.ColumnName, NStr(dr.Item(ofvl, DataRowVersion.Original)))
+                    swhere.AppendClause(m_fvl.ColumnName, NStr(dr.Item(cvl, DataRowVersion.Original)))
+                    swhere.AppendClause(m_fcp.ColumnName, NStr(dr.Item(ccp, DataRowVersion.Original)))
                     cmd.Item("in_fields") = New SqlLiteral(args)
                     ' Every row of one save gets the same ExecDate.
                     cmd.Item("updated_on") = cor.ExecDate

@@ -147,7 +147,7 @@ Public Class DblDedouMatcher
         Dim detaili As DblMatch
         Dim di As DdblItem
 
-        Dim list As DdblItem
+        Dim item As DdblItem
         Dim items As List(Of DdblItem) = Nothing
 
         Dim id As Integer
@@ -202,12 +202,12 @@ Public Class DblDedouMatcher
             Dim i As Integer = 0
             Do While i < detaili_ref.Count
 
-                list = detaili_ref(i)
+                item = detaili_ref(i)
 
                 ' do we have any referent in this list
 
-                If referents.ContainsKey(list.id) Then
-                    detaili_ref.AddRange(referents(list.id))
+                If referents.ContainsKey(item.id) Then
+                    detaili_ref.AddRange(referents(item.id))
                 End If
 
                 i += 1
@@ -218,17 +218,17 @@ Public Class DblDedouMatcher
             ' inclure les enregistrements multiplians avec les 
             ' déjà insérés
 
-            For Each list In detaili_ref
-                If list.id_ref = id_ref Then Continue For
-                If Not referents.ContainsKey(list.id_ref) Then Continue For
-                referents.Remove(list.id_ref)
+            For Each item In detaili_ref
+                If item.id_ref = id_ref Then Continue For
+                If Not referents.ContainsKey(item.id_ref) Then Continue For
+                referents.Remove(item.id_ref)
 
-            Next list
+            Next item
 
             'recopier l'id_ref 
-            For Each list In detaili_ref
-                list.id_ref = id_ref
-            Next list
+            For Each item In detaili_ref
+                item.id_ref = id_ref
+            Next item
 
 
         Next detaili
