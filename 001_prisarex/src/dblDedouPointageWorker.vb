@@ -330,7 +330,7 @@ Public Class DblDedouPointageWorker
         Dim rsState As DblDedupRecState
         Dim rsType As DblDedupRecType
         Dim cD, cN, cR As Integer
-        Dim [oR] As Integer
+        Dim mcount As Integer
         Dim maxScore As Integer
         Dim minScore As Integer
 
@@ -383,8 +383,8 @@ Public Class DblDedouPointageWorker
                     If drs.IsNull("score_ref_min") OrElse Not drs.GetInteger("score_ref_min") = minScore Then
                         drs("score_ref_min") = minScore
                     End If
-                    If drs.IsNull("mcount") OrElse Not drs.GetInteger("mcount") = [oR] Then
-                        drs("mcount") = [oR]
+                    If drs.IsNull("mcount") OrElse Not drs.GetInteger("mcount") = mcount Then
+                        drs("mcount") = mcount
                     End If
                     If drs.IsNull("ord_s0") OrElse Not String.CompareOrdinal(drs.GetString("ord_s0"), ch) = 0 Then
                         drs("ord_s0") = ch
@@ -401,7 +401,7 @@ Public Class DblDedouPointageWorker
                 cN = 0
                 maxScore = 0
                 minScore = 100
-                [oR] = 0
+                mcount = 0
                 idRefLast = idRef
             End If
             ' Example: a principal (Aucun) and two Detruit regrouped rows scoring 80 and 95 give
@@ -423,7 +423,7 @@ Public Class DblDedouPointageWorker
                     cN = 1
                 End If
             End If
-            [oR] += 1
+            mcount += 1
 
 
             If rsType = DblDedupRecType.Regroupé Then
