@@ -37,12 +37,12 @@ Public Class DblViewData
             If TypeOf ctl2 Is TControl Then
                 btcl = DirectCast(ctl2, TControl)
                 colname = btcl.TDataFieldName
-                ordinal = FindOrdinal(rec, colname)
+                ordinal = trig.TDataHelper.FindOrdinal(rec, colname)
             Else
                 ordinal = -1
             End If
             If ordinal < 0 Then
-                ordinal = FindOrdinal(rec, ctl2.Name)
+                ordinal = trig.TDataHelper.FindOrdinal(rec, ctl2.Name)
             End If
 
             ' Put the value in the control
@@ -61,16 +61,5 @@ Public Class DblViewData
 
         Next
     End Sub
-
-    Private Shared Function FindOrdinal(ByVal rec As IDataRecord, ByVal name As String) As Integer
-        If String.IsNullOrEmpty(name) Then Return -1
-        For i As Integer = 0 To rec.FieldCount - 1
-            If String.Equals(rec.GetName(i), name, StringComparison.Ordinal) Then Return i
-        Next
-        For i As Integer = 0 To rec.FieldCount - 1
-            If String.Equals(rec.GetName(i), name, StringComparison.OrdinalIgnoreCase) Then Return i
-        Next
-        Return -1
-    End Function
 
 End Class

@@ -310,6 +310,21 @@ Public Class TCsvWriter: Implements IDisposable
 End Class
 
 Public Class TDataHelper
+	''' <summary>
+	''' The ordinal of the field named name, matched exactly first, then without regard to case;
+	''' -1 when the record has no such field or name is empty, where GetOrdinal may throw.
+	''' </summary>
+	Public Shared Function FindOrdinal(ByVal rec As IDataRecord, ByVal name As String) As Integer
+		If String.IsNullOrEmpty(name) Then Return -1
+		For i As Integer = 0 To rec.FieldCount - 1
+			If String.Equals(rec.GetName(i), name, StringComparison.Ordinal) Then Return i
+		Next
+		For i As Integer = 0 To rec.FieldCount - 1
+			If String.Equals(rec.GetName(i), name, StringComparison.OrdinalIgnoreCase) Then Return i
+		Next
+		Return -1
+	End Function
+
 	Public Shared Function SortDataTable(table As DataTable, order As String) As DataTable
 		' Clone copies only the schema. An empty filter selects every row, in the given order, for
 		' example "Name ASC, Id DESC".

@@ -616,13 +616,6 @@ Public Class TString
 	''' </summary>
 	Private Shared FormatStringRegex As New Regex("([^{]+|{[^}]*$|{(?<pre>[^\[}]*)\[(?<field>[^\]}]*)\](?<post>[^}]*)})|{(?<field>[^}]*)}")
 
-	Private Shared Function HasField(ByVal rec As IDataRecord, ByVal name As String) As Boolean
-		For j As Integer = 0 To rec.FieldCount - 1
-			If String.Compare(rec.GetName(j), name, True) = 0 Then Return True
-		Next
-		Return False
-	End Function
-
 	Private Shared Function FormatDataInternal(ByVal formatString As String, ByVal data As Object, ByVal formatProvider As IFormatProvider) As String
 
 		If data Is Nothing Then Return String.Empty
@@ -677,7 +670,7 @@ Public Class TString
 					' if a column is named "1".
 					If IsInteger(formatText) Then
 						o = rec(CInt(formatText))
-					ElseIf HasField(rec, formatText) Then
+					ElseIf TDataHelper.FindOrdinal(rec, formatText) >= 0 Then
 						o = rec(formatText)
 					Else
 						o = Nothing
