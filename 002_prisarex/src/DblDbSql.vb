@@ -92,25 +92,7 @@ Public Class DblDbSql
         Else
             CheckDatabaseStruct()
         End If
-        CreateConnectionFile(ci)
-    End Sub
-
-    Private Sub CreateConnectionFile(ByVal ci As DblDbConnectInfo)
-        ' Overwrites any existing file at ci.File. It stores the string from
-        ' GetConnectionString(False), not the True variant that Open uses.
-        Dim sw As New StreamWriter(ci.File, False, System.Text.Encoding.UTF8)
-        sw.WriteLine("<?xml version=""1.0"" encoding=""utf-8"" ?>")
-        sw.WriteLine()
-        sw.WriteLine("<Prisarex>")
-        sw.WriteLine()
-        sw.WriteLine("    <Connect")
-        sw.WriteLine("        type=""sql""")
-        sw.WriteLine("        connect=""{0}""", System.Security.SecurityElement.Escape(ci.GetConnectionString(False)))
-        If ci.HasUser Then sw.WriteLine("        user=""{0}""", System.Security.SecurityElement.Escape(ci.User))
-        sw.WriteLine("    />")
-        sw.WriteLine()
-        sw.WriteLine("</Prisarex>")
-        sw.Close()
+        ci.WriteConnectionFile()
     End Sub
 
     ''' <summary>
