@@ -157,7 +157,8 @@ Public Class CorrectionsTests
         Dim f As DblDatafile = OuvrirFichier(
             "M." & vbTab & "jean" & vbTab & "DUPONT" & vbTab & "12 av de la republique" & vbTab & "75015" & vbTab & "Paris",
             "MME" & vbTab & "marie-claire" & vbTab & "MARTIN" & vbTab & "3 bd  victor hugo" & vbTab & "1000" & vbTab & "bourg en bresse",
-            "M." & vbTab & "luc" & vbTab & "BERNARD" & vbTab & "8 pl bellecour" & vbTab & "69002" & vbTab & "LYON")
+            "M." & vbTab & "luc" & vbTab & "BERNARD" & vbTab & "8 pl bellecour" & vbTab & "69002" & vbTab & "LYON",
+            "M." & vbTab & "Paul" & vbTab & "DURAND" & vbTab & "2 résid louis xiv" & vbTab & "69002" & vbTab & "LYON")
         CorrectionAuto(True)
 
         Dim r As DataRow = Ligne(f, DblFieldId.Nom, "DUPONT")
@@ -174,11 +175,12 @@ Public Class CorrectionsTests
         Assert.That(Valeur(f, r, DblFieldId.CodePostal), [Is].EqualTo("01000"))
         Assert.That(ValeurInitiale(f, r, DblFieldId.CodePostal), [Is].EqualTo("1000"))
         Assert.That(Valeur(f, Ligne(f, DblFieldId.Nom, "BERNARD"), DblFieldId.Adr1), [Is].EqualTo("8 place Bellecour"))
+        Assert.That(Valeur(f, Ligne(f, DblFieldId.Nom, "DURAND"), DblFieldId.Adr1), [Is].EqualTo("2 résidence Louis XIV"))
 
         Dim st As DblCorrectionAutoStats = DirectCast(f.LireStatsTraitement(GetType(DblCorrectionAutoStats), DblCorrectionStats.IdStatsAuto), DblCorrectionAutoStats)
-        Assert.That(st.RecordsRead, [Is].EqualTo(3))
-        Assert.That(st.RecordsUpdated, [Is].EqualTo(3))
-        Assert.That(st(DblFieldId.Adr1), [Is].EqualTo(3))
+        Assert.That(st.RecordsRead, [Is].EqualTo(4))
+        Assert.That(st.RecordsUpdated, [Is].EqualTo(4))
+        Assert.That(st(DblFieldId.Adr1), [Is].EqualTo(4))
         Assert.That(st.Cp4Caractères, [Is].EqualTo(1))
     End Sub
 

@@ -148,12 +148,12 @@ Class DblNormePostale
   Private Shared ReadOnly AdrAbrevXVI As New Regex(" Xvi ")
   Private Shared ReadOnly AdrAbrevXVII As New Regex(" Xvii ")
   Private Shared ReadOnly AdrAbrevXVIII As New Regex(" Xviii ")
-  Private Shared ReadOnly AdrHenriII As New Regex("Henri Ii")
+  Private Shared ReadOnly AdrHenriII As New Regex("Henri Ii\b")
   Private Shared ReadOnly AdrHenriIII As New Regex("Henri Iii")
   Private Shared ReadOnly AdrHenriIV As New Regex("Henri Iv")
-  Private Shared ReadOnly AdrLouisXI As New Regex("Louis Xi")
+  Private Shared ReadOnly AdrLouisXI As New Regex("Louis Xi\b")
   Private Shared ReadOnly AdrLouisXIV As New Regex("Louis Xiv")
-  Private Shared ReadOnly AdrLouisXVI As New Regex("Louis Xvi")
+  Private Shared ReadOnly AdrLouisXVI As New Regex("Louis Xvi\b")
   Private Shared ReadOnly AdrLouisXVIII As New Regex("Louis Xviii")
   Private Shared ReadOnly AdrNapoleonIII As New Regex("Napoléon Iii")
   Private Shared ReadOnly AdrJeanXXIII As New Regex("Jean Xxiii")
@@ -408,7 +408,7 @@ Class DblNormePostale
       ' spaces back and Trim removes them at the ends.
       sAdr = AdrAbrevPlace2.Replace(sAdr, " Place ").Trim
       sAdr = AdrAbrevPlace.Replace(sAdr, " place ").Trim
-      sAdr = AdrResidence.Replace(sAdr, "Résidence").Trim
+      sAdr = AdrResidence.Replace(sAdr, " Résidence ").Trim
       sAdr = AdrAbrevRoute.Replace(sAdr, " route ").Trim
       sAdr = AdrAbrevRue.Replace(sAdr, " rue ").Trim
       sAdr = AdrAbrevSquare.Replace(sAdr, " square ").Trim
