@@ -25,6 +25,12 @@ Public Class TrigTests
     End Sub
 
     <Test>
+    Public Sub SplitWhitespaceKeepsQuotedBlocksOnlyWhenAsked()
+        Assert.That(TString.SplitWhitespace("a ""b c""", True), [Is].EqualTo({"a", "b c"}))
+        Assert.That(TString.SplitWhitespace("a ""b c""", False), [Is].EqualTo({"a", """b", "c"""}))
+    End Sub
+
+    <Test>
     Public Sub StaticDataViewDropsADeletedRow()
         Dim t As New DataTable()
         t.Columns.Add("VILLE")

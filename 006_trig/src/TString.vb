@@ -145,7 +145,7 @@ Public Class TString
 	'''
 	''' -----------------------------------------------------------------------------
 	Public Shared Function SplitWhitespace(ByVal str As String, ByVal bHandleQuotedStrings As Boolean) As StringCollection
-		Return SplitWhitespace(str, True, True, False)
+		Return SplitWhitespace(str, bHandleQuotedStrings, bHandleQuotedStrings, False)
 	End Function
 
 
